@@ -1,0 +1,13 @@
+namespace Automation
+{
+    /// <summary>
+    /// Numbering starts at 1, so Image is 2 and ZipJpgs is 3.
+    /// </summary>
+    public enum eMatnType
+    {
+        Doc = 1,
+        Image,
+        ZipJpgs
+
+    }
+}

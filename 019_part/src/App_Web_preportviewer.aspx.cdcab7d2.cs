@@ -1,0 +1,102 @@
+using System;
+using System.Data;
+using Stimulsoft.Report;
+
+public class pReportViewer : System.Web.UI.Page, System.Web.SessionState.IRequiresSessionState {
+	protected System.Web.Profile.DefaultProfile Profile {
+		get {
+			return (System.Web.Profile.DefaultProfile) Context.Profile;
+		}
+	}
+	protected ASP.global_asax ApplicationInstance {
+		get {
+			return (ASP.global_asax) Context.ApplicationInstance;
+		}
+	}
+	protected Stimulsoft.Report.Web.StiWebViewer StiWebViewer1;
+	protected System.Web.UI.HtmlControls.HtmlForm form1;
+	protected void Page_Load(object sender, EventArgs e) {
+		// Only the first visit is logged; postbacks rebuild the report but skip the log.
+		if(!IsPostBack)
+			{
+			Automation.GlUtils.RegLog("Entrance", System.IO.Path.GetFileName(this.Request.Path), "", "", "", "", "");
+		}
+
+		#region create report
+		// Reads the table and title prepared earlier in the session; the cast returns null if none
+		// was stored, and the code then fails at RegData's later use.
+		DataTable tmpDataTable = (DataTable)UserSession.tmpDataTable;
+		StiReport report = new StiReport();
+		Stimulsoft.Report.Components.StiPage page1 = report.Pages[0];
+
+		//Load data into dictionary
+		report.RegData(tmpDataTable);
+
+		//Synchronize dictionary in the report
+		report.Dictionary.Synchronize();
+						
+		//Create report title
+		Stimulsoft.Report.Components.StiHeaderBand headerband = new Stimulsoft.Report.Components.StiHeaderBand();
+		headerband.Height = 0.85;
+		headerband.Name = "TitleBand";
+		page1.Components.Add(headerband);
+		Stimulsoft.Report.Components.StiText stiText1_1 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(0, 0, page1.Width, 0.85));
+		stiText1_1.Text = UserSession.tmpReportTitle;
+		stiText1_1.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Center;
+		stiText1_1.Name = "TitleHeader";
+		stiText1_1.Font = new System.Drawing.Font("Arial", 12, System.Drawing.FontStyle.Bold);
+		headerband.Components.Add(stiText1_1);
+
+		//Create HeaderBand
+		Stimulsoft.Report.Components.StiHeaderBand headerband_2 = new Stimulsoft.Report.Components.StiHeaderBand();
+		headerband_2.Height = 0.5;
+		headerband_2.Name = "HeaderBand";
+		page1.Components.Add(headerband_2);
+
+		//Create data band
+		Stimulsoft.Report.Components.StiDataBand databand = new Stimulsoft.Report.Components.StiDataBand();
+		databand.DataSourceName = (string)tmpDataTable.TableName;
+		databand.Height = (double)0.5;
+		databand.Name = "DataBand";
+		page1.Components.Add(databand);
+
+		//Create headers and add per column
+		double x = 0;
+		// Columns share the page width equally; a 20-wide page with 4 columns gives cells 5 wide
+		// at x = 0, 5, 10, 15. With zero columns this divides by zero, giving infinity rather than
+		// throwing, and no cells are added.
+		double h = page1.Width / tmpDataTable.Columns.Count;
+		int i = 1;
+		foreach(DataColumn column in tmpDataTable.Columns)
+		{
+			//Create header on first band
+			Stimulsoft.Report.Components.StiText text2 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, h, 0.5));
+			text2 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, h, 0.5));
+			text2.Text.Value = column.Caption;
+			text2.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Center;
+			// Component names must be unique in the report, hence the running index.
+			text2.Name = "HeaderText" + i.ToString();
+			text2.Brush = new Stimulsoft.Base.Drawing.StiSolidBrush(System.Drawing.Color.Orange);
+			text2.Border.Side = Stimulsoft.Base.Drawing.StiBorderSides.All;
+			headerband_2.Components.Add(text2);
+			//Create cell with data
+			Stimulsoft.Report.Components.StiText text3 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, h, 0.5));
+			// The expression braces reference DataSource.Column; ReplaceSymbols makes the column
+			// name match the identifier the synchronized dictionary uses, so names with spaces or
+			// symbols still resolve.
+			text3.Text = "{" + tmpDataTable.TableName + "." + Stimulsoft.Report.CodeDom.StiCodeDomSerializator.ReplaceSymbols(column.ColumnName) + "}";
+			text3.Name = "DataText" + i.ToString();
+			text3.Border.Side = Stimulsoft.Base.Drawing.StiBorderSides.All;
+			text3.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Right;
+			databand.Components.Add(text3);
+			x += h;
+			i++;
+		}
+		// Compile must come after all components are added, since text expressions are only
+		// resolved when the report is compiled.
+		report.Compile();
+		StiWebViewer1.Report = report;
+
+		#endregion
+	}
+}

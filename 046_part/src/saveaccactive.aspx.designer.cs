@@ -1,0 +1,4 @@
+public partial class saveaccactive
+{
+    protected global::System.Web.UI.HtmlControls.HtmlForm form1;
+}
