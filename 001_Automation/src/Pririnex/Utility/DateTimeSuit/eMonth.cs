@@ -1,4 +1,4 @@
-using Pririnex.Utility.DBSuitA;
+using Pririnex.Utility;
 
 namespace Pririnex.Utility.DateTimeSuit
 {

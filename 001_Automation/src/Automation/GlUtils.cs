@@ -1,0 +1,187 @@
+using System;
+using System.Data;
+using System.Data.SqlClient;
+using System.IO;
+using System.Text;
+using System.Web;
+using Pririnex.Utility.DateTimeSuit;
+
+namespace Automation
+{
+    /// <summary>
+    /// Conversions, Persian text helpers, database shortcuts and logging shared by the library and
+    /// the pages.
+    /// </summary>
+    public static class GlUtils
+    {
+        #region Conversions
+
+        /// <summary>null, DBNull and text that is not a number give 0.</summary>
+        public static int Cnv2Int(object value)
+        {
+            try { return value == null || value == DBNull.Value ? 0 : Convert.ToInt32(value); }
+            catch { return 0; }
+        }
+
+        public static byte Cnv2Byte(object value)
+        {
+            try { return value == null || value == DBNull.Value ? (byte)0 : Convert.ToByte(value); }
+            catch { return 0; }
+        }
+
+        public static long Cnv2Long(object value)
+        {
+            try { return value == null || value == DBNull.Value ? 0 : Convert.ToInt64(value); }
+            catch { return 0; }
+        }
+
+        /// <summary>Latin digits become Persian digits: "1403/09" gives "۱۴۰۳/۰۹".</summary>
+        public static string Num2Farsi(string text)
+        {
+            if (text == null) return string.Empty;
+            StringBuilder sb = new StringBuilder(text);
+            for (int i = 0; i < sb.Length; i++)
+                if (sb[i] >= '0' && sb[i] <= '9')
+                    sb[i] = (char)('\u06F0' + (sb[i] - '0'));
+            return sb.ToString();
+        }
+
+        /// <summary>Arabic Yeh and Kaf become the Persian letters, so that typed text matches stored text.</summary>
+        public static string StandardizeFarsiCharacters(string text)
+        {
+            if (text == null) return null;
+            return text.Replace('\u064A', '\u06CC').Replace('\u0649', '\u06CC').Replace('\u0643', '\u06A9');
+        }
+
+        #endregion
+
+        #region Database
+
+        public static object ExecuteScalar(string sql)
+        {
+            return ExecuteScalar(sql, UserSession.ConnStr);
+        }
+
+        public static object ExecuteScalar(string sql, string connStr, int cmdTimeout = 15)
+        {
+            using (SqlConnection conn = new SqlConnection(connStr))
+            {
+                conn.Open();
+                return ExecuteScalar(sql, conn, null, cmdTimeout);
+            }
+        }
+
+        public static object ExecuteScalar(string sql, SqlConnection conn)
+        {
+            return ExecuteScalar(sql, conn, null, 15);
+        }
+
+        public static object ExecuteScalar(string sql, SqlConnection conn, SqlTransaction trn, int cmdTimeout = 15)
+        {
+            using (SqlCommand cmd = new SqlCommand(sql, conn, trn))
+            {
+                cmd.CommandTimeout = cmdTimeout;
+                return cmd.ExecuteScalar();
+            }
+        }
+
+        public static int ExecuteNonQuery(SqlConnection conn, string sql, SqlTransaction trn, int cmdTimeout = 15)
+        {
+            using (SqlCommand cmd = new SqlCommand(sql, conn, trn))
+            {
+                cmd.CommandTimeout = cmdTimeout;
+                return cmd.ExecuteNonQuery();
+            }
+        }
+
+        public static int ExecuteNonQuery(string sql, SqlConnection conn, int cmdTimeout)
+        {
+            return ExecuteNonQuery(conn, sql, null, cmdTimeout);
+        }
+
+        public static int ExecuteNonQuery(string sql, string connStr, int cmdTimeout)
+        {
+            using (SqlConnection conn = new SqlConnection(connStr))
+            {
+                conn.Open();
+                return ExecuteNonQuery(conn, sql, null, cmdTimeout);
+            }
+        }
+
+        /// <summary>Returns an empty string, or the error's message when the statement fails.</summary>
+        public static string ExecuteNonQuery(string sql, string connStr)
+        {
+            try
+            {
+                ExecuteNonQuery(sql, connStr, 15);
+                return string.Empty;
+            }
+            catch (Exception ex)
+            {
+                return ex.Message;
+            }
+        }
+
+        /// <summary>Connection string of a database on the session's server, in the form Dabirkhaneha uses.</summary>
+        public static string GetConnStr(string databaseName)
+        {
+            return string.Format("uid=<DB_USER>;pwd=<DB_PASSWORD>;Connection Timeout=15;Max Pool Size = 2000;Initial Catalog= {0};Data Source={1}", databaseName, UserSession.DatabaseServerAdd);
+        }
+
+        /// <summary>"Dabir_Main_1403" gives "Dabir_Main"; a name without '_' stays as it is.</summary>
+        public static string GetDbNameWithoutYear(string databaseName)
+        {
+            int i = databaseName.Trim().LastIndexOf('_');
+            return i < 0 ? databaseName.Trim() : databaseName.Trim().Substring(0, i);
+        }
+
+        #endregion
+
+        #region Log
+
+        /// <summary>
+        /// Appends one tab-separated row (date, time, user, action, source, text, letter number and
+        /// type key) to RegLog.txt in the server's temporary folder. Logging never stops the caller.
+        /// </summary>
+        public static void RegLog(string action, string source, string text = "", string shomSabt = "",
+            string typeCode = "", string typeDate = "", string typeTime = "")
+        {
+            try
+            {
+                object user = HttpContext.Current?.Session?["Code"];
+                string row = string.Join("\t", DateTimeUtil.GetPersianShortDateString(DateTime.Now), DateTimeUtil.GetTime(), Convert.ToString(user), action, source, text, shomSabt, typeCode, typeDate, typeTime);
+                File.AppendAllText(Path.Combine(GlVariables.ServerTmpPath, "RegLog.txt"), row + Environment.NewLine);
+            }
+            catch
+            {
+            }
+        }
+
+        #endregion
+
+        #region Files
+
+        public static void CnvByteArrrayToFile(string path, byte[] content)
+        {
+            File.WriteAllBytes(path, content);
+        }
+
+        public static byte[] CnvFileToByteArray(string path)
+        {
+            return File.ReadAllBytes(path);
+        }
+
+        /// <summary>Deletes the files that match the pattern; with AllDirectories the subfolders go too.</summary>
+        public static void ClearDirectory(string directory, string pattern, SearchOption option)
+        {
+            if (!Directory.Exists(directory)) return;
+            foreach (string file in Directory.GetFiles(directory, pattern, option))
+                File.Delete(file);
+            if (option == SearchOption.AllDirectories)
+                foreach (string dir in Directory.GetDirectories(directory))
+                    Directory.Delete(dir, true);
+        }
+
+        #endregion
+    }
+}

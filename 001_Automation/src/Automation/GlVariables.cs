@@ -1,0 +1,50 @@
+using System.Configuration;
+using System.Data;
+using Automation.CSCode.DBManager;
+
+namespace Automation
+{
+    /// <summary>
+    /// Settings of the whole site: paths and options from the appSettings of web.config, and the
+    /// system settings row of the security database (table SystemSettings).
+    /// </summary>
+    public static class GlVariables
+    {
+        /// <summary>The site's folder of templates and files.</summary>
+        public static string ServerPath
+        {
+            get { return ConfigurationManager.AppSettings["ServerPath"]; }
+        }
+
+        /// <summary>The folder under which each user gets a temporary folder.</summary>
+        public static string ServerTmpPath
+        {
+            get { return ConfigurationManager.AppSettings["ServerTmpPath"]; }
+        }
+
+        /// <summary>"Auto" when filing class codes are numbered by the program.</summary>
+        public static string Classman
+        {
+            get { return ConfigurationManager.AppSettings["Classman"]; }
+        }
+
+        public static bool HourInLetter { get; set; }
+        public static int DocDateDirection { get; set; }
+
+        public static void SetGlobalVariables()
+        {
+            SetSystemSetting();
+        }
+
+        /// <summary>Reads the system settings row again; without a security database it keeps the values it has.</summary>
+        public static void SetSystemSetting()
+        {
+            if (string.IsNullOrEmpty(UserSession.SecurityConnectionString)) return;
+            DataTable dt = TableHandler.GetDataTable("select * from SystemSettings", UserSession.SecurityConnectionString);
+            if (dt.Rows.Count == 0) return;
+            DataRow row = dt.Rows[0];
+            HourInLetter = GlUtils.Cnv2Int(row["HourInLetter"]) == 1;
+            DocDateDirection = GlUtils.Cnv2Int(row["DocDateDirection"]);
+        }
+    }
+}
