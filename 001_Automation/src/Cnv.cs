@@ -32,7 +32,7 @@ public static class Cnv
         // per stream, in list order.
         doc.Pages.Add(new PdfPage());
         PdfSharp.Drawing.XGraphics xgraph = XGraphics.FromPdfPage(doc.Pages[0]);
-        PdfSharp.Drawing.XImage img = PdfSharp.Drawing.XImage.FromGdiPlusImage(byteArrayToImage(msList[0]));
+        PdfSharp.Drawing.XImage img = PdfSharp.Drawing.XImage.FromStream(msList[0]);
         // Each image is drawn at the top-left corner and stretched to 600 x 768 points, whatever
         // its own size or aspect ratio.
         xgraph.DrawImage(img, 0, 0, 600, 768);
@@ -40,7 +40,7 @@ public static class Cnv
         {
             doc.Pages.Add(new PdfPage());
             xgraph = XGraphics.FromPdfPage(doc.Pages[i]);
-            img = PdfSharp.Drawing.XImage.FromGdiPlusImage(byteArrayToImage(msList[i]));
+            img = PdfSharp.Drawing.XImage.FromStream(msList[i]);
             xgraph.DrawImage(img, 0, 0, 600, 768);
         }
         doc.Save(stream);
@@ -63,13 +63,13 @@ public static class Cnv
         PdfSharp.Pdf.PdfDocument doc = new PdfSharp.Pdf.PdfDocument();
         doc.Pages.Add(new PdfPage());
         PdfSharp.Drawing.XGraphics xgraph = XGraphics.FromPdfPage(doc.Pages[0]);
-        PdfSharp.Drawing.XImage img = PdfSharp.Drawing.XImage.FromGdiPlusImage(byteArrayToImage(msList[0]));
+        PdfSharp.Drawing.XImage img = PdfSharp.Drawing.XImage.FromStream(msList[0]);
         xgraph.DrawImage(img, 0, 0, 600, 768);
         for (int i = 1; i < msList.Count; i++)
         {
             doc.Pages.Add(new PdfPage());
             xgraph = XGraphics.FromPdfPage(doc.Pages[i]);
-            img = PdfSharp.Drawing.XImage.FromGdiPlusImage(byteArrayToImage(msList[i]));
+            img = PdfSharp.Drawing.XImage.FromStream(msList[i]);
             xgraph.DrawImage(img, 0, 0, 600, 768);
         }
 

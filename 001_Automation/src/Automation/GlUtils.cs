@@ -135,6 +135,24 @@ namespace Automation
             return i < 0 ? databaseName.Trim() : databaseName.Trim().Substring(0, i);
         }
 
+        /// <summary>
+        /// One line per field of the letter that differs between the old and the new copy
+        /// ("label : old => new"); empty when nothing changed.
+        /// </summary>
+        public static string GetDocChanges(Output newO, Output oldO)
+        {
+            string[,] fields = {
+                { "شماره", oldO.SHOM_SABT, newO.SHOM_SABT }, { "تاریخ", oldO.SABT_DATE, newO.SABT_DATE },
+                { "موضوع", oldO.MOZOU, newO.MOZOU }, { "خلاصه مکاتبه", oldO.KholaseMokatebe, newO.KholaseMokatebe },
+                { "کلمات کلیدی", oldO.KALEMAT, newO.KALEMAT }, { "پیوست", oldO.SHARH_PAY, newO.SHARH_PAY },
+                { "کلاسه", oldO.CLASS_COD, newO.CLASS_COD }, { "اولویت", oldO.Priority.ToString(), newO.Priority.ToString() } };
+            StringBuilder changes = new StringBuilder();
+            for (int i = 0; i < fields.GetLength(0); i++)
+                if ((fields[i, 1] ?? "").Trim() != (fields[i, 2] ?? "").Trim())
+                    changes.Append(Environment.NewLine + fields[i, 0] + " : " + fields[i, 1] + " => " + fields[i, 2]);
+            return changes.ToString();
+        }
+
         #endregion
 
         #region Log

@@ -5,13 +5,11 @@ using System.Web.UI.WebControls;
 
 using DateTimeUtil = Pririnex.Utility.DateTimeSuit.DateTimeUtil;
 
-using static Pririnex.Utility.DateTimeSuit.PersianDateTime;
 
 using Automation;
 using Automation.CSCode;
 using Automation.CSCode.DBManager;
 
-using TextImageService;
 
 namespace Automation{
 	/// <summary>

@@ -9,7 +9,6 @@ using System.Data.SqlClient;
 using Telerik.Web.UI;
 using System.Collections.Generic;
 using System.Linq;
-using AutomationInformationSystem.Classes;
 using System.Data;
 
 

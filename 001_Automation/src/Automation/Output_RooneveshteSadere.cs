@@ -1,7 +1,6 @@
 using System;
 using System.Data.SqlClient;
 using Telerik.Web.UI;
-using Automation.ViewTableAdapters;
 namespace Automation
 {
     [Serializable()]
