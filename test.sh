@@ -5,6 +5,13 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Automation.sln -nologo -v q 2>&1 | grep -E "error|Error" | sort -u
 [ "${PIPESTATUS[0]}" -eq 0 ] || { echo "build failed"; echo "0 passed, 1 failed"; exit 1; }
+# The SQL Server stand-in for the tests that use a database, on its own port and data folder.
+export DB_PORT=${DB_PORT:-14331} DB_SERVER="127.0.0.1,${DB_PORT:-14331}"
+data=$(mktemp -d)
+dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$DB_PORT" "$data" >"${DB_LOG:-/dev/null}" 2>&1 &
+dbpid=$!
+trap 'kill $dbpid 2>/dev/null; rm -rf "$data"' EXIT
+for i in $(seq 50); do (echo >/dev/tcp/127.0.0.1/$DB_PORT) 2>/dev/null && break; sleep 0.2; done
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0; failed=0
 for dll in tests/*/bin/Debug/*.Tests.dll; do

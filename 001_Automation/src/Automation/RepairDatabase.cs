@@ -1,3 +1,5 @@
+using System;
+using System.Collections.Generic;
 using System.Data;
 using System.Data.SqlClient;
 using Automation.CSCode.DBManager;
@@ -62,10 +64,18 @@ namespace Automation
             using (SqlConnection conn = new SqlConnection(connStr))
             {
                 conn.Open();
-                DataTable columns = TableHandler.GetDataTable("select TABLE_NAME, COLUMN_NAME from INFORMATION_SCHEMA.COLUMNS where DATA_TYPE in ('nvarchar', 'varchar', 'nchar', 'char')", conn, null);
-                foreach (DataRow col in columns.Rows)
+                List<string[]> columns = new List<string[]>();
+                foreach (DataRow table in TableHandler.GetDataTable("select name from sys.tables", conn, null).Rows)
                 {
-                    string sql = string.Format("UPDATE [{0}] SET [{1}] = REPLACE(REPLACE(REPLACE([{1}], @ArabicYeh, @Yeh), @AlefMaksura, @Yeh), @ArabicKaf, @Kaf)", col["TABLE_NAME"], col["COLUMN_NAME"]);
+                    using (SqlCommand cmd = new SqlCommand(string.Format("select * from [{0}] where 1 = 0", table["name"]), conn))
+                    using (SqlDataReader dr = cmd.ExecuteReader())
+                        for (int i = 0; i < dr.FieldCount; i++)
+                            if (Array.IndexOf(new[] { "nvarchar", "varchar", "nchar", "char" }, dr.GetDataTypeName(i).ToLower()) >= 0)
+                                columns.Add(new[] { table["name"].ToString(), dr.GetName(i) });
+                }
+                foreach (string[] col in columns)
+                {
+                    string sql = string.Format("UPDATE [{0}] SET [{1}] = REPLACE(REPLACE(REPLACE([{1}], @ArabicYeh, @Yeh), @AlefMaksura, @Yeh), @ArabicKaf, @Kaf)", col[0], col[1]);
                     using (SqlCommand cmd = new SqlCommand(sql, conn))
                     {
                         cmd.Parameters.AddWithValue("@ArabicYeh", "\u064A");

@@ -141,7 +141,7 @@ namespace Automation
             // Both sides are trimmed and quotes are doubled, so " Letter " matches a stored
             // "Letter". Runs through GlUtils on its own connection, outside any caller
             // transaction.
-            string cmdText = string.Format(@"SELECT COUNT(*) FROM  TypeMail  WHERE ltrim(rtrim(Desc)) = '{0}'", Desc.Trim().Replace("'", "''"));
+            string cmdText = string.Format(@"SELECT COUNT(*) FROM  TypeMail  WHERE ltrim(rtrim(Dscr)) = '{0}'", Desc.Trim().Replace("'", "''"));
             int i = Convert.ToInt32(GlUtils.ExecuteScalar(cmdText));
             // Any count above zero means a duplicate; callers decide whether to block the insert.
             if (i > 0) return true;
@@ -166,7 +166,7 @@ namespace Automation
                 _command.CommandTimeout = cmdTimeout;
                 if (trn != null) _command.Transaction = trn;
                 _command.Connection = _connection;
-                _command.CommandText = @"INSERT INTO [dbo].[TypeMail] (Code,  Desc) VALUES (@Code, @Desc)";
+                _command.CommandText = @"INSERT INTO [dbo].[TypeMail] (Code,  Dscr) VALUES (@Code, @Desc)";
                 // The new code is MAX(Code)+1 read at insert time, so the Code property is
                 // ignored. With a maximum of 255 the byte wraps to 0.
                 _command.Parameters.AddWithValue("@Code", (byte)(GetMaxCode(_connection, trn, cmdTimeout) + 1));
@@ -182,7 +182,7 @@ namespace Automation
                 _command.CommandTimeout = cmdTimeout;
                 if (trn != null) _command.Transaction = trn;
                 _command.Connection = _connection;
-                _command.CommandText = @"UPDATE  TypeMail SET Desc = @Desc WHERE Code = @Code";
+                _command.CommandText = @"UPDATE  TypeMail SET Dscr = @Desc WHERE Code = @Code";
                 _command.Parameters.AddWithValue("@Code", Code);
                 _command.Parameters.AddWithValue("@Desc", Dscr);
                 _command.ExecuteNonQuery();

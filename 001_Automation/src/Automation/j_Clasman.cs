@@ -55,7 +55,7 @@ namespace Automation
       {
           // Opens and closes its own connection. With no matching row, Read returns false and the
           // column read throws.
-          string sqlCommand = string.Format("select * from {0} where ltrim(rtrim(Code)) = @Code",
+          string sqlCommand = string.Format("select * from {0} where ltrim(rtrim(class_code)) = @Code",
                                            j_clasman.tbl_j_clasman);
           using (SqlConnection connection = new SqlConnection(ConnectionString))
           {
@@ -107,7 +107,7 @@ namespace Automation
       {
           // Runs inside trn on the caller's open connection. With no matching row, the column read
           // throws.
-          string sqlCommand = string.Format("select * from {0} where ltrim(rtrim(Code)) = @Code",
+          string sqlCommand = string.Format("select * from {0} where ltrim(rtrim(class_code)) = @Code",
                                            j_clasman.tbl_j_clasman);
           using (SqlCommand sqlCmd = new SqlCommand(sqlCommand, _connection))
           {
