@@ -3,10 +3,7 @@ using System.Data;
 using System.Data.SqlClient;
 using Pririnex;
 using Pririnex.Utility.DateTimeSuit;
-using Pririnex.Utility.FinanceSuit;
 using Pririnex.Utility;
-using Pririnex.Utility.PersianText;
-using Pririnex.Utility.StringSuit;
 
 namespace Automation
 {

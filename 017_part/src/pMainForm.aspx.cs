@@ -7,7 +7,6 @@ using System.Web.UI.WebControls.WebParts;
 using System.Web.UI.HtmlControls;
 using Automation;
 using Pririnex.Utility.DateTimeSuit;
-using Pririnex.Utility.Strings.ToStringEngine;
 
 public partial class pMainForm : System.Web.UI.Page 
 {

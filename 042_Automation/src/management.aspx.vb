@@ -367,7 +367,7 @@ Public Class Management
                     NewConnectionString = "uid=<db-user>;pwd=<db-password>;Connection Timeout=15;Max Pool Size = 2000;Initial Catalog= " & NewDatabaseName & ";Data Source=" & DatabaseServerAdd
                     Dabirkhaneha.CreateTables(NewDatabaseName)
 
-                    strSql = "INSERT INTO j_karbar (CODE,Vahed, NAME, Password, FULL_NAME, Dakheli_Name, Emza,ZirEmza,Unit_Code,LimitAccess, ReplaceMentCode, ReportFormat,Address,Tel,Email) " & "VALUES(0,'1','1','" & Cryptographer.Encrypt("100", "<encryption-key>") & "','کاربر ارشد','','','','0','ABCDEFGKMJNILOPR',0,'WORD','','','')"
+                    strSql = "INSERT INTO j_karbar (CODE,Vahed, NAME, Password, FULL_NAME, Dakheli_Name, Emza,ZirEmza,Unit_Code,LimitAccess, ReplaceMentCode, ReportFormat,Address,Tel,Email) " & "VALUES(0,'1','1','" & Cryptographer.Encrypt("100", "315") & "','کاربر ارشد','','','','0','ABCDEFGKMJNILOPR',0,'WORD','','','')"
                     GlUtils.ExecuteNonQuery(strSql, NewConnectionString, 15)
                     FillForm()
                     txtDatabaseName.Text = ""

@@ -11,7 +11,7 @@ namespace Automation.Tests
     /// </summary>
     public abstract class TestDatabase
     {
-        public static readonly string Server = Environment.GetEnvironmentVariable("DB_SERVER") ?? "127.0.0.1,14331";
+        public static readonly string Server = Environment.GetEnvironmentVariable("DB_SERVER") ?? "127.0.0.1,14330";
         public static readonly string Name = "TEST_" + DateTime.Now.ToString("HHmmssfff") + "_1404";
         static readonly Lazy<bool> created = new Lazy<bool>(() =>
         {

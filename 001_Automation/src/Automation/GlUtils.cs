@@ -4,6 +4,8 @@ using System.Data.SqlClient;
 using System.IO;
 using System.Text;
 using System.Web;
+using System.Web.UI.WebControls;
+using Automation.CSCode.DBManager;
 using Pririnex.Utility.DateTimeSuit;
 
 namespace Automation
@@ -53,6 +55,12 @@ namespace Automation
             return text.Replace('\u064A', '\u06CC').Replace('\u0649', '\u06CC').Replace('\u0643', '\u06A9');
         }
 
+        /// <summary>User-typed text with Persian letters standardized and the edges trimmed.</summary>
+        public static string GetFilteredStr(string text)
+        {
+            return StandardizeFarsiCharacters(text ?? string.Empty).Trim();
+        }
+
         #endregion
 
         #region Database
@@ -99,26 +107,51 @@ namespace Automation
             return ExecuteNonQuery(conn, sql, null, cmdTimeout);
         }
 
-        public static int ExecuteNonQuery(string sql, string connStr, int cmdTimeout)
-        {
-            using (SqlConnection conn = new SqlConnection(connStr))
-            {
-                conn.Open();
-                return ExecuteNonQuery(conn, sql, null, cmdTimeout);
-            }
-        }
-
         /// <summary>Returns an empty string, or the error's message when the statement fails.</summary>
-        public static string ExecuteNonQuery(string sql, string connStr)
+        public static string ExecuteNonQuery(string sql, string connStr, int cmdTimeout = 15)
         {
             try
             {
-                ExecuteNonQuery(sql, connStr, 15);
+                using (SqlConnection conn = new SqlConnection(connStr))
+                {
+                    conn.Open();
+                    ExecuteNonQuery(conn, sql, null, cmdTimeout);
+                }
                 return string.Empty;
             }
             catch (Exception ex)
             {
                 return ex.Message;
+            }
+        }
+
+        /// <summary>Fills a list from a query; an empty valueField uses textField for the values too.</summary>
+        public static void Bind2ComboList(string connStr, ListControl list, string sql, string textField, string valueField, bool withBlankItem)
+        {
+            list.Items.Clear();
+            if (withBlankItem) list.Items.Add(new ListItem(string.Empty, string.Empty));
+            foreach (DataRow row in TableHandler.GetDataTable(sql, connStr).Rows)
+                list.Items.Add(new ListItem(row[textField].ToString(), row[valueField == string.Empty ? textField : valueField].ToString()));
+        }
+
+        /// <summary>
+        /// Copies the users, filing classes and recipient groups of each secretariat of the previous
+        /// year into its database of the session's year, for a year just made by CreateDabirkhane.
+        /// </summary>
+        public static void TransferData()
+        {
+            int year = Cnv2Int(UserSession.CurrentYear);
+            foreach (DataRow db in Dabirkhaneha.GetDataTable_ByYear(year.ToString()).Rows)
+            {
+                string newDb = db["DatabaseName"].ToString().Trim();
+                string oldConnStr = GetConnStr(Dabirkhaneha.GetNewDatabaseName(newDb, (year - 1).ToString()));
+                foreach (string table in new[] { "j_karbar", "j_clasman", "Grouping" })
+                {
+                    TableHandler target = new TableHandler(GetConnStr(newDb), table, "select * from " + table);
+                    foreach (DataRow row in TableHandler.GetDataTable("select * from " + table, oldConnStr).Rows)
+                        target.Table.Rows.Add(row.ItemArray);
+                    target.UpdateData();
+                }
             }
         }
 

@@ -28,6 +28,9 @@ namespace Automation
             get { return ConfigurationManager.AppSettings["Classman"]; }
         }
 
+        /// <summary>The installed customer; its data comes from the installation record, which CustomerInfo.LoadFile reads.</summary>
+        public static CustomerInfo CustomerInfo { get; } = new CustomerInfo();
+
         public static bool HourInLetter { get; set; }
         public static int DocDateDirection { get; set; }
 

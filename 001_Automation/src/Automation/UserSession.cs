@@ -50,10 +50,47 @@ namespace Automation
             set { Session["DatabaseName"] = value; }
         }
 
+        /// <summary>Parts of FCurrentDate (yyyy/mm/dd).</summary>
         public static string CurrentYear
         {
-            get { return Text("CurrentYear"); }
-            set { Session["CurrentYear"] = value; }
+            get { return DatePart(0); }
+        }
+
+        public static string CurrentMonth
+        {
+            get { return DatePart(1); }
+        }
+
+        public static string CurrentDay
+        {
+            get { return DatePart(2); }
+        }
+
+        private static string DatePart(int index)
+        {
+            string[] parts = (FCurrentDate ?? "").Split('/');
+            return parts.Length > index ? parts[index] : null;
+        }
+
+        /// <summary>The year whose secretariat database the user works in.</summary>
+        public static string WorkingYear
+        {
+            get { return Text("WorkingYear"); }
+            set { Session["WorkingYear"] = value; }
+        }
+
+        /// <summary>Height of the browser's window, for the main form's frame.</summary>
+        public static string WindowAvailHeight
+        {
+            get { return Text("WindowAvailHeight"); }
+            set { Session["WindowAvailHeight"] = value; }
+        }
+
+        /// <summary>The page the user came from (a Uri or a relative address).</summary>
+        public static object tmpPreviousPage
+        {
+            get { return Session["tmpPreviousPage"]; }
+            set { Session["tmpPreviousPage"] = value; }
         }
 
         /// <summary>Today as yyyy/mm/dd in the Persian calendar.</summary>

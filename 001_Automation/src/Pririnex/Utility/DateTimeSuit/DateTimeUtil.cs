@@ -25,6 +25,18 @@ namespace Pririnex.Utility.DateTimeSuit
             return date.Trim().Split('/')[0];
         }
 
+        /// <summary>Today as yyyy/mm/dd in the Persian calendar.</summary>
+        public static string GetCurrentFarsiDate()
+        {
+            return GetPersianShortDateString(GetCurrentDateLatin());
+        }
+
+        /// <summary>"1403/09/25" in words: weekday, day, month name and year.</summary>
+        public static string ToWritten(string date)
+        {
+            return PersianDate.Parse(date, '/').ToLongString();
+        }
+
         public static string GetPersianShortDateString(DateTime date)
         {
             return PersianDate.FromGregorianDate(date).ToString();

@@ -1,0 +1,31 @@
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="pMainForm" %>
+<!DOCTYPE html>
+<html dir="rtl">
+<head runat="server"><title>اتوماسیون اداری</title></head>
+<body>
+    <form id="form1" runat="server">
+        <input type="hidden" id="hdnExit" runat="server" />
+        <input type="hidden" id="hdnPageName" runat="server" />
+        <input type="hidden" id="srclayout" runat="server" />
+        <input type="hidden" id="actacc" runat="server" />
+        <div>
+            <b id="lblOrgName" runat="server"></b>
+            <span id="lblDate" runat="server"></span>
+            سال کاری: <span id="lblWorkingYear" runat="server"></span>
+            <asp:DropDownList ID="cmbWorkingYear" runat="server" AutoPostBack="true" OnSelectedIndexChanged="cmbWorkingYear_SelectedIndexChanged" />
+            سمت: <asp:DropDownList ID="cmbPosition" runat="server" AutoPostBack="true" OnSelectedIndexChanged="cmbPosition_SelectedIndexChanged" />
+            جانشینی: <asp:DropDownList ID="cmbReplacement" runat="server" AutoPostBack="true" OnSelectedIndexChanged="cmbReplacement_SelectedIndexChanged" />
+            <asp:Button ID="btnRet" runat="server" Text="بازگشت" OnClick="btnRet_Click" />
+        </div>
+        <table width="100%">
+            <tr>
+                <td class="menu" valign="top" width="150" onclick="if (event.target.target == 'ifContent') document.getElementById('hdnPageName').value = event.target.getAttribute('href');">
+                    <a href="pMainPanel.aspx?ID=1" target="ifContent">صفحه اصلی</a>
+                    <a href="pLogout.aspx" target="_top">خروج</a>
+                </td>
+                <td><iframe id="ifContent" name="ifContent" runat="server" src="pMainPanel.aspx?ID=1" width="100%" frameborder="0"></iframe></td>
+            </tr>
+        </table>
+    </form>
+</body>
+</html>
