@@ -1,6 +1,7 @@
 using System.Configuration;
 using System.Data;
 using Automation.CSCode.DBManager;
+using Email.Net.Common.Configurations;
 
 namespace Automation
 {
@@ -30,6 +31,14 @@ namespace Automation
 
         /// <summary>The installed customer; its data comes from the installation record, which CustomerInfo.LoadFile reads.</summary>
         public static CustomerInfo CustomerInfo { get; } = new CustomerInfo();
+
+        /// <summary>The outgoing mail server and account that Email_Send uses.</summary>
+        public static string Send_HostName { get; set; }
+        public static string Send_EmailAddress { get; set; }
+        public static string Send_EmailPassword { get; set; }
+        public static int Send_Port { get; set; }
+        public static EAuthenticationType Send_Authentication { get; set; }
+        public static EInteractionType Send_InteractionType { get; set; }
 
         public static bool HourInLetter { get; set; }
         public static int DocDateDirection { get; set; }
