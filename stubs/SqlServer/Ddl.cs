@@ -42,7 +42,7 @@ sealed class Ddl
 		finally { Interlocked.Increment(ref Dbs.DdlVer); }
 	}
 
-	static List<(int a, int b)> Commas(List<T> t, int a, int b)
+	public static List<(int a, int b)> Commas(List<T> t, int a, int b)
 	{
 		var r = new List<(int, int)>(); int st = a;
 		for (int i = a, d = 0; i < b; i++)
@@ -313,7 +313,7 @@ sealed class Ddl
 		});
 	}
 
-	/// <summary>CREATE/ALTER PROCEDURE and FUNCTION are kept as text in __meta (running them is not done yet).</summary>
+	/// <summary>CREATE/ALTER PROCEDURE and FUNCTION are kept as text in __meta; Proc.cs runs them when called.</summary>
 	public void Module(List<T> t, string text)
 	{
 		int i = t[1].Is("OR") ? 3 : 1; bool alter = i == 3 || t[0].Is("ALTER");

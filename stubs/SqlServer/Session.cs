@@ -8,7 +8,7 @@ using SQLitePCL;
 
 namespace SqlServer;
 
-sealed class Session
+sealed partial class Session
 {
 	static int spids = 50; static long tranIds;
 	readonly TcpClient client; readonly NetworkStream ns;
@@ -39,7 +39,7 @@ sealed class Session
 					{
 						case 0x12: PreLogin(); break;
 						case 0x10: if (!Login(data)) { Send(); return; } break;
-						case 0x01: Check(); Batch(Encoding.Unicode.GetString(data, Headers(data), data.Length - Headers(data))); End(); break;
+						case 0x01: Check(); prm = new(IC); Batch(Encoding.Unicode.GetString(data, Headers(data), data.Length - Headers(data))); End(); break;
 						case 0x03: Check(); Rpc(new Rd(data, Headers(data))); break;
 						case 0x0E: Check(); TransMgr(new Rd(data, Headers(data))); break;
 						case 0x06: Done(0xFD, 0x20, 0, 0); break;
@@ -107,7 +107,7 @@ sealed class Session
 		o.I32(num); o.U8(1); o.U8(cls); o.UV(text); o.BV("localhost"); o.BV(""); o.I32(1); o.Len16(at);
 	}
 	void Done(int tok, int status, int cmd, long rows) { lastDone = o.N; o.U8(tok); o.U16(status); o.U16(cmd); o.I64(rows); }
-	void DoneTok(int cmd, long rows, bool count, bool err = false) => Done(inRpc ? 0xFF : 0xFD, 0x01 | (count ? 0x10 : 0) | (err ? 0x02 : 0), cmd, rows);
+	void DoneTok(int cmd, long rows, bool count, bool err = false) { if (quiet == 0) Done(inRpc ? 0xFF : 0xFD, 0x01 | (count ? 0x10 : 0) | (err ? 0x02 : 0), cmd, rows); }
 	void End()
 	{
 		if (lastDone >= 0 && lastDone + 13 == o.N) o.B[lastDone + 1] &= 0xFE;
@@ -163,7 +163,7 @@ sealed class Session
 	void Reset()
 	{
 		if (TranCount > 0) { TranCount = 0; try { Lite.Exec(H, "ROLLBACK"); } catch (SqlErr) { } }
-		fmtOnly = browse = noCount = false; prm.Clear();
+		fmtOnly = browse = noCount = false; prm.Clear(); fr = new(); Fetch = -1;
 		if (loginDb != null && Db != loginDb) { var f = Dbs.Find(loginDb); if (f != null) Open(f.Value); }
 	}
 
@@ -244,14 +244,14 @@ sealed class Session
 		{
 			int nlen = r.U16(); string name = nlen == 0xFFFF ? (r.U16() switch { 10 => "sp_executesql", int id => "#" + id }) : r.Uni(nlen);
 			r.U16();
-			var args = new List<(string name, object v, TT t)>();
+			var args = new List<(string name, object v, TT t, int st)>();
 			while (r.More && r.Peek is not (0xFF or 0x80 or 0xFE))
 			{
-				var pn = r.BV(); r.U8(); var (v, t) = Tds.Param(r); args.Add((pn, v, t));
+				var pn = r.BV(); int ps = r.U8(); var (v, t) = Tds.Param(r); args.Add((pn, v, t, ps));
 			}
 			bool last = !r.More || (r.U8() is var _ && !r.More);
 			inRpc = true;
-			int status = 0;
+			int status = 0; bool proc = false;
 			try
 			{
 				var pname = name.Replace("[", "").Replace("]", "");
@@ -279,21 +279,22 @@ sealed class Session
 					new Ddl(this).Rename(args[0].v as string, args[1].v as string, args.Count > 2 ? args[2].v as string : null);
 					Msg(15477, "Caution: Changing any part of an object name could break scripts and stored procedures.", 10, true);
 				}
-				else Proc(pname);
+				else
+				{
+					var cargs = args.Select(a => new Arg { Name = a.name, V = a.v, Out = (a.st & 1) != 0, Dflt = (a.st & 2) != 0 }).ToList();
+					int rs = Call(pname, cargs, out var bad);
+					o.U8(0x79); o.I32(rs); proc = true;
+					for (int k = 0; k < cargs.Count; k++)
+						if (cargs[k].Out) RetVal(k, cargs[k]);
+					if (bad) status = 2;
+				}
 			}
 			catch (Exception e) when (e is not (IOException or SocketException)) { var m = Internal(e); Msg(m.Num, m.Message, m.Cls); status = 2; }
 			inRpc = false;
-			if (status == 0) { o.U8(0x79); o.I32(0); }
+			if (status == 0 && !proc) { o.U8(0x79); o.I32(0); }
 			Done(0xFE, status | (last ? 0 : 1), 0xE0, 0);
 			prm.Clear();
 		}
-	}
-
-	void Proc(string name)
-	{
-		if (Lite.Scalar(H, "SELECT count(*) FROM __meta WHERE kind = 'proc' AND name = ?1", name) is long n && n > 0)
-			throw new SqlErr(50000, $"Stored procedure '{name}' is stored, but running stored procedures is not supported by this server yet.");
-		throw new SqlErr(2812, $"Could not find stored procedure '{name}'.");
 	}
 
 	// ---- batches ----
@@ -303,7 +304,9 @@ sealed class Session
 		try
 		{
 			if (trace) Console.Error.WriteLine($"[{Spid}] batch: {sql}");
-			foreach (var st in Tsql.Split(Tsql.Lex(sql)))
+			var toks = Tsql.Lex(sql); var sts = Tsql.Split(toks);
+			if (sts.Any(Flow)) { Script(toks, sql); return false; }
+			foreach (var st in sts)
 			{
 				Stmt(st, sql);
 				if (attached.Count > 0 && TranCount == 0) Detach(); // BEGIN IMMEDIATE would lock attached files too
@@ -392,7 +395,10 @@ sealed class Session
 
 	void Exec(List<T> st)
 	{
-		var name = string.Concat(st.Skip(1).TakeWhile(x => x.Name || x.Op(".")).Select(x => x.V));
+		int i = 1; string rc = null;
+		if (st.Count > 3 && st[1].K == K.Par && st[2].Op("=")) { rc = st[1].V; i = 3; }
+		var nt = st.Skip(i).TakeWhile(x => x.Name || x.Op(".")).ToList();
+		var name = string.Concat(nt.Select(x => x.V));
 		var args = st.Where(x => x.K is K.Str or K.NStr).Select(x => x.V).ToList();
 		var pn = name.NoDbo();
 		if (pn.Eq("sp_rename"))
@@ -402,7 +408,7 @@ sealed class Session
 			Msg(15477, "Caution: Changing any part of an object name could break scripts and stored procedures.", 10, true);
 			DoneTok(0, 0, false); return;
 		}
-		Proc(pn);
+		ExecProc(st, i + nt.Count, pn, rc);
 	}
 
 	void Ddl(List<T> st, string text)
@@ -427,8 +433,13 @@ sealed class Session
 	void Dml(List<T> st, int cmd)
 	{
 		if (fmtOnly && cmd != 0xC1) return;
-		var tr = new Tr(this); var n = tr.Norm(st);
-		Run(tr.Dml(n), cmd == 0xC1 ? SelInfo.Parse(n, 0) : null, cmd);
+		var temps = new List<string>();
+		try
+		{
+			var tr = new Tr(this); var n = tr.Norm(Tvf(st, temps));
+			Run(tr.Dml(n), cmd == 0xC1 ? SelInfo.Parse(n, 0) : null, cmd);
+		}
+		finally { Drop(temps); }
 	}
 
 	static readonly bool trace = Environment.GetEnvironmentVariable("SQLSTUB_TRACE") == "1";
@@ -440,12 +451,7 @@ sealed class Session
 		if (raw.sqlite3_prepare_v2(H, sql, out var stmt, out _) != raw.SQLITE_OK) throw Lite.Fail(H);
 		using (stmt)
 		{
-			for (int i = 1; i <= raw.sqlite3_bind_parameter_count(stmt); i++)
-			{
-				var pn = raw.sqlite3_bind_parameter_name(stmt, i).utf8_to_string();
-				if (!prm.TryGetValue(pn, out var p)) throw new SqlErr(137, $"Must declare the scalar variable \"{pn}\".");
-				Lite.Bind(stmt, i, p.v);
-			}
+			Bind(stmt);
 			int nc = raw.sqlite3_column_count(stmt), rc;
 			if (nc == 0)
 			{
@@ -471,6 +477,16 @@ sealed class Session
 			o.Raw(body.B.AsSpan(0, body.N));
 			RowCount = rows.Count;
 			DoneTok(0xC1, rows.Count, !noCount && !fmtOnly);
+		}
+	}
+
+	void Bind(sqlite3_stmt stmt)
+	{
+		for (int i = 1; i <= raw.sqlite3_bind_parameter_count(stmt); i++)
+		{
+			var pn = raw.sqlite3_bind_parameter_name(stmt, i).utf8_to_string();
+			if (!prm.TryGetValue(pn, out var p)) throw new SqlErr(137, $"Must declare the scalar variable \"{pn}\".");
+			Lite.Bind(stmt, i, p.v);
 		}
 	}
 

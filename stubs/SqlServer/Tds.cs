@@ -96,7 +96,7 @@ static class Tds
 		}
 	}
 
-	static void TypeInfo(Buf o, ColOut c)
+	public static void TypeInfo(Buf o, ColOut c)
 	{
 		var t = c.T;
 		var f = Fixed(t.B);

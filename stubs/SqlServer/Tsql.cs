@@ -131,7 +131,7 @@ static class Tsql
 		throw new SqlErr(102, "Incorrect syntax near '('.");
 	}
 
-	static readonly HashSet<string> Starters = new(IC) {
+	public static readonly HashSet<string> Starters = new(IC) {
 		"SELECT","INSERT","UPDATE","DELETE","CREATE","ALTER","DROP","SET","DECLARE","BEGIN","COMMIT","ROLLBACK","EXEC","EXECUTE",
 		"IF","WHILE","PRINT","TRUNCATE","USE","RETURN","SAVE","GRANT","RAISERROR","MERGE","DBCC","CHECKPOINT" };
 
@@ -160,7 +160,7 @@ static class Tsql
 		return r;
 	}
 
-	static bool NewStmt(List<T> cur, List<T> t, int i)
+	public static bool NewStmt(List<T> cur, List<T> t, int i)
 	{
 		T x = t[i], prev = cur[^1], nx = i + 1 < t.Count ? t[i + 1] : null, first = cur[0];
 		if (first.Is("SET")) return true;
@@ -319,7 +319,8 @@ sealed class Tr
 		"@@IDENTITY" => "tident()",
 		"@@ROWCOUNT" => "trowcount()",
 		"@@TRANCOUNT" => s.TranCount.ToString(),
-		"@@ERROR" => "0",
+		"@@ERROR" => s.LastErr.ToString(),
+		"@@FETCH_STATUS" => s.Fetch.ToString(),
 		"@@SPID" => s.Spid.ToString(),
 		"@@VERSION" => "'Microsoft SQL Server 2019 (stand-in on SQLite)'",
 		"@@SERVERNAME" => "'localhost'",
@@ -337,6 +338,9 @@ sealed class Tr
 	}
 
 	static string TypeText(List<T> t, int a, int e) => string.Concat(t.Skip(a).Take(e - a).Select(x => x.V + (x.K == K.W ? " " : ""))).Trim();
+
+	/// <summary>CAST(x AS nvarchar) without a length means 30 characters.</summary>
+	static string CastType(string ty) => !ty.Contains('(') && TT.Of(ty).B is "nvarchar" or "varchar" or "nchar" or "char" or "varbinary" or "binary" ? ty + "(30)" : ty;
 
 	static string CastColl(string f, string type) => TT.Of(type) switch { { Str: true } => f + " COLLATE TCI", { B: "datetime" or "smalldatetime" or "date" } => f + " COLLATE TDT", _ => f };
 
@@ -366,12 +370,14 @@ sealed class Tr
 					int k = a, d = 0;
 					for (; k < e; k++) { if (t[k].Op("(")) d++; else if (t[k].Op(")")) d--; else if (d == 0 && t[k].Is("AS")) break; }
 					if (k >= e) throw new SqlErr(1035, "Incorrect syntax near 'CAST', expected 'AS'.");
-					return CastColl("tcast(" + Scope(t, a, k) + ",'" + TypeText(t, k + 1, e) + "')", TypeText(t, k + 1, e));
+					var ty = CastType(TypeText(t, k + 1, e));
+					return CastColl("tcast(" + Scope(t, a, k) + ",'" + ty + "')", ty);
 				}
 			case "CONVERT":
 				{
 					int c1 = TopComma(t, a, e), c2 = TopComma(t, c1 + 1, e);
-					return CastColl("tcast(" + Scope(t, c1 + 1, c2) + ",'" + TypeText(t, a, c1) + "')", TypeText(t, a, c1));
+					var ty = CastType(TypeText(t, a, c1));
+					return CastColl("tcast(" + Scope(t, c1 + 1, c2) + ",'" + ty + "')", ty);
 				}
 		}
 		return name + "(" + Args() + ")";

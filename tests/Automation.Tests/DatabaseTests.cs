@@ -18,7 +18,7 @@ namespace Automation.Tests
             Assert.True(TableHandler.DB_IfExist("[" + Name + "]"));
             Assert.False(TableHandler.DB_IfExist("NO_SUCH_DB"));
             Assert.Equal(5, GlUtils.Cnv2Int(GlUtils.ExecuteScalar("select count(*) from TypeMail", ConnStr)));
-            Assert.Equal(0, GlUtils.Cnv2Int(GlUtils.ExecuteScalar("select count(*) from Input", ConnStr)));
+            Assert.Equal(6, GlUtils.Cnv2Int(GlUtils.ExecuteScalar("select count(*) from TypeSend", ConnStr)));
         }
 
         [Fact]

@@ -42,7 +42,7 @@ namespace Automation
                 using (SqlConnection conn = new SqlConnection(GlUtils.GetConnStr(row["DatabaseName"].ToString().Trim())))
                 {
                     conn.Open();
-                    AddColumnIfMissing(conn, "Output", "SendStatus", "tinyint DEFAULT 0 WITH VALUES");
+                    AddColumnIfMissing(conn, "Output", "SendStatus", "tinyint NOT NULL DEFAULT 0 WITH VALUES");
                 }
             }
         }
