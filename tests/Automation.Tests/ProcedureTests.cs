@@ -75,11 +75,14 @@ namespace Automation.Tests
                 Assert.Equal(1, Count("select count(*) from FileOutputAttach where ShomareSabt = 8001 and AttachedFileName = 'a.pdf'"));
                 Run("insert into j_girande (shom_sabt, type_time, type_date, type_code, girande) values ('8001', '10:00:00', '1405/09/24', 1, 2)");
 
+                outp.DeleteAll_SabteGardeshi(conn, null);
+                Assert.Equal(0, Count("select count(*) from FileOutputAttach where ShomareSabt = 8001"));
+                Assert.Equal(0, Count("select count(*) from j_girande where shom_sabt = '8001'"));
+                Assert.Equal(1, Count("select count(*) from Output where SHOM_SABT = '8001'"));
                 outp.DeleteAll(conn, null);
             }
             Assert.Equal(0, Count("select count(*) from Output where SHOM_SABT = '8001'"));
             Assert.Equal(0, Count("select count(*) from Matn where shom_sabt = '8001'"));
-            Assert.Equal(0, Count("select count(*) from j_girande where shom_sabt = '8001'"));
         }
 
         [Fact]
