@@ -21,6 +21,14 @@
             <tr>
                 <td class="menu" valign="top" width="150" onclick="if (event.target.target == 'ifContent') document.getElementById('hdnPageName').value = event.target.getAttribute('href');">
                     <a href="pMainPanel.aspx?ID=1" target="ifContent">صفحه اصلی</a>
+                    <a href="UsersDef.aspx" target="ifContent">کاربران</a>
+                    <a href="TreeOrganization.aspx" target="ifContent">نمودار سازمانی</a>
+                    <a href="OrgDef.aspx" target="ifContent">سازمان ها</a>
+                    <a href="classdef.aspx" target="ifContent">کلاسمان</a>
+                    <a href="CategoryDefine.aspx" target="ifContent">دسته بندی اسناد</a>
+                    <a href="GrpDef.aspx" target="ifContent">گروه های ارجاع</a>
+                    <a href="erjaorder.aspx" target="ifContent">دستورهای ارجاع</a>
+                    <a href="PerBayganDef.aspx" target="ifContent">پوشه های بایگانی شخصی</a>
                     <a href="pLogout.aspx" target="_top">خروج</a>
                 </td>
                 <td><iframe id="ifContent" name="ifContent" runat="server" src="pMainPanel.aspx?ID=1" width="100%" frameborder="0"></iframe></td>

@@ -170,7 +170,7 @@ Public Class GrpDef
             strSql = "select count(*) from  Grouping WHERE ltrim(rtrim(replace(Group_Name,' ',''))) ='" & Replace(Trim(Replace(txtName.Text, " ", "")), "'", "''") & "' and User_Code = " & UserInfo.Code.ToString
             Cnt = GlUtils.Cnv2Int(GlUtils.ExecuteScalar(strSql, oCn, Nothing, 15))
             If Cnt > 0 Then
-                If Not (Me.lstGrps.SelectedIndex = -1) And (Me.lstGrps.SelectedItem.Text = txtName.Text) Then
+                If Me.lstGrps.SelectedIndex = -1 OrElse Me.lstGrps.SelectedItem.Text = txtName.Text OrElse Me.lstGrps.SelectedItem.Text.Replace(" ", "") <> txtName.Text.Replace(" ", "") Then
                     hdnShowMsg.Value = "1"
                     MyMsg = "تکراري است "
                     oCn.Close()

@@ -78,6 +78,7 @@ Public Class UsersDef
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
+        If IsNothing(UserInfo.Code) Then Response.Redirect("plogin.aspx?ID=20", True)
         Response.Cache.SetCacheability(HttpCacheability.NoCache)
         MyCode = UserInfo.Code
         If InStr(UserInfo.AccessLimit, "G") = 0 Then
@@ -555,7 +556,7 @@ ShowAlert:
     Private Sub btnSignImgOk_ServerClick(sender As Object, e As System.EventArgs) Handles btnSignImgOk.ServerClick
         Dim MyKarbar As j_Karbar
         MyKarbar = DirectCast(UserSession.tmpObject, j_Karbar)
-        Dim ImgBytes(CType(File1.PostedFile.InputStream.Length, Integer)) As Byte
+        Dim ImgBytes(CType(File1.PostedFile.InputStream.Length, Integer) - 1) As Byte
         File1.PostedFile.InputStream.Read(ImgBytes, 0, CInt(File1.PostedFile.InputStream.Length))
         UserSession.tmpImageArray = ImgBytes
         mm.Src = "GetImage.ashx"

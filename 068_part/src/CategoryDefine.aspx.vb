@@ -200,9 +200,9 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
             strSql = "select count(*) from  DocumentsCategory WHERE ltrim(rtrim(replace(CategoryName,' ',''))) ='" & Trim(Replace(Replace(txtName.Text, " ", ""), "'", "''")) & "'"
             intGrpCode = Automation.GlUtils.Cnv2Int(Automation.GlUtils.ExecuteScalar(strSql, MyConn, Nothing, 15))
             If intGrpCode > 0 Then
-                ' A match with the selected item's own text is reported as a duplicate. Any other
-                ' match leads to a rename of the selected category.
-                If Not (lstGrps.SelectedIndex = -1) And lstGrps.SelectedItem.Text = txtName.Text Then
+                ' Only the selected category's own name, spaced differently, leads to a rename of
+                ' the selected category. Any other match is reported as a duplicate.
+                If lstGrps.SelectedIndex = -1 OrElse lstGrps.SelectedItem.Text = txtName.Text OrElse lstGrps.SelectedItem.Text.Replace(" ", "") <> txtName.Text.Replace(" ", "") Then
 
                     MyMsg = "تکراري است "
                     Automation.GlUtils.ShowMsg(Me.Master, "توجه", MyMsg, 350)

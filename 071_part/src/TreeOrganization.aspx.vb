@@ -34,12 +34,15 @@ Public Class TreeOrganization
                 RegLog("Entrance", Path.GetFileName(Request.Path), "", "", "", "", "")
                 LoadTree()
             End If
-            txtCode.Text = TreeView1.SelectedNode.ToolTip
-            txtOnvan.Text = TreeView1.SelectedNode.Text()
 
         Catch ex As Exception
 
         End Try
+    End Sub
+
+    Protected Sub TreeView1_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeView1.SelectedNodeChanged
+        txtCode.Text = TreeView1.SelectedNode.ToolTip
+        txtOnvan.Text = TreeView1.SelectedNode.Text()
     End Sub
     Private Sub LoadTree()
         ' Ordering by NodePath puts each parent row before its children, so the parent node
@@ -127,9 +130,9 @@ Public Class TreeOrganization
                             InsertNodeToDatabase(Node)
                         Else
                             Dim Node = New TreeNode(txtOnvan.Text)
-                            ' The new child's value is its index among its siblings, and AddAt at
+                            ' The new child's value is one past its last sibling's, and AddAt at
                             ' Count appends it last.
-                            Node.Value = CStr(TreeView1.SelectedNode.ChildNodes.Count)
+                            Node.Value = CStr(If(TreeView1.SelectedNode.ChildNodes.Count = 0, 0, CInt(TreeView1.SelectedNode.ChildNodes(TreeView1.SelectedNode.ChildNodes.Count - 1).Value) + 1))
                             TreeView1.SelectedNode.ChildNodes.AddAt(TreeView1.SelectedNode.ChildNodes.Count, Node)
                             InsertNodeToDatabase(Node)
                         End If
@@ -159,10 +162,10 @@ Public Class TreeOrganization
 
             Case "حذف"
                 Try
-                    strSql = "select count(*) from OrganizationTree  where  NodePath = @p0"
-                    ' A department counts as having sub-departments when its first child path (its
-                    ' own path plus ".0") exists.
-                    If Cnv2Int(RunScalar(strSql, TreeView1.SelectedNode.ValuePath.Trim & ".0")) = 0 Then
+                    strSql = "select count(*) from OrganizationTree  where  NodePath like @p0"
+                    ' A department counts as having sub-departments when a path under its own (its
+                    ' own path plus ".") exists.
+                    If Cnv2Int(RunScalar(strSql, TreeView1.SelectedNode.ValuePath.Trim & ".%")) = 0 Then
                         strSql = "delete  from OrganizationTree  where NodePath = @p0"
                         RunNonQuery(strSql, TreeView1.SelectedNode.ValuePath)
                         LoadTree()

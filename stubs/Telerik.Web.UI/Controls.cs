@@ -15,8 +15,46 @@ namespace Telerik.Web.UI
     {
     }
 
-    /// <summary>A message box on the page.</summary>
+    /// <summary>A message box on the page: Show() renders its title and text once, on this response.</summary>
     public class RadNotification : WebControl
+    {
+        bool shown;
+
+        public string Title { get; set; }
+        public string Text { get; set; }
+
+        public void Show()
+        {
+            shown = true;
+        }
+
+        protected override HtmlTextWriterTag TagKey
+        {
+            get { return HtmlTextWriterTag.Div; }
+        }
+
+        protected override void Render(HtmlTextWriter writer)
+        {
+            if (shown) base.Render(writer);
+        }
+
+        protected override void RenderContents(HtmlTextWriter writer)
+        {
+            writer.RenderBeginTag(HtmlTextWriterTag.B);
+            writer.WriteEncodedText(Title ?? "");
+            writer.RenderEndTag();
+            writer.Write(" ");
+            writer.WriteEncodedText(Text ?? "");
+        }
+    }
+
+    /// <summary>A push button that posts the form back and raises Click.</summary>
+    public class RadButton : Button
+    {
+    }
+
+    /// <summary>A drop-down list of items.</summary>
+    public class RadComboBox : DropDownList
     {
     }
 }

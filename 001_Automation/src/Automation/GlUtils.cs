@@ -4,7 +4,9 @@ using System.Data.SqlClient;
 using System.IO;
 using System.Text;
 using System.Web;
+using System.Web.UI;
 using System.Web.UI.WebControls;
+using Telerik.Web.UI;
 using Automation.CSCode.DBManager;
 using Pririnex.Utility.DateTimeSuit;
 
@@ -134,6 +136,11 @@ namespace Automation
                 list.Items.Add(new ListItem(row[textField].ToString(), row[valueField == string.Empty ? textField : valueField].ToString()));
         }
 
+        public static void Bind2ListBox(string connStr, ListBox list, string sql, string textField, string valueField, bool withBlankItem)
+        {
+            Bind2ComboList(connStr, list, sql, textField, valueField, withBlankItem);
+        }
+
         /// <summary>
         /// Copies the users, filing classes and recipient groups of each secretariat of the previous
         /// year into its database of the session's year, for a year just made by CreateDabirkhane.
@@ -206,6 +213,20 @@ namespace Automation
             catch
             {
             }
+        }
+
+        #endregion
+
+        #region Messages
+
+        /// <summary>Shows a message in the master page's notification (RadNotification1).</summary>
+        public static void ShowMsg(MasterPage master, string title, string text, int width)
+        {
+            RadNotification notification = (RadNotification)master.FindControl("RadNotification1");
+            notification.Title = title;
+            notification.Text = text;
+            notification.Width = Unit.Pixel(width);
+            notification.Show();
         }
 
         #endregion

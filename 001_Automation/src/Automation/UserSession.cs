@@ -114,6 +114,20 @@ namespace Automation
             set { Session["Karbar_Janeshinkonande"] = value; }
         }
 
+        /// <summary>An object a page keeps between requests (the user being edited, a file's bytes).</summary>
+        public static object tmpObject
+        {
+            get { return Session["tmpObject"]; }
+            set { Session["tmpObject"] = value; }
+        }
+
+        /// <summary>The image (byte[]) or images (a list of byte[]) that GetImage.ashx serves.</summary>
+        public static object tmpImageArray
+        {
+            get { return Session["tmpImageArray"]; }
+            set { Session["tmpImageArray"] = value; }
+        }
+
         public static object MatnError
         {
             get { return Session["MatnError"]; }

@@ -25,6 +25,13 @@ namespace Pririnex.Utility.DateTimeSuit
             return date.Trim().Split('/')[0];
         }
 
+        /// <summary>The typed parts as yyyy/mm/dd ("1403", "9", "5" gives "1403/09/05"); without the separator yyyymmdd.</summary>
+        public static string BuildDateFormat_long(string year, string month, string day, bool withSeparator)
+        {
+            string separator = withSeparator ? "/" : "";
+            return (year ?? "").Trim().PadLeft(4, '0') + separator + (month ?? "").Trim().PadLeft(2, '0') + separator + (day ?? "").Trim().PadLeft(2, '0');
+        }
+
         /// <summary>Today as yyyy/mm/dd in the Persian calendar.</summary>
         public static string GetCurrentFarsiDate()
         {
