@@ -1,8 +1,10 @@
 using System;
 using System.Collections.Generic;
 using System.Net;
+using System.Data.SqlClient;
 using System.Net.Http;
 using System.Text.RegularExpressions;
+using Xunit;
 
 namespace Web.Tests
 {
@@ -24,20 +26,67 @@ namespace Web.Tests
             return Read(client.GetAsync(Site + page).Result);
         }
 
+        public byte[] GetBytes(string page)
+        {
+            return client.GetByteArrayAsync(Site + page).Result;
+        }
+
         /// <summary>Posts just the given fields to a page, as the pages' scripts do.</summary>
         public string Post(string page, Dictionary<string, string> fields)
         {
             return Read(client.PostAsync(Site + page, new FormUrlEncodedContent(fields)).Result);
         }
 
-        /// <summary>Posts the current page's form to its own address with the given fields added.</summary>
+        /// <summary>Posts the current page's form to its own address, as a browser fills it, with the given fields added.</summary>
         public string Post(Dictionary<string, string> fields)
         {
-            Dictionary<string, string> form = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(Html, "<input type=\"hidden\" name=\"([^\"]+)\" id=\"[^\"]*\" value=\"([^\"]*)\""))
-                form[m.Groups[1].Value] = WebUtility.HtmlDecode(m.Groups[2].Value);
+            Dictionary<string, string> form = Form();
             foreach (KeyValuePair<string, string> f in fields) form[f.Key] = f.Value;
             return Read(client.PostAsync(Url, new FormUrlEncodedContent(form)).Result);
+        }
+
+        /// <summary>Posts the form as multipart/form-data, with one file in the given file input.</summary>
+        public string PostFile(Dictionary<string, string> fields, string fileField, string fileName, byte[] content)
+        {
+            MultipartFormDataContent multipart = new MultipartFormDataContent();
+            Dictionary<string, string> form = Form();
+            foreach (KeyValuePair<string, string> f in fields) form[f.Key] = f.Value;
+            foreach (KeyValuePair<string, string> f in form) multipart.Add(new StringContent(f.Value), f.Key);
+            multipart.Add(new ByteArrayContent(content), fileField, fileName);
+            return Read(client.PostAsync(Url, multipart).Result);
+        }
+
+        /// <summary>Follows a link that posts the page back (a tree node, a list): the one whose text is given.</summary>
+        public string PostBackLink(string text)
+        {
+            Match m = Regex.Match(Html, "__doPostBack\\(&#39;([^&]+)&#39;,&#39;([^&]*)&#39;\\)\">" + Regex.Escape(text) + "</a>");
+            Assert.True(m.Success, "no link " + text);
+            return Post(new Dictionary<string, string> { { "__EVENTTARGET", m.Groups[1].Value }, { "__EVENTARGUMENT", m.Groups[2].Value } });
+        }
+
+        /// <summary>The fields a browser would send: inputs, checked boxes, selected options, text areas.</summary>
+        public Dictionary<string, string> Form()
+        {
+            Dictionary<string, string> form = new Dictionary<string, string>();
+            foreach (Match tag in Regex.Matches(Html, "<input[^>]*>"))
+            {
+                string type = (Attribute(tag.Value, "type") ?? "text").ToLowerInvariant(), name = Attribute(tag.Value, "name");
+                if (name == null || tag.Value.Contains("disabled") || type == "submit" || type == "button" || type == "image" || type == "file") continue;
+                if ((type == "checkbox" || type == "radio") && !tag.Value.Contains("checked")) continue;
+                form[name] = Attribute(tag.Value, "value") ?? (type == "checkbox" || type == "radio" ? "on" : "");
+            }
+            foreach (Match select in Regex.Matches(Html, "<select[^>]*name=\"([^\"]+)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
+                foreach (Match option in Regex.Matches(select.Groups[2].Value, "<option[^>]*selected[^>]*>"))
+                    form[WebUtility.HtmlDecode(select.Groups[1].Value)] = Attribute(option.Value, "value");
+            foreach (Match area in Regex.Matches(Html, "<textarea[^>]*name=\"([^\"]+)\"[^>]*>(.*?)</textarea>", RegexOptions.Singleline))
+                form[WebUtility.HtmlDecode(area.Groups[1].Value)] = WebUtility.HtmlDecode(area.Groups[2].Value);
+            return form;
+        }
+
+        static string Attribute(string tag, string name)
+        {
+            Match m = Regex.Match(tag, "\\b" + name + "=\"([^\"]*)\"");
+            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
         }
 
         string Read(HttpResponseMessage response)
@@ -47,28 +96,79 @@ namespace Web.Tests
             return Html;
         }
 
+        /// <summary>The name ASP.NET gives a control of a page on MasterPage_User.</summary>
+        public static string Content(string id)
+        {
+            return "ctl00$ContentPlaceHolder1$" + id;
+        }
+
+        /// <summary>Posts the form with the given controls of the page's content (by ID) set, the first one usually a button.</summary>
+        public string Click(params string[] idsAndValues)
+        {
+            Dictionary<string, string> fields = new Dictionary<string, string>();
+            for (int i = 0; i + 1 < idsAndValues.Length; i += 2) fields[Content(idsAndValues[i])] = idsAndValues[i + 1];
+            return Post(fields);
+        }
+
+        /// <summary>The text of the message box (the master's RadNotification), or null.</summary>
+        public string Message()
+        {
+            Match m = Regex.Match(Html, "<div id=\"ctl00_RadNotification1\"[^>]*>\\s*<b>[^<]*</b>([^<]*)</div>");
+            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value).Trim() : null;
+        }
+
+        /// <summary>The texts of a list's options.</summary>
+        public List<string> Options(string id)
+        {
+            List<string> texts = new List<string>();
+            Match select = Regex.Match(Html, "<select[^>]*id=\"[^\"]*" + id + "\"[^>]*>(.*?)</select>", RegexOptions.Singleline);
+            foreach (Match option in Regex.Matches(select.Groups[1].Value, "<option[^>]*>([^<]*)</option>"))
+                texts.Add(WebUtility.HtmlDecode(option.Groups[1].Value));
+            return texts;
+        }
+
+        /// <summary>A value read from a database of the SQL Server stand-in.</summary>
+        public static object Scalar(string database, string sql)
+        {
+            using (SqlConnection conn = new SqlConnection("uid=test;pwd=test;Initial Catalog=" + database + ";Data Source=" + DbServer))
+            {
+                conn.Open();
+                return new SqlCommand(sql, conn).ExecuteScalar();
+            }
+        }
+
         /// <summary>The value of an input of the current page.</summary>
         public string Value(string id)
         {
-            Match m = Regex.Match(Html, "<input[^>]*id=\"" + id + "\"[^>]*>");
+            Match m = Regex.Match(Html, "<input[^>]*id=\"(?:[^\"]*_)?" + id + "\"[^>]*>");
             Match v = Regex.Match(m.Value, "value=\"([^\"]*)\"");
             return WebUtility.HtmlDecode(v.Groups[1].Value);
         }
 
+        static bool secretariatMade;
+
         /// <summary>Makes sure this year has a secretariat, through the setup page.</summary>
         public static void EnsureSecretariat()
         {
-            Browser b = new Browser();
-            b.Get("Management.aspx?ID=1");
-            b.Post(new Dictionary<string, string> { { "btnDefineDabirkhane", "x" } });
-            b.Post(new Dictionary<string, string> { { "txtName", "دبیرخانه آزمون" }, { "txtDatabaseName", "WEBTEST" }, { "btnSave", "x" } });
+            lock (Site)
+            {
+                if (secretariatMade) return;
+                Browser b = new Browser();
+                b.Get("Management.aspx?ID=1");
+                b.Post(new Dictionary<string, string> { { "btnDefineDabirkhane", "x" } });
+                b.Post(new Dictionary<string, string> { { "txtName", "دبیرخانه آزمون" }, { "txtDatabaseName", "WEBTEST" }, { "btnSave", "x" } });
+                secretariatMade = true;
+            }
         }
 
-        /// <summary>Logs in as the setup's admin (1/100) to the first secretariat of this year.</summary>
+        /// <summary>This year's test secretariat, which EnsureSecretariat makes.</summary>
+        public static readonly string Database = "WEBTEST_" + Automation.DateTimeSuit.PersianDate.Now.Year;
+
+        /// <summary>Logs in as the setup's admin (1/100) to the test secretariat.</summary>
         public string LogIn(string user = "1", string password = "100")
         {
             Get("pLogin.aspx");
-            return Post(new Dictionary<string, string> { { "txtUserName", user }, { "txtPassword", password }, { "btnLogin", "ورود" } });
+            return Post(new Dictionary<string, string> { { "cmbDabirkhane", Database }, { "txtUserName", user }, { "txtPassword", password }, { "btnLogin", "ورود" } });
         }
     }
 }
