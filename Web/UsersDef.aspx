@@ -16,7 +16,7 @@
         <tr><td>نام و نام خانوادگی</td><td><asp:TextBox ID="txtFull_NAme" runat="server" /></td></tr>
         <tr><td>نام داخلی</td><td><asp:TextBox ID="txtDakheli_Name" runat="server" /></td></tr>
         <tr><td>جنسیت</td><td><telerik:RadComboBox ID="DrpDnSex" runat="server" /></td></tr>
-        <tr><td>وضعیت</td><td><telerik:RadComboBox ID="DrpDnStatus" runat="server"><asp:ListItem Value="1" Text="فعال" /><asp:ListItem Value="0" Text="غیرفعال" /></telerik:RadComboBox></td></tr>
+        <tr><td>وضعیت</td><td><telerik:RadComboBox ID="DrpDnStatus" runat="server"><Items><telerik:RadComboBoxItem Value="0" Text="فعال" /><telerik:RadComboBoxItem Value="1" Text="غیرفعال" /></Items></telerik:RadComboBox></td></tr>
         <tr><td>واحد</td><td><asp:TextBox ID="txtUnit" runat="server" ReadOnly="true" /> <asp:Button ID="btnShowTree" runat="server" Text="..." />
             <asp:TextBox ID="txt" runat="server" style="display:none" /><asp:TextBox ID="eee" runat="server" style="display:none" />
             <asp:TreeView ID="TreeView1" runat="server" PathSeparator="." /></td></tr>

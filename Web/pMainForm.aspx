@@ -29,6 +29,13 @@
                     <a href="GrpDef.aspx" target="ifContent">گروه های ارجاع</a>
                     <a href="erjaorder.aspx" target="ifContent">دستورهای ارجاع</a>
                     <a href="PerBayganDef.aspx" target="ifContent">پوشه های بایگانی شخصی</a>
+                    <a href="persetting.aspx" target="ifContent">تنظیمات شخصی</a>
+                    <a href="personalsetting.aspx" target="ifContent">جانشین</a>
+                    <a href="changeuserpass.aspx" target="ifContent">تغییر رمز عبور</a>
+                    <a href="pSystemSetting.aspx" target="ifContent">تنظیمات پست الکترونیک</a>
+                    <a href="pCalender.aspx" target="ifContent">تقویم</a>
+                    <a href="help.aspx" target="ifContent">راهنما</a>
+                    <a href="about.aspx" target="ifContent">درباره</a>
                     <a href="pLogout.aspx" target="_top">خروج</a>
                 </td>
                 <td><iframe id="ifContent" name="ifContent" runat="server" src="pMainPanel.aspx?ID=1" width="100%" frameborder="0"></iframe></td>

@@ -34,7 +34,10 @@ public class ChangeUserPass : System.Web.UI.Page
             karbar.Password = txtNewPass.Text;
             string strErr = karbar.Update(UserSession.ConnStr);
             if (strErr == String.Empty)
+            {
+                UserInfo.Password = karbar.Password;
                 GlUtils.ShowMsg(Master, "توجه", "رمز موردنظر با موفقیت تغییر و ثبت شد", 350);
+            }
         }
     }    
 }

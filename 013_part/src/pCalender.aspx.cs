@@ -35,14 +35,13 @@ public partial class pCalender : System.Web.UI.Page
                 Automation.GlUtils.RegLog("Entrance", System.IO.Path.GetFileName(Request.Path), "", "", "", "", "");      
             
                 //---------------------------     
-                for (int cy = 1370; cy <= 1404; cy++)
+                for (int cy = 1370; cy <= int.Parse(UserSession.CurrentYear); cy++)
                     cmdYear.Items.Add(new Telerik.Web.UI.RadComboBoxItem(
                         Automation.GlUtils.Num2Farsi(cy.ToString())) { 
                             Value = cy.ToString() 
                         });
 
-                // The session year must lie within 1370–1404. Otherwise no item is found, the
-                // assignment throws, and the catch reports the error.
+                // The years run from 1370 to the session's year, so the session's year is found.
                 cmdYear.Items.FindItemByValue(UserSession.CurrentYear.ToString()).Selected = true;
 
                 //---------------------------     
@@ -78,7 +77,7 @@ public partial class pCalender : System.Web.UI.Page
         // The date string is built in year/month/day order with the day fixed at 01.
         DateTime firstDay = DateTimeUtil.ToDateTime(string.Format("{0}/{1}/01", tYear, tMonth));
 
-        int numberOfDays = DateTime.DaysInMonth(firstDay.Year, firstDay.Month);
+        int numberOfDays = new System.Globalization.PersianCalendar().GetDaysInMonth(int.Parse(tYear), int.Parse(tMonth));
 
         int dayOfWeek = (int)firstDay.DayOfWeek;
         byte startPos = (byte)dayOfWeek;
@@ -246,7 +245,7 @@ public partial class pCalender : System.Web.UI.Page
             MyMsg = "روز مشخص نيست";
         else
         {
-            txtDscr.Text = Automation.GlUtils.GetFilteredStr(txtDay.Text);
+            txtDay.Text = Automation.GlUtils.GetFilteredStr(txtDay.Text);
 
             string MyDate;
             MyDate = ((Telerik.Web.UI.RadComboBoxItem)cmdYear.Items[cmdYear.SelectedIndex]).Value + "/" + ((Telerik.Web.UI.RadComboBoxItem)cmdMonth.Items[cmdMonth.SelectedIndex]).Value + "/" + txtDay.Text.Trim().PadLeft(2,'0');

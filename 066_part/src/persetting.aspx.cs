@@ -46,7 +46,7 @@ public class PerSetting : System.Web.UI.Page, System.Web.SessionState.IRequiresS
                 RadComboBox replacementCombo = DrpDnReplacement;
                 GlUtils.Bind2DropDownList((string)Session["ConnStr"], ref replacementCombo, strSql, "full_name", "code", true);
                 DrpDnReplacement = replacementCombo;
-                string[] UserThemes = Directory.GetDirectories(Server.MapPath("") + @" \App_Themes\");
+                string[] UserThemes = Directory.GetDirectories(Server.MapPath("") + @"\App_Themes\");
                 for (int I = 0; I <= UserThemes.Length - 1; I++)
                     DrpDnThems.Items.Add(new RadComboBoxItem(Path.GetFileName(UserThemes[I])));
                 LoadSetting();

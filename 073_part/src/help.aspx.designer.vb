@@ -11,5 +11,5 @@ Partial Public Class Help
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents IFRAME1 As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents IFRAME1 As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 End Class

@@ -52,9 +52,4 @@ namespace Telerik.Web.UI
     public class RadButton : Button
     {
     }
-
-    /// <summary>A drop-down list of items.</summary>
-    public class RadComboBox : DropDownList
-    {
-    }
 }

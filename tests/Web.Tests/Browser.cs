@@ -75,9 +75,17 @@ namespace Web.Tests
                 if ((type == "checkbox" || type == "radio") && !tag.Value.Contains("checked")) continue;
                 form[name] = Attribute(tag.Value, "value") ?? (type == "checkbox" || type == "radio" ? "on" : "");
             }
-            foreach (Match select in Regex.Matches(Html, "<select[^>]*name=\"([^\"]+)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-                foreach (Match option in Regex.Matches(select.Groups[2].Value, "<option[^>]*selected[^>]*>"))
-                    form[WebUtility.HtmlDecode(select.Groups[1].Value)] = Attribute(option.Value, "value");
+            foreach (Match select in Regex.Matches(Html, "<select([^>]*)name=\"([^\"]+)\"([^>]*)>(.*?)</select>", RegexOptions.Singleline))
+            {
+                string name = WebUtility.HtmlDecode(select.Groups[2].Value);
+                MatchCollection options = Regex.Matches(select.Groups[4].Value, "<option[^>]*>");
+                foreach (Match option in options)
+                    if (option.Value.Contains("selected")) form[name] = Attribute(option.Value, "value");
+                // A drop-down list (not a list box) always sends a value: the first option's when none is selected.
+                string attributes = select.Groups[1].Value + select.Groups[3].Value;
+                if (!form.ContainsKey(name) && options.Count > 0 && !attributes.Contains("multiple") && !Regex.IsMatch(attributes, "size=\"([2-9]|\\d\\d)"))
+                    form[name] = Attribute(options[0].Value, "value");
+            }
             foreach (Match area in Regex.Matches(Html, "<textarea[^>]*name=\"([^\"]+)\"[^>]*>(.*?)</textarea>", RegexOptions.Singleline))
                 form[WebUtility.HtmlDecode(area.Groups[1].Value)] = WebUtility.HtmlDecode(area.Groups[2].Value);
             return form;
@@ -159,6 +167,18 @@ namespace Web.Tests
                 b.Post(new Dictionary<string, string> { { "txtName", "دبیرخانه آزمون" }, { "txtDatabaseName", "WEBTEST" }, { "btnSave", "x" } });
                 secretariatMade = true;
             }
+        }
+
+        /// <summary>Defines a user (active, no access letters) through UsersDef as the admin; returns his code.</summary>
+        public static string CreateUser(string name, string password)
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            b.Get("UsersDef.aspx");
+            string code = b.Value("txtCode");
+            b.Click("btnSave", "x", "txtName", name, "txtPass", password, "txtFull_NAme", "کاربر " + name);
+            Assert.Equal("ثبت شد", b.Message());
+            return code;
         }
 
         /// <summary>This year's test secretariat, which EnsureSecretariat makes.</summary>

@@ -136,6 +136,15 @@ namespace Automation
                 list.Items.Add(new ListItem(row[textField].ToString(), row[valueField == string.Empty ? textField : valueField].ToString()));
         }
 
+        /// <summary>Fills a RadComboBox from a query, as Bind2ComboList fills a list.</summary>
+        public static void Bind2DropDownList(string connStr, ref RadComboBox list, string sql, string textField, string valueField, bool withBlankItem)
+        {
+            list.Items.Clear();
+            if (withBlankItem) list.Items.Add(new RadComboBoxItem(string.Empty, string.Empty));
+            foreach (DataRow row in TableHandler.GetDataTable(sql, connStr).Rows)
+                list.Items.Add(new RadComboBoxItem(row[textField].ToString(), row[valueField == string.Empty ? textField : valueField].ToString()));
+        }
+
         public static void Bind2ListBox(string connStr, ListBox list, string sql, string textField, string valueField, bool withBlankItem)
         {
             Bind2ComboList(connStr, list, sql, textField, valueField, withBlankItem);

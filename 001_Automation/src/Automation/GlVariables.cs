@@ -40,6 +40,21 @@ namespace Automation
         public static EAuthenticationType Send_Authentication { get; set; }
         public static EInteractionType Send_InteractionType { get; set; }
 
+        /// <summary>The incoming mail server and account (POP3 or IMAP).</summary>
+        public static string Receive_HostName { get; set; }
+        public static string Receive_EmailAddress { get; set; }
+        public static string Receive_EmailPassword { get; set; }
+        public static int Receive_Port { get; set; }
+        public static EAuthenticationType Receive_Authentication { get; set; }
+        public static EInteractionType Receive_InteractionType { get; set; }
+        public static eProtocol Receive_Protocol { get; set; }
+
+        /// <summary>The program's version, from the appSettings of web.config.</summary>
+        public static string SoftwareVersion
+        {
+            get { return ConfigurationManager.AppSettings["SoftwareVersion"]; }
+        }
+
         public static bool HourInLetter { get; set; }
         public static int DocDateDirection { get; set; }
 
@@ -57,6 +72,19 @@ namespace Automation
             DataRow row = dt.Rows[0];
             HourInLetter = GlUtils.Cnv2Int(row["HourInLetter"]) == 1;
             DocDateDirection = GlUtils.Cnv2Int(row["DocDateDirection"]);
+            Send_HostName = row["Send_HostName"].ToString();
+            Send_Port = GlUtils.Cnv2Int(row["Send_Port"]);
+            Send_EmailAddress = row["Send_EmailAddress"].ToString();
+            Send_EmailPassword = row["Send_EmailPassword"].ToString();
+            Send_Authentication = (EAuthenticationType)GlUtils.Cnv2Int(row["Send_Authentication"]);
+            Send_InteractionType = (EInteractionType)GlUtils.Cnv2Int(row["Send_InteractionType"]);
+            Receive_HostName = row["Receive_HostName"].ToString();
+            Receive_Port = GlUtils.Cnv2Int(row["Receive_Port"]);
+            Receive_EmailAddress = row["Receive_EmailAddress"].ToString();
+            Receive_EmailPassword = row["Receive_EmailPassword"].ToString();
+            Receive_Authentication = (EAuthenticationType)GlUtils.Cnv2Int(row["Receive_Authentication"]);
+            Receive_InteractionType = (EInteractionType)GlUtils.Cnv2Int(row["Receive_InteractionType"]);
+            Receive_Protocol = (eProtocol)GlUtils.Cnv2Int(row["Receive_Protocol"]);
         }
     }
 }

@@ -31,6 +31,15 @@ namespace Automation
             {
                 conn.Open();
                 AddColumnIfMissing(conn, "SystemSettings", "DocDateDirection", "int DEFAULT 0 WITH VALUES");
+                // The mail settings that SystemSetting.Update writes and GlVariables reads.
+                foreach (string side in new[] { "Send_", "Receive_" })
+                {
+                    foreach (string column in new[] { "HostName", "EmailAddress", "EmailPassword" })
+                        AddColumnIfMissing(conn, "SystemSettings", side + column, "nvarchar(100) NOT NULL DEFAULT '' WITH VALUES");
+                    foreach (string column in new[] { "Port", "Authentication", "InteractionType" })
+                        AddColumnIfMissing(conn, "SystemSettings", side + column, "int NOT NULL DEFAULT 0 WITH VALUES");
+                }
+                AddColumnIfMissing(conn, "SystemSettings", "Receive_Protocol", "int NOT NULL DEFAULT 0 WITH VALUES");
                 using (SqlCommand cmd = new SqlCommand(dbQuery, conn))
                 {
                     cmd.Parameters.AddRange(parameters);

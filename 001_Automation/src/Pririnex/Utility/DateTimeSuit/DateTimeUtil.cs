@@ -32,6 +32,12 @@ namespace Pririnex.Utility.DateTimeSuit
             return (year ?? "").Trim().PadLeft(4, '0') + separator + (month ?? "").Trim().PadLeft(2, '0') + separator + (day ?? "").Trim().PadLeft(2, '0');
         }
 
+        /// <summary>The Gregorian day of a Persian yyyy/mm/dd.</summary>
+        public static DateTime ToDateTime(string persianDate)
+        {
+            return (DateTime)PersianDate.Parse(persianDate, '/');
+        }
+
         /// <summary>Today as yyyy/mm/dd in the Persian calendar.</summary>
         public static string GetCurrentFarsiDate()
         {

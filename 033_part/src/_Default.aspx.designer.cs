@@ -1,0 +1,5 @@
+public partial class _Default
+{
+    protected global::System.Web.UI.WebControls.Label Label1;
+    protected global::System.Web.UI.WebControls.Button btnDelete;
+}
