@@ -30,6 +30,7 @@ public partial class pLogin : System.Web.UI.Page
             return;
         }
         UserSession.DatabaseName = cmbDabirkhane.SelectedValue;
+        UserSession.DabirkhaneName = cmbDabirkhane.SelectedItem.Text;
         UserSession.ConnStr = GlUtils.GetConnStr(UserSession.DatabaseName);
         UserSession.WorkingYear = UserSession.CurrentYear;
         UserSession.WindowAvailHeight = hdnWindowHeight.Value;

@@ -21,6 +21,10 @@
             <tr>
                 <td class="menu" valign="top" width="150" onclick="if (event.target.target == 'ifContent') document.getElementById('hdnPageName').value = event.target.getAttribute('href');">
                     <a href="pMainPanel.aspx?ID=1" target="ifContent">صفحه اصلی</a>
+                    <a href="pInputForm.aspx" target="ifContent">ثبت نامه وارده</a>
+                    <a href="pInputCartable.aspx" target="ifContent">کارتابل نامه های وارده</a>
+                    <a href="printforinput.aspx" target="ifContent">چاپ نامه وارده</a>
+                    <a href="pinputlog.aspx" target="ifContent">سابقه ارجاع نامه وارده</a>
                     <a href="UsersDef.aspx" target="ifContent">کاربران</a>
                     <a href="TreeOrganization.aspx" target="ifContent">نمودار سازمانی</a>
                     <a href="OrgDef.aspx" target="ifContent">سازمان ها</a>

@@ -17,9 +17,9 @@ public partial class ImageViewer : System.Web.UI.Page
         hdnNewOpen.Value = string.Empty;
         hdnNewOpen.Value = "1";
         List<byte[]> tmpImgArr;
-        tmpImgArr = Session["Images"] as List<byte[]>;
-        // The page expects Session["Images"] to hold a list of byte arrays. If it is missing or of
-        // another type, tmpImgArr is null and this line throws.
+        tmpImgArr = UserSession.tmpObject as List<byte[]>;
+        // The page expects UserSession.tmpObject to hold a list of byte arrays (the letter's pages).
+        // If it is missing or of another type, tmpImgArr is null and this line throws.
         txtImageCount.Value = tmpImgArr.Count.ToString();
         for (int i = 0; i < tmpImgArr.Count; i++)
         {

@@ -22,10 +22,11 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
         if (!this.Page.IsPostBack)
         {
             string inputClassID = Page.Request.QueryString["ID"];
-            // The page images come from session, not the ID in the query string; a missing
-            // Session["Images"] makes ShowInpLetter throw on Count.
-            List<byte[]> lstBytes = Session["Images"] as List<byte[]>;
+            // The page images come from session, not the ID in the query string: Session["Images"],
+            // else the pages of the letter in UserSession.InputObj.
+            List<byte[]> lstBytes = Session["Images"] as List<byte[]> ?? ((Input)UserSession.InputObj).InpMath.InpImageList;
             ShowInpLetter(lstBytes);
+            FillOtherInfo((Input)UserSession.InputObj);
         }
         string eventSourceID = Request.Params.Get(postEventSourceID);
         string eventArgumentID = Request.Params.Get(postEventArgumentID);

@@ -90,7 +90,7 @@ public partial class InputViewer : System.Web.UI.Page
 
                 readyToConvertFile = OpenXmlGemBox.CreateDocXReplacedFile_OpenXML(inp.Outp);
 
-                DocumentModel tmpdoc1 = DocumentModel.Load(new MemoryStream(readyToConvertFile), LoadOptions.DocxDefault);
+                DocumentModel tmpdoc1 = DocumentModel.Load(new MemoryStream(readyToConvertFile), GemBox.Document.LoadOptions.DocxDefault);
                 // White section background so the rendered JPEG pages do not show a coloured page
                 // fill.
                 OpenXmlGemBox.SetSectionBackgroundColor(tmpdoc1, new GemBox.Document.Color(255, 255, 255));

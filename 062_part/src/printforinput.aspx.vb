@@ -97,7 +97,7 @@ Public Class PrintForInput
 
         Try
 
-            LoadInputLetter(UserSession.CurrentConnectionStr, txtshom_Sabt.Text.Trim)
+            LoadInputLetter(UserSession.ConnStr, txtshom_Sabt.Text.Trim)
 
             ' This is skipped when loading fails, so the zoom keeps its previous value.
             txtZoom.Text = 120

@@ -48,6 +48,16 @@ namespace Telerik.Web.UI
         }
     }
 
+    /// <summary>A pop-up window in the browser; here an empty placeholder.</summary>
+    public class RadWindow : WebControl
+    {
+    }
+
+    /// <summary>Holds the page's pop-up windows; here an empty placeholder.</summary>
+    public class RadWindowManager : WebControl
+    {
+    }
+
     /// <summary>A push button that posts the form back and raises Click.</summary>
     public class RadButton : Button
     {

@@ -50,6 +50,39 @@ namespace Automation
             return sb.ToString();
         }
 
+        /// <summary>Persian (and Arabic-Indic) digits become Latin digits.</summary>
+        public static string NumFarzin2Latin(string text)
+        {
+            if (text == null) return string.Empty;
+            StringBuilder sb = new StringBuilder(text);
+            for (int i = 0; i < sb.Length; i++)
+                if (sb[i] >= '\u06F0' && sb[i] <= '\u06F9') sb[i] = (char)('0' + (sb[i] - '\u06F0'));
+                else if (sb[i] >= '\u0660' && sb[i] <= '\u0669') sb[i] = (char)('0' + (sb[i] - '\u0660'));
+            return sb.ToString();
+        }
+
+        /// <summary>Latin digits become Arabic-Indic digits, the older way numbers were typed.</summary>
+        public static string NumLatin2Farzin(string text)
+        {
+            if (text == null) return string.Empty;
+            StringBuilder sb = new StringBuilder(text);
+            for (int i = 0; i < sb.Length; i++)
+                if (sb[i] >= '0' && sb[i] <= '9') sb[i] = (char)('\u0660' + (sb[i] - '0'));
+            return sb.ToString();
+        }
+
+        /// <summary>A copy of a serializable object, through binary serialization.</summary>
+        public static T DeepClone<T>(T source)
+        {
+            using (MemoryStream ms = new MemoryStream())
+            {
+                System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+                formatter.Serialize(ms, source);
+                ms.Position = 0;
+                return (T)formatter.Deserialize(ms);
+            }
+        }
+
         /// <summary>Arabic Yeh and Kaf become the Persian letters, so that typed text matches stored text.</summary>
         public static string StandardizeFarsiCharacters(string text)
         {
@@ -227,6 +260,49 @@ namespace Automation
         #endregion
 
         #region Messages
+
+        /// <summary>A script (with its tags) that opens the page in a new window, of the given size when known.</summary>
+        public static string GetWinOpenScript(string url, string width, string height)
+        {
+            string size = string.IsNullOrEmpty(width) || string.IsNullOrEmpty(height) ? "" : "width=" + width + ",height=" + height + ",";
+            return "<script type=\"text/javascript\">window.open('" + url + "', '_blank', '" + size + "resizable=yes,scrollbars=yes');</script>";
+        }
+
+        /// <summary>As GetWinOpenScript: browsers no longer have modal windows.</summary>
+        public static string GetWinModalScript(string url, string width, string height)
+        {
+            return GetWinOpenScript(url, width, height);
+        }
+
+        /// <summary>Sends the bytes to the browser as a download of that name and ends the response.</summary>
+        public static void OpenFile(string fileName, byte[] content)
+        {
+            HttpResponse response = HttpContext.Current.Response;
+            response.Clear();
+            response.ContentType = "application/octet-stream";
+            response.AddHeader("Content-Disposition", "attachment; filename=" + HttpUtility.UrlPathEncode(fileName));
+            response.BinaryWrite(content);
+            response.End();
+        }
+
+        /// <summary>Fills the list from the hidden field the page's script keeps ("name|code;name|code;").</summary>
+        public static void txtViewState2ListBox(System.Web.UI.HtmlControls.HtmlInputHidden viewState, ref ListBox list)
+        {
+            list.Items.Clear();
+            foreach (string entry in viewState.Value.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                string[] parts = entry.Split('|');
+                list.Items.Add(new ListItem(parts[0], parts.Length > 1 ? parts[1] : parts[0]));
+            }
+        }
+
+        /// <summary>Writes the list's items to the hidden field, as txtViewState2ListBox reads them.</summary>
+        public static void ListBox2lstboxVeiwState(ListBox list, ref System.Web.UI.HtmlControls.HtmlInputHidden viewState)
+        {
+            StringBuilder value = new StringBuilder();
+            foreach (ListItem item in list.Items) value.Append(item.Text + "|" + item.Value + ";");
+            viewState.Value = value.ToString();
+        }
 
         /// <summary>Shows a message in the master page's notification (RadNotification1).</summary>
         public static void ShowMsg(MasterPage master, string title, string text, int width)

@@ -55,6 +55,13 @@ namespace Automation
             get { return ConfigurationManager.AppSettings["SoftwareVersion"]; }
         }
 
+        /// <summary>Numbers may be reserved ahead for letters (free numbers).</summary>
+        public static bool FreeNumberIsValid { get; set; }
+        /// <summary>Letters may still be registered in a past year's secretariat.</summary>
+        public static bool GrantOldYearSabt { get; set; }
+        /// <summary>An incoming letter may be registered without a page image.</summary>
+        public static bool InputSabtWithoutImage { get; set; }
+
         public static bool HourInLetter { get; set; }
         public static int DocDateDirection { get; set; }
 
@@ -72,6 +79,9 @@ namespace Automation
             DataRow row = dt.Rows[0];
             HourInLetter = GlUtils.Cnv2Int(row["HourInLetter"]) == 1;
             DocDateDirection = GlUtils.Cnv2Int(row["DocDateDirection"]);
+            FreeNumberIsValid = GlUtils.Cnv2Int(row["FreeNumberIsValid"]) == 1;
+            GrantOldYearSabt = GlUtils.Cnv2Int(row["OldYearSabtIsValid"]) == 1;
+            InputSabtWithoutImage = GlUtils.Cnv2Int(row["InputSabtWithOutImage"]) == 1;
             Send_HostName = row["Send_HostName"].ToString();
             Send_Port = GlUtils.Cnv2Int(row["Send_Port"]);
             Send_EmailAddress = row["Send_EmailAddress"].ToString();

@@ -24,12 +24,223 @@ namespace Automation
         public Input_Matn InpMath { get; set; }
         public Output Outp { get; set; }
 
+        public byte NOE_NAMEH { get; set; }
+        public string SHOM_NAME { get; set; }
+        public string TAR_NAMEH { get; set; }
+        public int SNDR_TYPE { get; set; }
+        public string sender_name { get; set; }
+        public byte SendMethod { get; set; }
+        public int LOCATION { get; set; }
+        public string IN_DATE { get; set; }
+        public string SABT_TIME { get; set; }
+        public string SHARH_PAY { get; set; }
+        public byte ATPAY { get; set; }
+        public string MOZOU1 { get; set; }
+        public string KholaseMokatebe { get; set; }
+        public string KALEMAT { get; set; }
+        public string CLASS_COD { get; set; }
+        public bool MARK { get; set; }
+        public bool MailRead { get; set; }
+        public string Unit_Code { get; set; }
+        public string TotalErjaCode { get; set; }
+        public string ActivateDate { get; set; }
+
+        /// <summary>Whether the letter has a stored page image (MailInput).</summary>
+        public bool MatnIsValid
+        {
+            get { return InpMath != null && InpMath.MatnIsValid; }
+        }
+
+        /// <summary>Every receiver of the letter: Girande and GirandeName.</summary>
+        public DataTable dtGirande_All { get; set; }
+        /// <summary>This copy's running referral text.</summary>
+        public Input_SharhErjaIn SharheErjaIn { get; set; }
+        public Input_AttachedFiles InpAttachedFiles { get; set; }
+
         public Input()
         {
             SHOM_SABT = string.Empty;
             SABT_DATE = string.Empty;
             Dakheli = "0";
             DakheliOutPutShomSabt = string.Empty;
+            ActivateDate = string.Empty;
+            InpMath = new Input_Matn { InpImageList = new System.Collections.Generic.List<byte[]>() };
+            SharheErjaIn = new Input_SharhErjaIn();
+            InpAttachedFiles = new Input_AttachedFiles();
+            dtGirande_All = new DataTable();
+        }
+
+        /// <summary>The letter's first copy (by receiver and serial); with withDetails its pages, note, attachments and receivers too. Throws when there is no such letter.</summary>
+        public Input(string ShomSabt, SqlConnection conn, SqlTransaction trn, bool withDetails)
+            : this(ShomSabt, -1, -1, conn, trn, withDetails)
+        {
+        }
+
+        /// <summary>As the constructor on a connection, on a database of its own; -1 takes any receiver or serial.</summary>
+        public Input(string ShomSabt, string connStr, int girande, int serialNo, bool withDetails)
+        {
+            using (SqlConnection conn = new SqlConnection(connStr))
+            {
+                conn.Open();
+                Load(ShomSabt, girande, serialNo, conn, null, withDetails);
+            }
+        }
+
+        /// <summary>The copy of the letter held for the receiver girande with that serial (-1 takes any).</summary>
+        public Input(string ShomSabt, int girande, int serialNo, SqlConnection conn, SqlTransaction trn, bool withDetails)
+        {
+            Load(ShomSabt, girande, serialNo, conn, trn, withDetails);
+        }
+
+        private void Load(string ShomSabt, int girande, int serialNo, SqlConnection conn, SqlTransaction trn, bool withDetails)
+        {
+            string sql = "select * from Input where ltrim(rtrim(SHOM_SABT)) = @SHOM_SABT" + (girande >= 0 ? " and GIRANDE = @GIRANDE" : "") + (serialNo >= 0 ? " and SerialNo = @SerialNo" : "") + " order by SerialNo, GIRANDE";
+            DataTable table = new DataTable();
+            using (SqlCommand command = new SqlCommand(sql, conn, trn))
+            {
+                command.Parameters.AddWithValue("@SHOM_SABT", (ShomSabt ?? "").Trim());
+                command.Parameters.AddWithValue("@GIRANDE", girande);
+                command.Parameters.AddWithValue("@SerialNo", serialNo);
+                using (SqlDataReader reader = command.ExecuteReader()) { table.Load(reader); }
+            }
+            if (table.Rows.Count == 0) throw new InvalidOperationException("No incoming letter " + ShomSabt);
+            DataRow row = table.Rows[0];
+            NOE_NAMEH = GlUtils.Cnv2Byte(row["NOE_NAMEH"]);
+            SHOM_NAME = row["SHOM_NAME"].ToString().Trim();
+            TAR_NAMEH = row["TAR_NAMEH"].ToString().Trim();
+            SNDR_TYPE = GlUtils.Cnv2Int(row["SNDR_TYPE"]);
+            sender_name = row["sender_name"].ToString();
+            SendMethod = GlUtils.Cnv2Byte(row["SendMethod"]);
+            GIRANDE = GlUtils.Cnv2Int(row["GIRANDE"]);
+            LOCATION = GlUtils.Cnv2Int(row["LOCATION"]);
+            SHOM_SABT = row["SHOM_SABT"].ToString().Trim();
+            SerialNo = GlUtils.Cnv2Int(row["SerialNo"]);
+            SABT_DATE = row["SABT_DATE"].ToString().Trim();
+            IN_DATE = row["IN_DATE"].ToString().Trim();
+            SABT_TIME = row["SABT_TIME"].ToString().Trim();
+            USER_CODE = GlUtils.Cnv2Int(row["USER_CODE"]);
+            SHARH_PAY = row["SHARH_PAY"].ToString();
+            ATPAY = GlUtils.Cnv2Byte(row["ATPAY"]);
+            MOZOU1 = row["MOZOU1"].ToString();
+            KholaseMokatebe = row["KholaseMokatebe"].ToString();
+            KALEMAT = row["KALEMAT"].ToString();
+            CLASS_COD = row["CLASS_COD"].ToString().Trim();
+            VAZ_NAMEH = GlUtils.Cnv2Byte(row["VAZ_NAMEH"]);
+            MARK = GlUtils.Cnv2Int(row["MARK"]) == 1;
+            MailRead = GlUtils.Cnv2Int(row["MailRead"]) == 1;
+            Unit_Code = row["Unit_Code"].ToString().Trim();
+            Dakheli = row["Dakheli"].ToString().Trim();
+            TotalErjaCode = row["TotalErjaCode"].ToString();
+            ActivateDate = row["ActivateDate"].ToString().Trim();
+            DakheliOutPutShomSabt = row["DakheliOutPutShomSabt"].ToString().Trim();
+            SharheErjaIn = new Input_SharhErjaIn(SHOM_SABT, conn, trn, GIRANDE, SerialNo);
+            InpAttachedFiles = new Input_AttachedFiles();
+            InpMath = new Input_Matn { InpImageList = new System.Collections.Generic.List<byte[]>() };
+            dtGirande_All = new DataTable();
+            if (!withDetails) return;
+            if (GlUtils.Cnv2Int(GlUtils.ExecuteScalar("select count(*) from MailInput where ltrim(rtrim(SHOM_SABT)) = '" + SHOM_SABT.Replace("'", "''") + "'", conn, trn)) > 0)
+                InpMath = new Input_Matn(SHOM_SABT, conn);
+            InpAttachedFiles = new Input_AttachedFiles(SHOM_SABT, conn, trn);
+            using (SqlCommand command = new SqlCommand("select distinct a.GIRANDE as Girande, b.Full_Name as GirandeName from Input a, j_karbar b where a.GIRANDE = b.Code and ltrim(rtrim(a.SHOM_SABT)) = @SHOM_SABT", conn, trn))
+            {
+                command.Parameters.AddWithValue("@SHOM_SABT", SHOM_SABT);
+                using (SqlDataReader reader = command.ExecuteReader()) { dtGirande_All.Load(reader); }
+            }
+        }
+
+        private static readonly string[] Columns = { "NOE_NAMEH", "SHOM_NAME", "TAR_NAMEH", "SNDR_TYPE", "sender_name", "SendMethod", "SABT_DATE", "IN_DATE", "SHARH_PAY", "ATPAY", "MOZOU1", "KholaseMokatebe", "KALEMAT", "CLASS_COD", "VAZ_NAMEH" };
+
+        private void AddFields(SqlCommand command)
+        {
+            object[] values = { NOE_NAMEH, SHOM_NAME ?? "", TAR_NAMEH ?? "", SNDR_TYPE, sender_name ?? "", SendMethod, SABT_DATE ?? "", IN_DATE ?? "", SHARH_PAY ?? "", ATPAY, MOZOU1 ?? "", KholaseMokatebe ?? "", KALEMAT ?? "", CLASS_COD ?? "", VAZ_NAMEH };
+            for (int i = 0; i < Columns.Length; i++) command.Parameters.AddWithValue("@" + Columns[i], values[i]);
+            command.Parameters.AddWithValue("@SHOM_SABT", SHOM_SABT.Trim());
+            command.Parameters.AddWithValue("@GIRANDE", GIRANDE);
+        }
+
+        /// <summary>Adds this receiver's copy of a newly registered letter (serial 1), registered by the current user.</summary>
+        public void Insert(SqlConnection conn, SqlTransaction trn)
+        {
+            SerialNo = 1;
+            USER_CODE = GlUtils.Cnv2Int(UserInfo.Code);
+            string sql = "insert into Input (" + string.Join(", ", Columns) + ", GIRANDE, LOCATION, SHOM_SABT, SerialNo, SABT_TIME, USER_CODE, MARK, MailRead, CHANGE, Roonevesht, Unit_Code, Erja_Code, Dakheli, TotalErjaCode, ActivateDate, DakheliOutPutShomSabt) values (@"
+                + string.Join(", @", Columns) + ", @GIRANDE, @LOCATION, @SHOM_SABT, 1, @SABT_TIME, @USER_CODE, 0, 0, 0, 0, @Unit_Code, @USER_CODE, @Dakheli, @TotalErjaCode, '', @DakheliOutPutShomSabt)";
+            using (SqlCommand command = new SqlCommand(sql, conn, trn))
+            {
+                AddFields(command);
+                command.Parameters.AddWithValue("@LOCATION", LOCATION);
+                command.Parameters.AddWithValue("@SABT_TIME", DateTimeUtil.GetTime());
+                command.Parameters.AddWithValue("@USER_CODE", USER_CODE);
+                command.Parameters.AddWithValue("@Unit_Code", Unit_Code ?? "");
+                command.Parameters.AddWithValue("@Dakheli", Dakheli ?? "0");
+                command.Parameters.AddWithValue("@TotalErjaCode", TotalErjaCode ?? "");
+                command.Parameters.AddWithValue("@DakheliOutPutShomSabt", DakheliOutPutShomSabt ?? "");
+                command.ExecuteNonQuery();
+            }
+        }
+
+        /// <summary>Writes the letter's fields to the copies held for this receiver (GIRANDE).</summary>
+        public void UpdateInDabirkhane(SqlConnection conn, SqlTransaction trn, Input oldInput, bool withDetails)
+        {
+            Update("update Input set " + string.Join(", ", Array.ConvertAll(Columns, c => c + " = @" + c)) + " where ltrim(rtrim(SHOM_SABT)) = @SHOM_SABT and GIRANDE = @GIRANDE", conn, trn);
+        }
+
+        /// <summary>Writes the letter's fields to every copy of the letter, once its receivers are settled.</summary>
+        public void ModifyInDabirkhane(SqlConnection conn, SqlTransaction trn, Input oldInput, bool withDetails)
+        {
+            Update("update Input set " + string.Join(", ", Array.ConvertAll(Columns, c => c + " = @" + c)) + " where ltrim(rtrim(SHOM_SABT)) = @SHOM_SABT", conn, trn);
+        }
+
+        private void Update(string sql, SqlConnection conn, SqlTransaction trn)
+        {
+            using (SqlCommand command = new SqlCommand(sql, conn, trn))
+            {
+                AddFields(command);
+                command.ExecuteNonQuery();
+            }
+        }
+
+        /// <summary>Marks this copy read (or unread) for its holder.</summary>
+        public void SetVisited(bool visited, SqlConnection conn)
+        {
+            using (SqlCommand command = new SqlCommand("update Input set MailRead = @MailRead where ltrim(rtrim(SHOM_SABT)) = @SHOM_SABT and GIRANDE = @GIRANDE and SerialNo = @SerialNo", conn))
+            {
+                command.Parameters.AddWithValue("@MailRead", visited);
+                command.Parameters.AddWithValue("@SHOM_SABT", SHOM_SABT.Trim());
+                command.Parameters.AddWithValue("@GIRANDE", GIRANDE);
+                command.Parameters.AddWithValue("@SerialNo", SerialNo);
+                command.ExecuteNonQuery();
+            }
+            MailRead = visited;
+        }
+
+        /// <summary>
+        /// A number typed for a new letter must be free: not used by a letter, and reserved in the
+        /// list of free numbers. Returns an empty string, or why the number can't be used.
+        /// </summary>
+        public static string CheckShomSabt(string ShomSabt, System.Web.UI.WebControls.ListBox lstFreeNumbers, SqlConnection conn, SqlTransaction trn)
+        {
+            using (SqlCommand command = new SqlCommand("select count(*) from Input where ltrim(rtrim(SHOM_SABT)) = @SHOM_SABT", conn, trn))
+            {
+                command.Parameters.AddWithValue("@SHOM_SABT", ShomSabt.Trim());
+                if (GlUtils.Cnv2Int(command.ExecuteScalar()) > 0) return "شماره ثبت " + ShomSabt.Trim() + " قبلا استفاده شده است";
+            }
+            foreach (System.Web.UI.WebControls.ListItem item in lstFreeNumbers.Items)
+                if (GlUtils.NumFarzin2Latin(item.Text).Trim() == ShomSabt.Trim()) return string.Empty;
+            return "شماره ثبت " + ShomSabt.Trim() + " جزو شماره های آزاد نیست";
+        }
+
+        /// <summary>The user's temporarily archived letters whose date has come return to the cartable.</summary>
+        public static void MoveFromTmpArchiveToCurrentInbox()
+        {
+            using (SqlConnection conn = new SqlConnection(UserSession.ConnStr))
+            using (SqlCommand command = new SqlCommand("update Input set MARK = 0 where LOCATION = @LOCATION and MARK = 1 and ActivateDate <> '' and ActivateDate <= @Today", conn))
+            {
+                command.Parameters.AddWithValue("@LOCATION", GlUtils.Cnv2Int(UserInfo.Code));
+                command.Parameters.AddWithValue("@Today", UserSession.FCurrentDate);
+                conn.Open();
+                command.ExecuteNonQuery();
+            }
         }
 
         /// <summary>

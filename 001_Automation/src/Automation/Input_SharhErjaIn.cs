@@ -19,6 +19,7 @@ namespace Automation
         public Input_SharhErjaIn()
         {
             Sharh = string.Empty;
+            SerialNo = 1;
         }
 
         public Input_SharhErjaIn(string ShomSabt, SqlConnection Conn, SqlTransaction trn, int Girande, int SerialNo)
@@ -49,6 +50,18 @@ namespace Automation
                 DataTable table = new DataTable();
                 using (SqlDataReader reader = command.ExecuteReader()) { table.Load(reader); }
                 return table;
+            }
+        }
+
+        public void Insert(SqlConnection Conn, SqlTransaction trn)
+        {
+            using (SqlCommand command = new SqlCommand("insert into SharhErjaIn (SHOM_SABT, GIRANDE, SerialNo, Sharh) values (@SHOM_SABT, @GIRANDE, @SerialNo, @Sharh)", Conn, trn))
+            {
+                command.Parameters.AddWithValue("@SHOM_SABT", SHOM_SABT);
+                command.Parameters.AddWithValue("@GIRANDE", Girande);
+                command.Parameters.AddWithValue("@SerialNo", SerialNo);
+                command.Parameters.Add("@Sharh", SqlDbType.NText).Value = Sharh ?? string.Empty;
+                command.ExecuteNonQuery();
             }
         }
 

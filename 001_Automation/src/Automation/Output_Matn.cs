@@ -70,6 +70,35 @@ namespace Automation
             }
         }
 
+        /// <summary>The pages of a scanned text: the image, or each image of the zip.</summary>
+        public System.Collections.Generic.List<byte[]> OutpImageList
+        {
+            get
+            {
+                System.Collections.Generic.List<byte[]> images = new System.Collections.Generic.List<byte[]>();
+                if (matn == null) return images;
+                if (TextShape != eMatnType.ZipJpgs) images.Add(matn);
+                else foreach (System.IO.MemoryStream page in Zip.ReadZip(new System.IO.MemoryStream(matn))) images.Add(page.ToArray());
+                return images;
+            }
+        }
+
+        /// <summary>
+        /// Writes the text into the folder of that name in the user's temporary folder: the
+        /// document as matn.docx, or the pages as 0.jpg, 1.jpg, ...; returns the folder.
+        /// </summary>
+        public string CreateDocOrImagesInUserTmpPath(string folderName, bool clearFirst, bool openAfter)
+        {
+            string folder = System.IO.Path.Combine(UserInfo.TmpDirectory, folderName) + System.IO.Path.DirectorySeparatorChar;
+            if (clearFirst) GlUtils.ClearDirectory(folder, "*.*", System.IO.SearchOption.AllDirectories);
+            System.IO.Directory.CreateDirectory(folder);
+            if (TextShape == eMatnType.Doc)
+                GlUtils.CnvByteArrrayToFile(folder + "matn.docx", matn ?? new byte[0]);
+            else
+                for (int i = 0; i < OutpImageList.Count; i++) GlUtils.CnvByteArrrayToFile(folder + i + ".jpg", OutpImageList[i]);
+            return folder;
+        }
+
         public void Update(Output outp, SqlConnection conn, SqlTransaction trn)
         {
             using (SqlCommand command = new SqlCommand("sp_UpdateMatn", conn, trn))

@@ -128,6 +128,120 @@ namespace Automation
             set { Session["tmpImageArray"] = value; }
         }
 
+        /// <summary>The incoming letter (an Input) the user works on: registered, searched or opened from the cartable.</summary>
+        public static object InputObj
+        {
+            get { return Session["InputObj"]; }
+            set { Session["InputObj"] = value; }
+        }
+
+        /// <summary>The letter as it was loaded, before the user's edits (an Input).</summary>
+        public static object InputObj_Old
+        {
+            get { return Session["InputObj_Old"]; }
+            set { Session["InputObj_Old"] = value; }
+        }
+
+        /// <summary>The letter InputViewer.aspx shows.</summary>
+        public static Input tmpInpObject
+        {
+            get { return (Input)Session["tmpInpObject"]; }
+            set { Session["tmpInpObject"] = value; }
+        }
+
+        /// <summary>The letter printforinput.aspx loaded (an Input).</summary>
+        public static object pWordForm_InputObj
+        {
+            get { return Session["pWordForm_InputObj"]; }
+            set { Session["pWordForm_InputObj"] = value; }
+        }
+
+        public static string tmpShahreErjaInp
+        {
+            get { return Text("tmpShahreErjaInp"); }
+            set { Session["tmpShahreErjaInp"] = value; }
+        }
+
+        /// <summary>The pages InputViewer.aspx shows (a list of byte[]).</summary>
+        public static object tmpImageArray2
+        {
+            get { return Session["tmpImageArray2"]; }
+            set { Session["tmpImageArray2"] = value; }
+        }
+
+        /// <summary>The receivers of the letter pInputForm loaded (a DataTable of Girande, GirandeName).</summary>
+        public static object pInputForm_Girandeha
+        {
+            get { return Session["pInputForm_Girandeha"]; }
+            set { Session["pInputForm_Girandeha"] = value; }
+        }
+
+        public static string pInputForm_ShomSabt
+        {
+            get { return Text("pInputForm_ShomSabt"); }
+            set { Session["pInputForm_ShomSabt"] = value; }
+        }
+
+        public static object pInputForm_Input
+        {
+            get { return Session["pInputForm_Input"]; }
+            set { Session["pInputForm_Input"] = value; }
+        }
+
+        public static int pInputForm_ImgCnt
+        {
+            get { return GlUtils.Cnv2Int(Session["pInputForm_ImgCnt"]); }
+            set { Session["pInputForm_ImgCnt"] = value; }
+        }
+
+        /// <summary>The names of the scanned page files ("a.jpg|b.jpg|"); empty when there are none.</summary>
+        public static string pInputFormScan_Files
+        {
+            get { return Text("pInputFormScan_Files") ?? string.Empty; }
+            set { Session["pInputFormScan_Files"] = value; }
+        }
+
+        /// <summary>The name (DSCR) of the secretariat the user logged in to.</summary>
+        public static string DabirkhaneName
+        {
+            get { return Text("DabirkhaneName"); }
+            set { Session["DabirkhaneName"] = value; }
+        }
+
+        /// <summary>The document a page prepared for the Word editor or for printing (.docx bytes).</summary>
+        public static byte[] uploadAction1DocByteArray
+        {
+            get { return (byte[])Session["uploadAction1DocByteArray"]; }
+            set { Session["uploadAction1DocByteArray"] = value; }
+        }
+
+        /// <summary>The size of the user's screen for pop-up windows; nothing sets them, so windows get their default size.</summary>
+        public static string ScreenAvailWidth
+        {
+            get { return Text("ScreenAvailWidth"); }
+            set { Session["ScreenAvailWidth"] = value; }
+        }
+
+        public static string ScreenAvailHeight
+        {
+            get { return Text("ScreenAvailHeight"); }
+            set { Session["ScreenAvailHeight"] = value; }
+        }
+
+        /// <summary>A message a page leaves for the next page to show once.</summary>
+        public static string tmpMsg
+        {
+            get { return Text("tmpMsg") ?? string.Empty; }
+            set { Session["tmpMsg"] = value; }
+        }
+
+        /// <summary>The rows a page last listed (a DataTable), for its report.</summary>
+        public static object tmpDataTable
+        {
+            get { return Session["tmpDataTable"]; }
+            set { Session["tmpDataTable"] = value; }
+        }
+
         public static object MatnError
         {
             get { return Session["MatnError"]; }

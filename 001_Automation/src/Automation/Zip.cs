@@ -9,6 +9,18 @@ namespace Automation
     /// </summary>
     public static class Zip
     {
+        /// <summary>The pages as one zip, entries 0.jpg, 1.jpg, ... in order.</summary>
+        public static byte[] CreateZip(List<byte[]> pages)
+        {
+            using (ZipFile zip = new ZipFile())
+            using (MemoryStream output = new MemoryStream())
+            {
+                for (int i = 0; i < pages.Count; i++) zip.AddEntry(i + ".jpg", pages[i]);
+                zip.Save(output);
+                return output.ToArray();
+            }
+        }
+
         /// <summary>Each entry of the zip, in order, as its own stream.</summary>
         public static List<MemoryStream> ReadZip(MemoryStream zipStream)
         {

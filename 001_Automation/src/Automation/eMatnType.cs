@@ -6,6 +6,8 @@ namespace Automation
     public enum eMatnType
     {
         Doc = 1,
+        /// <summary>A text document, as Doc.</summary>
+        Matn = Doc,
         Image,
         ZipJpgs
 

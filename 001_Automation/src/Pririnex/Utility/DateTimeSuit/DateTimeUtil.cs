@@ -38,6 +38,36 @@ namespace Pririnex.Utility.DateTimeSuit
             return (DateTime)PersianDate.Parse(persianDate, '/');
         }
 
+        /// <summary>"1403/09/25" gives "09".</summary>
+        public static string GetMonth(string date)
+        {
+            string[] parts = date.Trim().Split('/');
+            return parts.Length > 1 ? parts[1] : string.Empty;
+        }
+
+        /// <summary>"1403/09/25" gives "25".</summary>
+        public static string GetDay(string date)
+        {
+            string[] parts = date.Trim().Split('/');
+            return parts.Length > 2 ? parts[2] : string.Empty;
+        }
+
+        /// <summary>A year typed short ("05") in full ("1405"), taking the missing digits from this year.</summary>
+        public static string GetYearFixed(string year)
+        {
+            year = (year ?? "").Trim();
+            string now = PersianDate.Now.Year.ToString();
+            return year.Length >= 4 ? year : now.Substring(0, 4 - year.Length) + year;
+        }
+
+        /// <summary>Puts the year (four digits with fullYear, else two), month and day of yyyy/mm/dd in their boxes.</summary>
+        public static void Date_SetControls(ref System.Web.UI.WebControls.TextBox year, ref System.Web.UI.WebControls.TextBox month, ref System.Web.UI.WebControls.TextBox day, string date, bool fullYear)
+        {
+            year.Text = string.IsNullOrEmpty(date) ? string.Empty : fullYear ? GetYear(date) : GetYear(date).Substring(2);
+            month.Text = string.IsNullOrEmpty(date) ? string.Empty : GetMonth(date);
+            day.Text = string.IsNullOrEmpty(date) ? string.Empty : GetDay(date);
+        }
+
         /// <summary>Today as yyyy/mm/dd in the Persian calendar.</summary>
         public static string GetCurrentFarsiDate()
         {
