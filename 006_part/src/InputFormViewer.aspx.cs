@@ -174,6 +174,8 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
                         file.KarbarCode = inp.LOCATION;
                         file.Insert(cn, tr);
                         tr.Commit();
+                        dr["FileInputID"] = file.FileInputID;
+                        lstAttach.Items[lstAttach.Items.Count - 1].Value = dr["FileInputID"].ToString();
                     }
                     catch (Exception ex)
                     {

@@ -573,11 +573,13 @@ public partial class pInputForm : System.Web.UI.Page
 
 
                 List<byte[]> images = UserSession.tmpImageArray as List<byte[]>;
-
+                if (images != null && images.Count > 0)
+                {
                 images[0] = ImageUtil.PaintShomSabtVaTarikhOnImage(images[0], "شماره ثبت : " + GlUtils.Num2Farsi(inp.SHOM_SABT).Trim(), "تاریخ ثبت : " + Automation.GlUtils.Num2Farsi(inp.SABT_DATE).Trim());
 
                 inp.InpMath.Img = Zip.CreateZip(images);
                 inp.InpMath.Insert(_connection, trn);
+                }
 
                 //save  Attachment
                 foreach (DataRow dtRow in inp.InpAttachedFiles.dtInpAttachedFiles.Rows)

@@ -37,11 +37,12 @@ namespace Web.Tests
             return Read(client.PostAsync(Site + page, new FormUrlEncodedContent(fields)).Result);
         }
 
-        /// <summary>Posts the current page's form to its own address, as a browser fills it, with the given fields added.</summary>
+        /// <summary>Posts the current page's form to its own address, as a browser fills it, with the given fields added (null: left out, as an unchecked box).</summary>
         public string Post(Dictionary<string, string> fields)
         {
             Dictionary<string, string> form = Form();
-            foreach (KeyValuePair<string, string> f in fields) form[f.Key] = f.Value;
+            foreach (KeyValuePair<string, string> f in fields)
+                if (f.Value == null) form.Remove(f.Key); else form[f.Key] = f.Value;
             return Read(client.PostAsync(Url, new FormUrlEncodedContent(form)).Result);
         }
 
@@ -54,6 +55,37 @@ namespace Web.Tests
             foreach (KeyValuePair<string, string> f in form) multipart.Add(new StringContent(f.Value), f.Key);
             multipart.Add(new ByteArrayContent(content), fileField, fileName);
             return Read(client.PostAsync(Url, multipart).Result);
+        }
+
+        /// <summary>Posts one file to a page, as the scanner control of the browser does; the current page stays.</summary>
+        public string Upload(string page, string field, string fileName, byte[] content)
+        {
+            MultipartFormDataContent multipart = new MultipartFormDataContent();
+            multipart.Add(new ByteArrayContent(content), field, fileName);
+            return client.PostAsync(Site + page, multipart).Result.Content.ReadAsStringAsync().Result;
+        }
+
+        /// <summary>A small page image (JPEG).</summary>
+        public static byte[] ScannedPage()
+        {
+            using (System.Drawing.Bitmap bitmap = new System.Drawing.Bitmap(120, 160))
+            using (System.IO.MemoryStream jpeg = new System.IO.MemoryStream())
+            {
+                using (System.Drawing.Graphics g = System.Drawing.Graphics.FromImage(bitmap)) g.Clear(System.Drawing.Color.White);
+                bitmap.Save(jpeg, System.Drawing.Imaging.ImageFormat.Jpeg);
+                return jpeg.ToArray();
+            }
+        }
+
+        /// <summary>Registers an incoming letter to the admin through pInputForm, with a scanned page; returns its number.</summary>
+        public string RegisterLetter(string sender, string subject)
+        {
+            Get("pInputForm.aspx");
+            Upload("SabteVarede.aspx", "page", "page.jpg", ScannedPage());
+            Click("btnSave", "x", "txtInpSenderOrganization", sender, "txtShomMail", "100", "txtSubject", subject, "lstKarbarViewState", "کاربر ارشد|0;");
+            Match number = Regex.Match(Message() ?? "", "با شماره < (\\d+) >ثبت شد");
+            Assert.True(number.Success, Message());
+            return number.Groups[1].Value;
         }
 
         /// <summary>Follows a link that posts the page back (a tree node, a list): the one whose text is given.</summary>
@@ -169,14 +201,16 @@ namespace Web.Tests
             }
         }
 
-        /// <summary>Defines a user (active, no access letters) through UsersDef as the admin; returns his code.</summary>
-        public static string CreateUser(string name, string password)
+        /// <summary>Defines an active user with the given access letters through UsersDef as the admin; returns his code.</summary>
+        public static string CreateUser(string name, string password, string letters = "")
         {
             Browser b = new Browser();
             b.LogIn();
             b.Get("UsersDef.aspx");
             string code = b.Value("txtCode");
-            b.Click("btnSave", "x", "txtName", name, "txtPass", password, "txtFull_NAme", "کاربر " + name);
+            List<string> fields = new List<string> { "btnSave", "x", "txtName", name, "txtPass", password, "txtFull_NAme", "کاربر " + name };
+            foreach (char letter in letters) fields.AddRange(new[] { "lstChkAccess$" + "ABCDEFGHIJKLMNOPQRSVXYZ".IndexOf(letter), "on" });
+            b.Click(fields.ToArray());
             Assert.Equal("ثبت شد", b.Message());
             return code;
         }

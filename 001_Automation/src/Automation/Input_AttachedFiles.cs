@@ -11,6 +11,8 @@ namespace Automation
         public string ShomSabt { get; set; }
         public string FileName { get; set; }
         public byte[] FileImage { get; set; }
+        /// <summary>The stored file's key, which Insert sets.</summary>
+        public long FileInputID { get; set; }
         /// <summary>The user who attached the file; only he may delete it.</summary>
         public int KarbarCode { get; set; }
 
@@ -51,8 +53,10 @@ namespace Automation
                 command.Parameters.Add("@ImgName", SqlDbType.Image).Value = FileImage;
                 command.ExecuteNonQuery();
             }
-            using (SqlCommand command = new SqlCommand("update FileInput set KarbarCode = @KarbarCode where FileInputID = (select max(FileInputID) from FileInput)", conn, trn))
+            FileInputID = GlUtils.Cnv2Long(GlUtils.ExecuteScalar("select max(FileInputID) from FileInput", conn, trn));
+            using (SqlCommand command = new SqlCommand("update FileInput set KarbarCode = @KarbarCode where FileInputID = @FileInputID", conn, trn))
             {
+                command.Parameters.AddWithValue("@FileInputID", FileInputID);
                 command.Parameters.AddWithValue("@KarbarCode", KarbarCode);
                 command.ExecuteNonQuery();
             }
