@@ -6,6 +6,10 @@ using System.Net.Http;
 using System.Text.RegularExpressions;
 using Xunit;
 
+// The tests share one secretariat and make users and letters through its pages (next code = max + 1),
+// so they run one at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Web.Tests
 {
     /// <summary>
