@@ -23,6 +23,10 @@
                     <a href="pMainPanel.aspx?ID=1" target="ifContent">صفحه اصلی</a>
                     <a href="pInputForm.aspx" target="ifContent">ثبت نامه وارده</a>
                     <a href="pInputCartable.aspx" target="ifContent">کارتابل نامه های وارده</a>
+                    <a href="pPaygiriCartable.aspx" target="ifContent">کارتابل پیگیری</a>
+                    <a href="ptimecartable.aspx" target="ifContent">پیگیری های دیگران</a>
+                    <a href="pAzTarafCartable.aspx" target="ifContent">ارجاع های جانشین</a>
+                    <a href="Paircarable.aspx" target="ifContent">بایگانی شخصی</a>
                     <a href="printforinput.aspx" target="ifContent">چاپ نامه وارده</a>
                     <a href="pinputlog.aspx" target="ifContent">سابقه ارجاع نامه وارده</a>
                     <a href="UsersDef.aspx" target="ifContent">کاربران</a>

@@ -367,9 +367,9 @@ Partial Class pPaygiriCartable
     Private Sub AddWhereParameters(ByVal MyCommand As SqlClient.SqlCommand)
         ' These keys come from session values set outside this page. The "" prefix turns a missing
         ' value into an empty string.
-        MyCommand.Parameters.AddWithValue("@ShomSabt", "" & Session("TSHOM_SABT"))
-        MyCommand.Parameters.AddWithValue("@Girande", Session("TGirande"))
-        MyCommand.Parameters.AddWithValue("@SerialNo", Session("SerialNo"))
+        MyCommand.Parameters.AddWithValue("@ShomSabt", UserSession.tmpInpObject.SHOM_SABT)
+        MyCommand.Parameters.AddWithValue("@Girande", UserSession.tmpInpObject.GIRANDE)
+        MyCommand.Parameters.AddWithValue("@SerialNo", UserSession.tmpInpObject.SerialNo)
     End Sub
 
 End Class

@@ -40,6 +40,20 @@ namespace Telerik.Web.UI
         public bool Selected { get; set; }
     }
 
+    public class RadComboBoxSelectedIndexChangedEventArgs : System.EventArgs
+    {
+        public RadComboBoxSelectedIndexChangedEventArgs(string text, string value)
+        {
+            Text = text;
+            Value = value;
+        }
+
+        public string Text { get; private set; }
+        public string Value { get; private set; }
+    }
+
+    public delegate void RadComboBoxSelectedIndexChangedEventHandler(object sender, RadComboBoxSelectedIndexChangedEventArgs e);
+
     public class RadComboBoxItemCollection : List<RadComboBoxItem>
     {
         public RadComboBoxItem FindItemByValue(string value)
@@ -64,6 +78,12 @@ namespace Telerik.Web.UI
             get { return items; }
         }
 
+        /// <summary>A change of selection posts the page back at once.</summary>
+        public bool AutoPostBack { get; set; }
+
+        /// <summary>Raised on a post-back that changed the selection.</summary>
+        public event RadComboBoxSelectedIndexChangedEventHandler SelectedIndexChanged;
+
         public object DataSource { get; set; }
         public string DataTextField { get; set; }
         public string DataValueField { get; set; }
@@ -81,10 +101,10 @@ namespace Telerik.Web.UI
             }
         }
 
-        /// <summary>The first selected item's index, or -1.</summary>
+        /// <summary>The first selected item's index; with none selected the first item's (as the browser shows it), or -1 when empty.</summary>
         public int SelectedIndex
         {
-            get { return items.FindIndex(i => i.Selected); }
+            get { return items.Count == 0 ? -1 : System.Math.Max(0, items.FindIndex(i => i.Selected)); }
             set
             {
                 ClearSelection();
@@ -140,6 +160,7 @@ namespace Telerik.Web.UI
         protected override void AddAttributesToRender(HtmlTextWriter writer)
         {
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID);
+            if (AutoPostBack) writer.AddAttribute(HtmlTextWriterAttribute.Onchange, Page.ClientScript.GetPostBackEventReference(this, ""));
             base.AddAttributesToRender(writer);
         }
 
@@ -154,12 +175,14 @@ namespace Telerik.Web.UI
         public bool LoadPostData(string postDataKey, NameValueCollection postCollection)
         {
             string posted = postCollection[postDataKey];
-            if (posted != null) SelectedValue = posted;
-            return false;
+            if (posted == null || posted == SelectedValue) return false;
+            SelectedValue = posted;
+            return true;
         }
 
         public void RaisePostDataChangedEvent()
         {
+            SelectedIndexChanged?.Invoke(this, new RadComboBoxSelectedIndexChangedEventArgs(SelectedItem == null ? "" : SelectedItem.Text, SelectedValue));
         }
     }
 }

@@ -130,6 +130,11 @@ namespace Telerik.Web.UI
 
     public class GridDataItemCollection : List<GridDataItem>
     {
+        /// <summary>The row of that index, given as text (as SelectedIndexes holds them).</summary>
+        public GridDataItem this[string index]
+        {
+            get { return this[int.Parse(index)]; }
+        }
     }
 
     /// <summary>The data keys of the rows shown, one Hashtable (key name to value) per row.</summary>
@@ -159,6 +164,17 @@ namespace Telerik.Web.UI
         public string[] DataKeyNames { get; set; } = new string[0];
 
         public GridDataKeyArray DataKeyValues { get; } = new GridDataKeyArray();
+
+        /// <summary>The columns as rendered: the two hidden leading ones, then Columns.</summary>
+        public GridColumn[] RenderColumns
+        {
+            get
+            {
+                List<GridColumn> all = new List<GridColumn>(RadGrid.HiddenColumns);
+                all.AddRange(columns);
+                return all.ToArray();
+            }
+        }
         public GridDataItemCollection Items { get; } = new GridDataItemCollection();
         public bool AllowPaging { get; set; }
         public int PageSize { get; set; }
@@ -218,7 +234,7 @@ namespace Telerik.Web.UI
     {
         readonly GridTableView master = new GridTableView();
         readonly GridClientSettings clientSettings = new GridClientSettings();
-        static readonly GridColumn[] hiddenColumns = { new GridHiddenColumn { UniqueName = "ExpandColumn" }, new GridHiddenColumn { UniqueName = "RowIndicator" } };
+        internal static readonly GridColumn[] HiddenColumns = { new GridHiddenColumn { UniqueName = "ExpandColumn" }, new GridHiddenColumn { UniqueName = "RowIndicator" } };
         ArrayList rowState;
         bool bound, rebind;
         int pageCount = 1;
@@ -245,6 +261,9 @@ namespace Telerik.Web.UI
             get { return ViewState["CurrentPageIndex"] == null ? 0 : (int)ViewState["CurrentPageIndex"]; }
             set { ViewState["CurrentPageIndex"] = value; }
         }
+
+        /// <summary>The indexes (as text) of the rows the page marked selected.</summary>
+        public List<string> SelectedIndexes { get; } = new List<string>();
 
         public GridDataItemCollection Items
         {
@@ -307,7 +326,7 @@ namespace Telerik.Web.UI
         void AddItem(int index, Hashtable keys, string[] texts, object dataItem)
         {
             GridDataItem item = new GridDataItem { ItemIndex = index, DataItem = dataItem, OwnerTableView = master, ItemType = index % 2 == 0 ? GridItemType.Item : GridItemType.AlternatingItem };
-            foreach (GridColumn hidden in hiddenColumns) item.Cells.Add(new GridTableCell { Column = hidden, Visible = false });
+            foreach (GridColumn hidden in HiddenColumns) item.Cells.Add(new GridTableCell { Column = hidden, Visible = false });
             for (int c = 0; c < master.Columns.Count; c++)
             {
                 GridColumn column = master.Columns[c];

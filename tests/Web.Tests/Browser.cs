@@ -92,6 +92,39 @@ namespace Web.Tests
             return number.Groups[1].Value;
         }
 
+        /// <summary>The grid row that shows the letter's number (in Persian or Latin digits), or null.</summary>
+        public string Row(string number)
+        {
+            foreach (Match row in Regex.Matches(Html, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline))
+                if (row.Value.Contains(">" + Automation.GlUtils.Num2Farsi(number) + "<") || row.Value.Contains(">" + number + "<")) return row.Value;
+            return null;
+        }
+
+        /// <summary>The name of a control (e.g. its check box) in the grid row of the letter, or null.</summary>
+        public string RowControl(string number, string control)
+        {
+            string row = Row(number);
+            return row == null ? null : Regex.Match(row, "name=\"([^\"]*\\$" + Regex.Escape(control) + ")\"").Groups[1].Value;
+        }
+
+        /// <summary>Clicks the first link button of the letter's grid row (raising the grid's ItemCommand).</summary>
+        public string PostRowLink(string number)
+        {
+            Match link = Regex.Match(Row(number) ?? "", "__doPostBack\\(&#39;([^&]+)&#39;");
+            Assert.True(link.Success, "no row for " + number);
+            return Post(new Dictionary<string, string> { { "__EVENTTARGET", link.Groups[1].Value } });
+        }
+
+        /// <summary>Opens the letter from the user's incoming cartable, as its row's button does, in InputViewerErja.aspx.</summary>
+        public string OpenFromCartable(string number)
+        {
+            Get("pInputCartable.aspx");
+            string open = RowControl(number, "ctl00");
+            Assert.False(string.IsNullOrEmpty(open), "no row for " + number);
+            Post(new Dictionary<string, string> { { open + ".x", "1" }, { open + ".y", "1" } });
+            return Get("InputViewerErja.aspx?ID=erja");
+        }
+
         /// <summary>Follows a link that posts the page back (a tree node, a list): the one whose text is given.</summary>
         public string PostBackLink(string text)
         {

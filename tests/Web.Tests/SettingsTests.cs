@@ -37,7 +37,7 @@ namespace Web.Tests
             string name = "p" + Unique();
             string code = Browser.CreateUser(name, "pw");
             Browser b = LoggedIn("persetting.aspx", name, "pw");
-            Assert.Contains("<option value=\"Default\">Default</option>", b.Html);
+            Assert.Contains("Default", b.Options("DrpDnThems"));
             b.Click("btnSave", "x", "DrpDnReplacement", "0", "DrpDnOutFormat", "DOC", "DrpDnThems", "Default");
             Assert.Equal("ثبت شد", b.Message());
             Assert.Equal(0, Db("select ReplacementCode from j_karbar where Code = " + code));

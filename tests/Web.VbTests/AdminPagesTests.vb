@@ -30,7 +30,7 @@ Public Class AdminPagesTests
     End Function
 
     ''' <summary>Checks one more access letter for the setup's admin (user 0) in UsersDef.</summary>
-    Private Shared Sub GrantAdmin(index As Integer)
+    Friend Shared Sub GrantAdmin(index As Integer)
         Dim b As Browser = AdminOn("UsersDef.aspx")
         b.Click("btnLoad", "x", "txtKarbarViewState", "0")
         b.Click("btnSave", "x", "lstChkAccess$" & index, "on")

@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 ''' <summary>The incoming-letter cartable (049), the print page (062) and the referral log (072).</summary>
 Public Class IncomingCartableTests
 
@@ -15,18 +13,8 @@ Public Class IncomingCartableTests
         Return DateTime.Now.ToString("HHmmssfff")
     End Function
 
-    ''' <summary>The name of a control in the cartable row of the letter, e.g. its check box.</summary>
-    Private Shared Function RowControl(b As Browser, number As String, control As String) As String
-        For Each row As Match In Regex.Matches(b.Html, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline)
-            If row.Value.Contains(">" & Automation.GlUtils.Num2Farsi(number) & "<") Then
-                Return Regex.Match(row.Value, "name=""([^""]*\$" & Regex.Escape(control) & ")""").Groups(1).Value
-            End If
-        Next
-        Return Nothing
-    End Function
-
     ''' <summary>A personal archive folder of the admin, made through PerBayganDef; its code.</summary>
-    Private Shared Function NewFolder(b As Browser, name As String) As String
+    Friend Shared Function NewFolder(b As Browser, name As String) As String
         b.Get("PerBayganDef.aspx")
         b.Click("btnSave", "x", "txtName", name)
         Return Db("select Code from TypeOfBaygani where CodeUser = 0 and Dscr = N'" & name & "'").ToString()
@@ -39,7 +27,7 @@ Public Class IncomingCartableTests
         Dim number As String = b.RegisterLetter("سازمان برنامه", "بودجه")
         Dim folder As String = NewFolder(b, "بودجه " & Unique())
         b.Get("pInputCartable.aspx")
-        Dim open As String = RowControl(b, number, "ctl00")
+        Dim open As String = b.RowControl(number, "ctl00")
         Assert.NotNull(open)
         b.Post(New Dictionary(Of String, String) From {{open & ".x", "1"}, {open & ".y", "1"}})
         Assert.Contains("window.open('InputViewerErja.aspx?ID=erja'", b.Html)
@@ -47,10 +35,10 @@ Public Class IncomingCartableTests
 
         b.Click("btnErjaBay", "x")
         Assert.Equal("موردی انتخاب نشده", b.Message())
-        b.Post(New Dictionary(Of String, String) From {{RowControl(b, number, "chkSelect"), "on"}, {Browser.Content("txtOrderBaygani"), "بایگانی شود"},
+        b.Post(New Dictionary(Of String, String) From {{b.RowControl(number, "chkSelect"), "on"}, {Browser.Content("txtOrderBaygani"), "بایگانی شود"},
             {Browser.Content("DrpDnPerBayegani1"), folder}, {Browser.Content("btnErjaBay"), "x"}})
         Assert.Equal("نامه های مورد نظر بایگانی دائم شد", b.Message())
-        Assert.Null(RowControl(b, number, "chkSelect"))
+        Assert.Null(b.RowControl(number, "chkSelect"))
         Dim where As String = " where SHOM_SABT = '" & number & "'"
         Assert.Equal(2, Db("select VAZ_NAMEH from Input" & where))
         Assert.Equal("بایگانی شود", Db("select DSCR from SharhErjaInput" & where & " and TYPE = 3"))
@@ -70,16 +58,16 @@ Public Class IncomingCartableTests
         Dim number As String = b.RegisterLetter("استانداری", "فوری")
         Dim folder As String = NewFolder(b, "شخصی " & Unique())
         b.Get("pInputCartable.aspx")
-        b.Post(New Dictionary(Of String, String) From {{RowControl(b, number, "chkSelect"), "on"}, {Browser.Content("DrpDnMailType"), "2"}, {Browser.Content("btnOkChange"), "x"}})
+        b.Post(New Dictionary(Of String, String) From {{b.RowControl(number, "chkSelect"), "on"}, {Browser.Content("DrpDnMailType"), "2"}, {Browser.Content("btnOkChange"), "x"}})
         Assert.Equal("فوریت نامه های انتخاب شده تغییر کرد", b.Message())
         Dim where As String = " where SHOM_SABT = '" & number & "'"
         Assert.Equal(CByte(2), Db("select NOE_NAMEH from Input" & where))
         Assert.Contains("تغییر فوریت توسط:  کاربر ارشد", Db("select Sharh from SharhErjaIn" & where).ToString())
 
-        b.Post(New Dictionary(Of String, String) From {{RowControl(b, number, "chkSelect"), "on"}, {Browser.Content("DrpDnPersonalArchive"), folder}, {Browser.Content("btnOkPersonalArchive"), "x"}})
+        b.Post(New Dictionary(Of String, String) From {{b.RowControl(number, "chkSelect"), "on"}, {Browser.Content("DrpDnPersonalArchive"), folder}, {Browser.Content("btnOkPersonalArchive"), "x"}})
         Assert.Equal("نامه های مورد نظر بایگانی شخصی شد", b.Message())
         Assert.Equal(CDbl(folder), Db("select SHAKH_COD from MYBAY" & where))
-        Assert.NotNull(RowControl(b, number, "chkSelect"))
+        Assert.NotNull(b.RowControl(number, "chkSelect"))
     End Sub
 
     <Fact>

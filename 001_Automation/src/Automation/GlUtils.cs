@@ -304,6 +304,27 @@ namespace Automation
             viewState.Value = value.ToString();
         }
 
+        /// <summary>A script (with its tags) that shows the message to the user.</summary>
+        public static string GetMsgReadyToShow(string message, int milliseconds)
+        {
+            return "<script type=\"text/javascript\">alert(\"" + HttpUtility.JavaScriptStringEncode(message ?? "") + "\");</script>";
+        }
+
+        /// <summary>Whether the user's code is one of the group's members ("3,5,8").</summary>
+        public static bool IsInGroup(string userCode, string groupUsers)
+        {
+            return Array.IndexOf((groupUsers ?? "").Split(','), userCode.Trim()) >= 0;
+        }
+
+        /// <summary>Marks the grid's row of that index (the one chosen before) as selected; false when there is none.</summary>
+        public static bool SetGridIndex(ref RadGrid grid, string index)
+        {
+            int i;
+            if (!int.TryParse(index, out i) || i < 0 || i >= grid.Items.Count) return false;
+            grid.Items[i].BackColor = System.Drawing.Color.FromArgb(255, 255, 153);
+            return true;
+        }
+
         /// <summary>Shows a message in the master page's notification (RadNotification1).</summary>
         public static void ShowMsg(MasterPage master, string title, string text, int width)
         {

@@ -200,6 +200,38 @@ namespace Automation
             }
         }
 
+        /// <summary>Writes this copy's state: archived temporarily (MARK) until ActivateDate, read, its state and type.</summary>
+        public void Update(SqlConnection conn, SqlTransaction trn, bool withDetails)
+        {
+            using (SqlCommand command = new SqlCommand("update Input set MARK = @MARK, ActivateDate = @ActivateDate, MailRead = @MailRead, VAZ_NAMEH = @VAZ_NAMEH, NOE_NAMEH = @NOE_NAMEH where ltrim(rtrim(SHOM_SABT)) = @SHOM_SABT and GIRANDE = @GIRANDE and SerialNo = @SerialNo", conn, trn))
+            {
+                command.Parameters.AddWithValue("@MARK", MARK);
+                command.Parameters.AddWithValue("@ActivateDate", ActivateDate ?? "");
+                command.Parameters.AddWithValue("@MailRead", MailRead);
+                command.Parameters.AddWithValue("@VAZ_NAMEH", VAZ_NAMEH);
+                command.Parameters.AddWithValue("@NOE_NAMEH", NOE_NAMEH);
+                command.Parameters.AddWithValue("@SHOM_SABT", SHOM_SABT.Trim());
+                command.Parameters.AddWithValue("@GIRANDE", GIRANDE);
+                command.Parameters.AddWithValue("@SerialNo", SerialNo);
+                command.ExecuteNonQuery();
+            }
+        }
+
+        /// <summary>
+        /// Puts a letter that was archived back in circulation: this copy is in progress again, and
+        /// the receivers (comma-separated codes) get it with the order, the user keeping his copy.
+        /// </summary>
+        public string ErjaAgain(string receivers, bool roonevesht, string order)
+        {
+            VAZ_NAMEH = 1;
+            using (SqlConnection conn = new SqlConnection(UserSession.ConnStr))
+            {
+                conn.Open();
+                Update(conn, null, false);
+            }
+            return Erja(receivers, roonevesht ? 1 : 0, false, order, null, 0);
+        }
+
         /// <summary>Marks this copy read (or unread) for its holder.</summary>
         public void SetVisited(bool visited, SqlConnection conn)
         {

@@ -242,6 +242,20 @@ namespace Automation
             set { Session["tmpDataTable"] = value; }
         }
 
+        /// <summary>For an internal letter, the number of the outgoing letter it was made from.</summary>
+        public static string pWordForm_TDakheliOutputShomSabt
+        {
+            get { return Text("pWordForm_TDakheliOutputShomSabt"); }
+            set { Session["pWordForm_TDakheliOutputShomSabt"] = value; }
+        }
+
+        /// <summary>The follow-up the user chose in the follow-up cartable (an Input_Paygiri).</summary>
+        public static object Input_PeygiriObj
+        {
+            get { return Session["Input_PeygiriObj"]; }
+            set { Session["Input_PeygiriObj"] = value; }
+        }
+
         public static object MatnError
         {
             get { return Session["MatnError"]; }

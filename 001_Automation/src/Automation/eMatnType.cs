@@ -8,6 +8,8 @@ namespace Automation
         Doc = 1,
         /// <summary>A text document, as Doc.</summary>
         Matn = Doc,
+        /// <summary>A Word document, as Doc.</summary>
+        Word = Doc,
         Image,
         ZipJpgs
 

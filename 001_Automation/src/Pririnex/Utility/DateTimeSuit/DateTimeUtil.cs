@@ -38,6 +38,16 @@ namespace Pririnex.Utility.DateTimeSuit
             return (DateTime)PersianDate.Parse(persianDate, '/');
         }
 
+        /// <summary>Whether yyyy/mm/dd is a day of the Persian calendar.</summary>
+        public static bool DateIsValid(string date)
+        {
+            string[] parts = (date ?? "").Trim().Split('/');
+            int year, month, day;
+            if (parts.Length != 3 || !int.TryParse(parts[0], out year) || !int.TryParse(parts[1], out month) || !int.TryParse(parts[2], out day)) return false;
+            System.Globalization.PersianCalendar calendar = new System.Globalization.PersianCalendar();
+            return year >= 1 && year <= 9378 && month >= 1 && month <= 12 && day >= 1 && day <= calendar.GetDaysInMonth(year, month);
+        }
+
         /// <summary>"1403/09/25" gives "09".</summary>
         public static string GetMonth(string date)
         {
