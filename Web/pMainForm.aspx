@@ -23,6 +23,11 @@
                     <a href="pMainPanel.aspx?ID=1" target="ifContent">صفحه اصلی</a>
                     <a href="pInputForm.aspx" target="ifContent">ثبت نامه وارده</a>
                     <a href="pInputCartable.aspx" target="ifContent">کارتابل نامه های وارده</a>
+                    <a href="pDetailsOutPutCart.aspx" target="ifContent">تایپ نامه صادره</a>
+                    <a href="NotFinished.aspx?ID=TAMAM='0'" target="ifContent">نامه های ناتمام</a>
+                    <a href="NotFinished.aspx?ID=ESLAHI='1'" target="ifContent">نامه های اصلاحی</a>
+                    <a href="pOutputCartable.aspx" target="ifContent">کارتابل امضا</a>
+                    <a href="pSarbarg.aspx" target="ifContent">سربرگ ها</a>
                     <a href="pPaygiriCartable.aspx" target="ifContent">کارتابل پیگیری</a>
                     <a href="ptimecartable.aspx" target="ifContent">پیگیری های دیگران</a>
                     <a href="pAzTarafCartable.aspx" target="ifContent">ارجاع های جانشین</a>

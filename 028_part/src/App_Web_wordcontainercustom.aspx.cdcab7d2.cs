@@ -370,7 +370,7 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
             if (Page.Request.QueryString["ID"] != null)
             {
                 string[] parts = Page.Request.QueryString["ID"].Split('|');
-                string mode = Cryptographer.Decrypt(parts[0], "DECRYPT_KEY_PLACEHOLDER");
+                string mode = Cryptographer.Decrypt(parts[0], "315");
                 hdnTmpFolderName.Value = parts[1];
                 string viewerHtml = string.Empty;
                 if (mode == "change")

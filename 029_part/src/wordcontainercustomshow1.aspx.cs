@@ -7,7 +7,6 @@ using System.Web.UI.WebControls;
 using System.Web.UI.HtmlControls;
 using System.IO;
 using Automation;
-using DAL;
 using System.Data.SqlClient;
 using System.Data;
 

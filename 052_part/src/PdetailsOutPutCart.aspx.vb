@@ -348,7 +348,7 @@ Public Class pDetailsOutPutCart
                     If MySetting <> Nothing Then
                         Session("MyMsg") = "نامه مورد نظر  ثبت و ارسال شد!"
                         Session("SabtShod") = "1"
-                        Response.Redirect(Session("NewNotFinishedEdited"), True)
+                        Response.Redirect(Session("NewNotFinishedEdited"), False)
                     Else
                         ClearForm()
                     End If

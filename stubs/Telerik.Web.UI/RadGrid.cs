@@ -142,6 +142,12 @@ namespace Telerik.Web.UI
     {
     }
 
+    /// <summary>The caption shown above the grid.</summary>
+    public class GridGroupPanel
+    {
+        public string Text { get; set; }
+    }
+
     public class GridClientSettings
     {
         /// <summary>A click on a row posts back and raises ItemCommand "RowClick".</summary>
@@ -250,6 +256,8 @@ namespace Telerik.Web.UI
         {
             get { return clientSettings; }
         }
+
+        public GridGroupPanel GroupPanel { get; } = new GridGroupPanel();
 
         public object DataSource { get; set; }
         public bool AllowPaging { get; set; }
@@ -413,6 +421,7 @@ namespace Telerik.Web.UI
 
         protected override void RenderContents(HtmlTextWriter writer)
         {
+            if (!string.IsNullOrEmpty(GroupPanel.Text)) writer.Write("<caption>" + HttpUtility.HtmlEncode(GroupPanel.Text) + "</caption>");
             writer.Write("<tr>");
             foreach (GridColumn column in master.Columns)
             {

@@ -245,11 +245,77 @@ namespace Web.Tests
             b.LogIn();
             b.Get("UsersDef.aspx");
             string code = b.Value("txtCode");
+            if (letters.Contains("V"))
+                b.PostFile(new Dictionary<string, string> { { Content("btnSignImgOk"), "x" } }, Content("File1"), "sign.jpg", ScannedPage());
             List<string> fields = new List<string> { "btnSave", "x", "txtName", name, "txtPass", password, "txtFull_NAme", "کاربر " + name };
             foreach (char letter in letters) fields.AddRange(new[] { "lstChkAccess$" + "ABCDEFGHIJKLMNOPQRSVXYZ".IndexOf(letter), "on" });
             b.Click(fields.ToArray());
             Assert.Equal("ثبت شد", b.Message());
             return code;
+        }
+
+        /// <summary>Checks more access letters for the setup's admin (user 0) in UsersDef.</summary>
+        public static void GrantAdmin(string letters)
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            b.Get("UsersDef.aspx");
+            b.Click("btnLoad", "x", "txtKarbarViewState", "0");
+            List<string> fields = new List<string> { "btnSave", "x" };
+            foreach (char letter in letters) fields.AddRange(new[] { "lstChkAccess$" + "ABCDEFGHIJKLMNOPQRSVXYZ".IndexOf(letter), "on" });
+            b.Click(fields.ToArray());
+        }
+
+        /// <summary>A .docx holding one paragraph of the text.</summary>
+        public static byte[] Docx(string text)
+        {
+            using (System.IO.MemoryStream ms = new System.IO.MemoryStream())
+            {
+                using (System.IO.Compression.ZipArchive zip = new System.IO.Compression.ZipArchive(ms, System.IO.Compression.ZipArchiveMode.Create, true))
+                {
+                    string[,] parts = {
+                        { "[Content_Types].xml", "<?xml version=\"1.0\" encoding=\"UTF-8\"?><Types xmlns=\"http://schemas.openxmlformats.org/package/2006/content-types\"><Default Extension=\"rels\" ContentType=\"application/vnd.openxmlformats-package.relationships+xml\"/><Default Extension=\"xml\" ContentType=\"application/xml\"/><Override PartName=\"/word/document.xml\" ContentType=\"application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml\"/></Types>" },
+                        { "_rels/.rels", "<?xml version=\"1.0\" encoding=\"UTF-8\"?><Relationships xmlns=\"http://schemas.openxmlformats.org/package/2006/relationships\"><Relationship Id=\"rId1\" Type=\"http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument\" Target=\"word/document.xml\"/></Relationships>" },
+                        { "word/document.xml", "<?xml version=\"1.0\" encoding=\"UTF-8\"?><w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\"><w:body><w:p><w:r><w:t>" + WebUtility.HtmlEncode(text) + "</w:t></w:r></w:p></w:body></w:document>" } };
+                    for (int i = 0; i < parts.GetLength(0); i++)
+                        using (System.IO.StreamWriter writer = new System.IO.StreamWriter(zip.CreateEntry(parts[i, 0]).Open()))
+                            writer.Write(parts[i, 1]);
+                }
+                return ms.ToArray();
+            }
+        }
+
+        /// <summary>Saves a document as the browser's Word editor does: a POST to the page with EDA_GETSTREAMDATA; the current page stays.</summary>
+        public string SaveFromEditor(string page, byte[] docx)
+        {
+            MultipartFormDataContent multipart = new MultipartFormDataContent();
+            multipart.Add(new StringContent("EDA_YES"), "EDA_GETSTREAMDATA");
+            multipart.Add(new ByteArrayContent(docx), "file", "letter.docx");
+            return client.PostAsync(Site + page, multipart).Result.Content.ReadAsStringAsync().Result;
+        }
+
+        /// <summary>A letterhead made through pSarbarg ("سربرگ جدید", "ثبت"); its serial.</summary>
+        public string NewLetterhead(string title)
+        {
+            Get("pSarbarg.aspx");
+            Click("btnNewSarbarg", "x", "txtDscr", title);
+            Click("btnSave", "x", "txtDscr", title);
+            return Scalar(Database, "select max(Serial) from UserPaper where Dscr = N'" + title + "'").ToString();
+        }
+
+        /// <summary>
+        /// Composes a letter to the admin in pDetailsOutPutCart: the letterhead picked, its text saved
+        /// by the editor, the signers ("name|code;" each, the last one signing); then the button
+        /// (btnTmpSave or btnSave).
+        /// </summary>
+        public string ComposeLetter(string paper, string subject, string signers, string button)
+        {
+            Get("pDetailsOutPutCart.aspx");
+            Post(new Dictionary<string, string> { { "__EVENTTARGET", Content("lstPaper") }, { Content("lstPaper"), paper } });
+            SaveFromEditor("TypeWordContainer.aspx", Docx("@Shomare " + subject));
+            // A letter is keyed by its typist and the second it was typed in.
+            System.Threading.Thread.Sleep(1100);
+            return Click(button, "x", "lstSignersViewState", signers, "lstReciveViewState", "کاربر ارشد|0|1;", "txtSubject", subject);
         }
 
         /// <summary>This year's test secretariat, which EnsureSecretariat makes.</summary>

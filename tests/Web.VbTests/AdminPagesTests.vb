@@ -29,13 +29,6 @@ Public Class AdminPagesTests
         Return CStr(Db("select DepartmentName from OrganizationTree where NodePath = '0'"))
     End Function
 
-    ''' <summary>Checks one more access letter for the setup's admin (user 0) in UsersDef.</summary>
-    Friend Shared Sub GrantAdmin(index As Integer)
-        Dim b As Browser = AdminOn("UsersDef.aspx")
-        b.Click("btnLoad", "x", "txtKarbarViewState", "0")
-        b.Click("btnSave", "x", "lstChkAccess$" & index, "on")
-    End Sub
-
     <Fact>
     Public Sub TreeGetsARootAndChildrenAndKeepsAParentWithChildren()
         Dim b As Browser = AdminOn("TreeOrganization.aspx")
@@ -193,7 +186,7 @@ Public Class AdminPagesTests
 
     <Fact>
     Public Sub CategoriesGetMembersAndRefuseAnotherCategorysName()
-        GrantAdmin(18)
+        Browser.GrantAdmin("S")
         Dim b As Browser = AdminOn("CategoryDefine.aspx")
         Assert.EndsWith("CategoryDefine.aspx", b.Url)
         TestNamedListWithMembers(b, "lstGrps", "DocumentsCategory", "CategoryName", "CategoryCode", "نام دسته مشخص نشده")

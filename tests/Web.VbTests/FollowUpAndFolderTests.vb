@@ -50,7 +50,7 @@ Public Class FollowUpAndFolderTests
 
     <Fact>
     Public Sub FolderCartableCategorisesMovesOpensAndRemovesALetter()
-        AdminPagesTests.GrantAdmin(18)
+        Browser.GrantAdmin("S")
         Dim b As New Browser()
         b.LogIn()
         Dim first As String = IncomingCartableTests.NewFolder(b, "الف " & Unique())

@@ -71,6 +71,32 @@ namespace Automation
             return sb.ToString();
         }
 
+        /// <summary>Whether the two byte arrays hold the same bytes (two nulls are the same).</summary>
+        public static bool ByteArrayCompare(byte[] first, byte[] second)
+        {
+            if (first == null || second == null) return first == second;
+            if (first.Length != second.Length) return false;
+            for (int i = 0; i < first.Length; i++)
+                if (first[i] != second[i]) return false;
+            return true;
+        }
+
+        /// <summary>The kind of letter by its links: 1 none, 2 with atf, 3 with payro, 4 with both.</summary>
+        public static byte GetNoeMokatebe(ListBox lstAtfi, ListBox lstPayro)
+        {
+            if (lstPayro.Items.Count > 0 && lstAtfi.Items.Count > 0) return 4;
+            if (lstPayro.Items.Count > 0) return 3;
+            return lstAtfi.Items.Count > 0 ? (byte)2 : (byte)1;
+        }
+
+        /// <summary>Forgets the outgoing letter a page was working on (the letter and its prepared document).</summary>
+        public static void ClearAllOutputElements()
+        {
+            UserSession.outputObj = null;
+            UserSession.uploadAction1DocByteArray = null;
+            UserSession.MatnError = null;
+        }
+
         /// <summary>A copy of a serializable object, through binary serialization.</summary>
         public static T DeepClone<T>(T source)
         {
@@ -169,11 +195,11 @@ namespace Automation
                 list.Items.Add(new ListItem(row[textField].ToString(), row[valueField == string.Empty ? textField : valueField].ToString()));
         }
 
-        /// <summary>Fills a RadComboBox from a query, as Bind2ComboList fills a list.</summary>
+        /// <summary>Fills a RadComboBox from a query; the blank item's value is "0", which the pages read as none chosen.</summary>
         public static void Bind2DropDownList(string connStr, ref RadComboBox list, string sql, string textField, string valueField, bool withBlankItem)
         {
             list.Items.Clear();
-            if (withBlankItem) list.Items.Add(new RadComboBoxItem(string.Empty, string.Empty));
+            if (withBlankItem) list.Items.Add(new RadComboBoxItem(string.Empty, "0"));
             foreach (DataRow row in TableHandler.GetDataTable(sql, connStr).Rows)
                 list.Items.Add(new RadComboBoxItem(row[textField].ToString(), row[valueField == string.Empty ? textField : valueField].ToString()));
         }
@@ -291,7 +317,7 @@ namespace Automation
             list.Items.Clear();
             foreach (string entry in viewState.Value.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries))
             {
-                string[] parts = entry.Split('|');
+                string[] parts = entry.Split(new[] { '|' }, 2);
                 list.Items.Add(new ListItem(parts[0], parts.Length > 1 ? parts[1] : parts[0]));
             }
         }
@@ -325,9 +351,15 @@ namespace Automation
             return true;
         }
 
-        /// <summary>Shows a message in the master page's notification (RadNotification1).</summary>
+        /// <summary>Shows a message in the master page's notification (RadNotification1); a page without a master shows it in an alert.</summary>
         public static void ShowMsg(MasterPage master, string title, string text, int width)
         {
+            if (master == null)
+            {
+                Page page = (Page)HttpContext.Current.Handler;
+                page.ClientScript.RegisterStartupScript(page.GetType(), "ShowMsg", GetMsgReadyToShow(title + " " + text, 3000), false);
+                return;
+            }
             RadNotification notification = (RadNotification)master.FindControl("RadNotification1");
             notification.Title = title;
             notification.Text = text;

@@ -262,6 +262,16 @@ namespace Automation
             return "شماره ثبت " + ShomSabt.Trim() + " جزو شماره های آزاد نیست";
         }
 
+        /// <summary>The letter's scanned pages (a List of byte[]), from the database of the connection string.</summary>
+        public static object GetInputImages(string connStr, string ShomSabt)
+        {
+            using (SqlConnection conn = new SqlConnection(connStr))
+            {
+                conn.Open();
+                return new Input_Matn(ShomSabt.Trim(), conn).InpImageList;
+            }
+        }
+
         /// <summary>The user's temporarily archived letters whose date has come return to the cartable.</summary>
         public static void MoveFromTmpArchiveToCurrentInbox()
         {

@@ -256,6 +256,13 @@ namespace Automation
             set { Session["Input_PeygiriObj"] = value; }
         }
 
+        /// <summary>The outgoing letter the user composes, signs or views.</summary>
+        public static Output outputObj
+        {
+            get { return (Output)Session["outputObj"]; }
+            set { Session["outputObj"] = value; }
+        }
+
         public static object MatnError
         {
             get { return Session["MatnError"]; }

@@ -10,6 +10,10 @@ namespace Automation
         Matn = Doc,
         /// <summary>A Word document, as Doc.</summary>
         Word = Doc,
+        /// <summary>A text typed in the editor, stored as Doc.</summary>
+        HTM = Doc,
+        /// <summary>A .docx, as Doc.</summary>
+        Docx = Doc,
         Image,
         ZipJpgs
 
