@@ -17,6 +17,12 @@ public class EnumGeneral
         سری = 4
 
     }
+    /// <summary>The SendStatus of an outgoing letter: OK (5) once it went out by ECE.</summary>
+    public static class eLetter_SendStatus
+    {
+        public const byte OK = 5;
+    }
+
     public enum ePriority
     {
         عادی = 1,

@@ -572,18 +572,18 @@ Partial Public Class DabirAadi
     Protected Sub btnDel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDel.Click
         If lstAttach.SelectedIndex = -1 Then Exit Sub
         Dim AttachID As Long
-        If Not Long.TryParse(lstAttach.SelectedValue, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, AttachID) Then Exit Sub
+        If Not Long.TryParse(lstAttach.SelectedValue, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, AttachID) Then Exit Sub
         Dim OutputObj As Automation.Output = UserSession.outputObj
         Dim objOutAttachedFiles As Automation.Output_AttachedFiles = OutputObj.OutAttachedFiles
-        Automation.CSCode.DBManager.TableHandler.DeleteDatatableRowsByCondition(objOutAttachedFiles.dtOutAttachedFiles, String.Format("FileOutputAttachID = {0}", AttachID.ToString(Globalization.CultureInfo.InvariantCulture)))
+        Automation.CSCode.DBManager.TableHandler.DeleteDatatableRowsByCondition(objOutAttachedFiles.dtOutAttachedFiles, String.Format("FileOutputAttachID = {0}", AttachID.ToString(System.Globalization.CultureInfo.InvariantCulture)))
         lstAttach.Items.RemoveAt(lstAttach.SelectedIndex)
     End Sub
 
     Protected Sub btnShowAttach_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnShowAttach.ServerClick
         Dim OutputObj As Automation.Output = UserSession.outputObj
         Dim AttachID As Long
-        If Not lstAttach.SelectedValue = String.Empty AndAlso Long.TryParse(lstAttach.SelectedValue, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, AttachID) Then
-            Dim rows As DataRow() = OutputObj.OutAttachedFiles.dtOutAttachedFiles.Select(String.Format("FileOutputAttachID = {0}", AttachID.ToString(Globalization.CultureInfo.InvariantCulture)))
+        If Not lstAttach.SelectedValue = String.Empty AndAlso Long.TryParse(lstAttach.SelectedValue, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, AttachID) Then
+            Dim rows As DataRow() = OutputObj.OutAttachedFiles.dtOutAttachedFiles.Select(String.Format("FileOutputAttachID = {0}", AttachID.ToString(System.Globalization.CultureInfo.InvariantCulture)))
             Dim fileNmae As String = rows(0).Item("AttachedFileName").ToString
             Dim mfileByteArray() As Byte = CType(rows(0).Item("AttachedFile"), Byte())
             UserSession.tmpObject = mfileByteArray

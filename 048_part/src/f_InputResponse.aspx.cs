@@ -233,7 +233,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
         // An item value is read as code;database;kind. Kind "Out" opens the outgoing viewer and
         // anything else opens the incoming one.
         string[] strAtPayCode = Strings.Split(lstAtPay.Items[lstAtPay.SelectedIndex].Value, ";", -1, CompareMethod.Binary);
-        if (Strings.Compare(strAtPayCode[2], "Out", false) == 0)
+        if (Operators.CompareString(strAtPayCode[2], "Out", false) == 0)
         {
             Session["CallerParam"] = (strAtPayCode[0] + ";;OutgoingResponse.aspx;" + grdCartable.CurrentPageIndex.ToString());
             // The first five fields repeat the "gg" layout, so FillForm can parse ReturnParam the
@@ -311,7 +311,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
                     hdnShowMsg.Value = "1";
                 }
             }
-            if ((Strings.Compare(hdnShowMsg.Value, "1", false) == 0))
+            if ((Operators.CompareString(hdnShowMsg.Value, "1", false) == 0))
             {
                 grdCartable.SelectedIndexes.Clear();
                 MyMsg = "پیگیری یا پیگیریهای مورد نظر حذف شد";

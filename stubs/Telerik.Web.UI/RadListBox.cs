@@ -13,6 +13,8 @@ namespace Telerik.Web.UI
         public string Text { get; set; }
         public string Value { get; set; }
         public bool Checked { get; set; }
+        /// <summary>HTML attributes of the item (as a title), for this response only.</summary>
+        public AttributeCollection Attributes { get; } = new AttributeCollection(new StateBag());
     }
 
     public class RadListBoxItemCollection : List<RadListBoxItem>
@@ -35,6 +37,25 @@ namespace Telerik.Web.UI
         }
 
         public bool CheckBoxes { get; set; }
+
+        public object DataSource { get; set; }
+        public string DataTextField { get; set; }
+        public string DataValueField { get; set; }
+
+        /// <summary>The checked items.</summary>
+        public List<RadListBoxItem> CheckedItems
+        {
+            get { return items.FindAll(i => i.Checked); }
+        }
+
+        /// <summary>Replaces the items by the data source's rows.</summary>
+        public override void DataBind()
+        {
+            items.Clear();
+            System.Collections.IEnumerable rows = DataSource is System.ComponentModel.IListSource ? ((System.ComponentModel.IListSource)DataSource).GetList() : (System.Collections.IEnumerable)DataSource;
+            foreach (object row in rows)
+                items.Add(new RadListBoxItem { Text = DataBinder.GetPropertyValue(row, DataTextField, null), Value = DataBinder.GetPropertyValue(row, DataValueField, null) });
+        }
 
         public void ClearChecked()
         {
@@ -73,7 +94,7 @@ namespace Telerik.Web.UI
         {
             for (int i = 0; i < items.Count; i++)
             {
-                writer.Write("<label>");
+                writer.Write("<label title=\"" + HttpUtility.HtmlAttributeEncode(items[i].Attributes["title"] ?? "") + "\">");
                 if (CheckBoxes)
                     writer.Write("<input type=\"checkbox\" name=\"" + UniqueID + "$" + i + "\" value=\"" + HttpUtility.HtmlAttributeEncode(items[i].Value ?? "") + "\"" + (items[i].Checked ? " checked=\"checked\"" : "") + " /> ");
                 writer.WriteEncodedText(items[i].Text ?? "");

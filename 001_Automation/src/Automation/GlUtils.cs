@@ -351,6 +351,12 @@ namespace Automation
             return true;
         }
 
+        /// <summary>Shows a message in the master page's notification at the given place.</summary>
+        public static void ShowAlert(MasterPage master, string title, string text, NotificationPosition position, int width)
+        {
+            ShowMsg(master, title, text, width);
+        }
+
         /// <summary>Shows a message in the master page's notification (RadNotification1); a page without a master shows it in an alert.</summary>
         public static void ShowMsg(MasterPage master, string title, string text, int width)
         {
@@ -379,6 +385,11 @@ namespace Automation
         public static byte[] CnvFileToByteArray(string path)
         {
             return File.ReadAllBytes(path);
+        }
+
+        public static byte[] ConvertFileToByteArray(string path)
+        {
+            return CnvFileToByteArray(path);
         }
 
         /// <summary>Deletes the files that match the pattern; with AllDirectories the subfolders go too.</summary>

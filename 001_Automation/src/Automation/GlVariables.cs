@@ -62,6 +62,10 @@ namespace Automation
         /// <summary>An incoming letter may be registered without a page image.</summary>
         public static bool InputSabtWithoutImage { get; set; }
 
+        /// <summary>The date and number of the last letter the secretariat registered, for its receipt.</summary>
+        public static string Dateresid { get; set; }
+        public static string NoResid { get; set; }
+
         public static bool HourInLetter { get; set; }
         public static int DocDateDirection { get; set; }
 

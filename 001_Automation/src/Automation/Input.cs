@@ -44,6 +44,9 @@ namespace Automation
         public string Unit_Code { get; set; }
         public string TotalErjaCode { get; set; }
         public string ActivateDate { get; set; }
+        public string Text_Shape { get; set; }
+        /// <summary>Whether this copy is a copy (رونوشت) rather than the main letter.</summary>
+        public bool Roonevesht { get; set; }
 
         /// <summary>Whether the letter has a stored page image (MailInput).</summary>
         public bool MatnIsValid
@@ -133,6 +136,8 @@ namespace Automation
             TotalErjaCode = row["TotalErjaCode"].ToString();
             ActivateDate = row["ActivateDate"].ToString().Trim();
             DakheliOutPutShomSabt = row["DakheliOutPutShomSabt"].ToString().Trim();
+            Text_Shape = row["Text_Shape"].ToString().Trim();
+            Roonevesht = GlUtils.Cnv2Int(row["Roonevesht"]) == 1;
             SharheErjaIn = new Input_SharhErjaIn(SHOM_SABT, conn, trn, GIRANDE, SerialNo);
             InpAttachedFiles = new Input_AttachedFiles();
             InpMath = new Input_Matn { InpImageList = new System.Collections.Generic.List<byte[]>() };
@@ -163,8 +168,8 @@ namespace Automation
         {
             SerialNo = 1;
             USER_CODE = GlUtils.Cnv2Int(UserInfo.Code);
-            string sql = "insert into Input (" + string.Join(", ", Columns) + ", GIRANDE, LOCATION, SHOM_SABT, SerialNo, SABT_TIME, USER_CODE, MARK, MailRead, CHANGE, Roonevesht, Unit_Code, Erja_Code, Dakheli, TotalErjaCode, ActivateDate, DakheliOutPutShomSabt) values (@"
-                + string.Join(", @", Columns) + ", @GIRANDE, @LOCATION, @SHOM_SABT, 1, @SABT_TIME, @USER_CODE, 0, 0, 0, 0, @Unit_Code, @USER_CODE, @Dakheli, @TotalErjaCode, '', @DakheliOutPutShomSabt)";
+            string sql = "insert into Input (" + string.Join(", ", Columns) + ", GIRANDE, LOCATION, SHOM_SABT, SerialNo, SABT_TIME, USER_CODE, MARK, MailRead, CHANGE, Roonevesht, Unit_Code, Erja_Code, Dakheli, TotalErjaCode, ActivateDate, DakheliOutPutShomSabt, Text_Shape) values (@"
+                + string.Join(", @", Columns) + ", @GIRANDE, @LOCATION, @SHOM_SABT, 1, @SABT_TIME, @USER_CODE, 0, 0, 0, @Roonevesht, @Unit_Code, @USER_CODE, @Dakheli, @TotalErjaCode, '', @DakheliOutPutShomSabt, @Text_Shape)";
             using (SqlCommand command = new SqlCommand(sql, conn, trn))
             {
                 AddFields(command);
@@ -175,6 +180,8 @@ namespace Automation
                 command.Parameters.AddWithValue("@Dakheli", Dakheli ?? "0");
                 command.Parameters.AddWithValue("@TotalErjaCode", TotalErjaCode ?? "");
                 command.Parameters.AddWithValue("@DakheliOutPutShomSabt", DakheliOutPutShomSabt ?? "");
+                command.Parameters.AddWithValue("@Roonevesht", Roonevesht);
+                command.Parameters.AddWithValue("@Text_Shape", Text_Shape ?? "");
                 command.ExecuteNonQuery();
             }
         }

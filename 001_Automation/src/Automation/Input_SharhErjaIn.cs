@@ -22,6 +22,14 @@ namespace Automation
             SerialNo = 1;
         }
 
+        /// <summary>A new note for that copy of the letter.</summary>
+        public Input_SharhErjaIn(Input Inp) : this()
+        {
+            SHOM_SABT = Inp.SHOM_SABT;
+            Girande = Inp.GIRANDE;
+            SerialNo = Inp.SerialNo;
+        }
+
         public Input_SharhErjaIn(string ShomSabt, SqlConnection Conn, SqlTransaction trn, int Girande, int SerialNo)
         {
             SHOM_SABT = ShomSabt;

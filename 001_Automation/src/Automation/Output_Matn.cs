@@ -70,6 +70,12 @@ namespace Automation
             }
         }
 
+        /// <summary>Whether the letter has a text (a stored document or image of some size).</summary>
+        public bool MatnIsValid
+        {
+            get { return matn != null && matn.Length >= 10; }
+        }
+
         /// <summary>The pages of a scanned text: the image, or each image of the zip.</summary>
         public System.Collections.Generic.List<byte[]> OutpImageList
         {

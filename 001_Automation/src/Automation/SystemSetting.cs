@@ -1,3 +1,4 @@
+using System;
 using System.Data.SqlClient;
 
 namespace Automation
@@ -19,6 +20,12 @@ namespace Automation
         public eAuthentication Receive_Authentication { get; set; }
         public eInteractionType Receive_InteractionType { get; set; }
         public eProtocol Receive_Protocol { get; set; }
+
+        /// <summary>The slogan printed on outgoing letters, as the setup page stores it.</summary>
+        public string OutputSlogan
+        {
+            get { return Convert.ToString(GlUtils.ExecuteScalar("select OutputSlogan from SystemSettings", UserSession.SecurityConnectionString)); }
+        }
 
         /// <summary>Writes the mail settings to the row, which is added when there is none yet.</summary>
         public void Update()

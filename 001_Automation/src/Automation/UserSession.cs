@@ -263,6 +263,27 @@ namespace Automation
             set { Session["outputObj"] = value; }
         }
 
+        /// <summary>The outgoing letter as it was loaded, before the user's edits.</summary>
+        public static Output outputObj_Old
+        {
+            get { return (Output)Session["outputObj_Old"]; }
+            set { Session["outputObj_Old"] = value; }
+        }
+
+        /// <summary>The mail (its receivers and subject) a letter is to be sent by.</summary>
+        public static Email_Send emailToSendObj
+        {
+            get { return (Email_Send)Session["emailToSendObj"]; }
+            set { Session["emailToSendObj"] = value; }
+        }
+
+        /// <summary>The ECE description of the letter to send.</summary>
+        public static SendXML sendXmlObj
+        {
+            get { return (SendXML)Session["sendXmlObj"]; }
+            set { Session["sendXmlObj"] = value; }
+        }
+
         public static object MatnError
         {
             get { return Session["MatnError"]; }

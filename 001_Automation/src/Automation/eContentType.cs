@@ -17,6 +17,14 @@ namespace Automation
 
         pdf,
 
-        text
+        text,
+        Jpeg = jpeg,
+        Tif = tiff,
+        /// <summary>A letter's page image (TIFF).</summary>
+        Image = tiff,
+        Png = png,
+        Word = msword,
+        Pdf = pdf,
+        Txt = text
     }
 }

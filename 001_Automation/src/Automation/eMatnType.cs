@@ -14,6 +14,8 @@ namespace Automation
         HTM = Doc,
         /// <summary>A .docx, as Doc.</summary>
         Docx = Doc,
+        /// <summary>A text document, as Doc.</summary>
+        Text = Doc,
         Image,
         ZipJpgs
 

@@ -9,6 +9,10 @@ namespace Automation
 
         Copy,
 
-        Refer
+        Refer,
+        /// <summary>A main receiver of a letter sent by ECE.</summary>
+        ToPublic = Origin,
+        /// <summary>A receiver of a copy of a letter sent by ECE.</summary>
+        AndCc = Copy
     }
 }

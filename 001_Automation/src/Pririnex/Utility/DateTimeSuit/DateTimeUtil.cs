@@ -48,6 +48,28 @@ namespace Pririnex.Utility.DateTimeSuit
             return year >= 1 && year <= 9378 && month >= 1 && month <= 12 && day >= 1 && day <= calendar.GetDaysInMonth(year, month);
         }
 
+        /// <summary>"14:05:30" gives "14"; GetMinute "05", GetSecond "30".</summary>
+        public static string GetHour(string time)
+        {
+            return TimePart(time, 0);
+        }
+
+        public static string GetMinute(string time)
+        {
+            return TimePart(time, 1);
+        }
+
+        public static string GetSecond(string time)
+        {
+            return TimePart(time, 2);
+        }
+
+        private static string TimePart(string time, int index)
+        {
+            string[] parts = (time ?? "").Trim().Split(':');
+            return parts.Length > index ? parts[index] : "0";
+        }
+
         /// <summary>"1403/09/25" gives "09".</summary>
         public static string GetMonth(string date)
         {
