@@ -43,4 +43,5 @@
     <telerik:RadButton ID="btnGetPicture" runat="server" Text="اسکن" OnClick="btnScan_Click" />
     <telerik:RadButton ID="btnSave" runat="server" Text="ثبت" OnClick="btnSave_Click" />
     <telerik:RadButton ID="btnFreeNo" runat="server" Text="شماره آزاد" OnClick="btnFreeNo_Click" />
+    <telerik:RadButton ID="btnReceiveECE" runat="server" Text="دریافت ECE" OnClientClick="window.open('ReceiveECE.aspx'); return false;" />
 </asp:Content>

@@ -28,6 +28,10 @@
                     <a href="NotFinished.aspx?ID=ESLAHI='1'" target="ifContent">نامه های اصلاحی</a>
                     <a href="pOutputCartable.aspx" target="ifContent">کارتابل امضا</a>
                     <a href="pSarbarg.aspx" target="ifContent">سربرگ ها</a>
+                    <a href="DabirAadi.aspx" target="ifContent">ثبت نامه صادره</a>
+                    <a href="pPrintAndSendLetter.aspx" target="ifContent">چاپ و ارسال نامه صادره</a>
+                    <a href="pRooneveshteSadere.aspx" target="ifContent">رونوشت های صادره</a>
+                    <a href="OutgoingResponse.aspx" target="ifContent">پاسخ نامه های صادره</a>
                     <a href="pPaygiriCartable.aspx" target="ifContent">کارتابل پیگیری</a>
                     <a href="ptimecartable.aspx" target="ifContent">پیگیری های دیگران</a>
                     <a href="pAzTarafCartable.aspx" target="ifContent">ارجاع های جانشین</a>

@@ -213,6 +213,7 @@ public partial class pInputForm : System.Web.UI.Page
                 dtRow["FileInputID"] = cnt;
                 dtRow["FileName"] = cnt + "." + att["Extension"].ToString();
                 dtRow["FileImage"] = Convert.FromBase64String(att["Attachment_Text"].ToString());
+                dtRow["KarbarCode"] = objInp.USER_CODE;
 
                 lstAttach.Items.Add(dtRow["FileName"].ToString());
                 lstAttach.Items[lstAttach.Items.Count - 1].Value = dtRow["FileInputID"].ToString();
@@ -552,6 +553,7 @@ public partial class pInputForm : System.Web.UI.Page
                     obj.Shom_Atfi = lstAtfi.Items[i].Text;
                     obj.Date_Atfi = lstAtfi.Items[i].Value;
                     obj.Insert( _connection, trn);
+                    Output.SetResponsed(obj.Shom_Atfi, _connection, trn);
                 }
 
                 for (int i = 0; i < lstPayro.Items.Count; i++)

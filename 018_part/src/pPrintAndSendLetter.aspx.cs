@@ -244,7 +244,7 @@ public partial class pPrintAndSendLetter : System.Web.UI.Page
 
         #region mMail config
         Email_Send mMail = new Email_Send();// this is not used by members , only for save tolist and cclist and other property.members is used
-        mMail.Subject = GlVariables.CustomerInfo.OrganizationName.ToString() + " - " + outP.MOZOU;
+        mMail.Subject = GlVariables.CustomerInfo.OrganizationName + " - " + outP.MOZOU;
         mMail.Text = mMail.Subject;
         #endregion
 

@@ -711,6 +711,7 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
                             attachment.AttachedFile = content;
                             attachment.Insert(connection, transaction);
                             output.OutAttachedFiles = new Output_AttachedFiles(output.TYPE_CODE, output.TYPE_DATE, output.TYPE_TIME, connection, transaction);
+                            lstAttach.Items[lstAttach.Items.Count - 1].Value = output.OutAttachedFiles.dtOutAttachedFiles.Compute("MAX(FileOutputAttachID)", "").ToString();
                             output.SetSharhErja_Output("فایل پیوست توسط این کاربر اضافه شد", "اصلاح", connection, transaction, null);
                             UserSession.outputObj = output;
                             transaction.Commit();

@@ -404,6 +404,7 @@ Partial Public Class DabirAadi
                         objGirande.Roonevesht = True
                         objGirande.Insert(conn, MyTrans, 15)
                         If objGirande.Dakheli Then InsertToInput(conn, MyTrans, ReciverCode(0), lstReciveRoo.Items(iReciveRoo).Text, "1")
+                        If objGirande.Dakheli Then Call New Automation.Output_RooneveshteSadere(OutputObj) With {.signerCode = ReciverCode(0)}.Insert(conn, MyTrans)
                     Next
                     OutputObj.EMZA_CODE = GlUtils.Cnv2Int(txtKarbarCode.Text)
                     OutputObj.EMZA_DATE = SabtDate

@@ -162,6 +162,10 @@ Public Class Management
 
         MyCommand.CommandText = "CREATE TABLE [dbo].[OutgoingLog] ([Serial] [bigint] IDENTITY (1, 1) NOT NULL ,[NameDabirkhane] [varchar] (50) COLLATE Arabic_CI_AS NOT NULL ,[DatabaseName] [varchar] (100) COLLATE Arabic_CI_AS NOT NULL ,[Year] [varchar] (4) COLLATE Arabic_CI_AS NOT NULL ,[shomareSabt] [nvarchar] (50) COLLATE Arabic_CI_AS NOT NULL ,[ZamaneType] [nvarchar] (8) COLLATE Arabic_CI_AS NOT NULL ,[TarikheType] [nvarchar] (10) COLLATE Arabic_CI_AS NOT NULL ,[KodeTypeKonande] [int] NOT NULL ,) ON [PRIMARY]"
         MyCommand.ExecuteNonQuery()
+        MyCommand.CommandText = "CREATE TABLE [dbo].[Received_ECE] ([eID] [int] IDENTITY (1, 1) NOT NULL primary key ,[eDate] [nvarchar] (10) NULL ,[eTime] [nvarchar] (8) NULL ,[eFrom_Name] [nvarchar] (200) NULL ,[eFrom_Add] [nvarchar] (200) NULL ,[eSubject] [nvarchar] (400) NULL ,[eText] [ntext] NULL ,[eRegistred] [nvarchar] (10) NULL ,[eAttachFiles] [nvarchar] (400) NULL ) ON [PRIMARY]"
+        MyCommand.ExecuteNonQuery()
+        MyCommand.CommandText = "CREATE TABLE [dbo].[Sent_ECE] ([ID] [bigint] NOT NULL ,[ShomSabt] [nvarchar] (50) NULL ,[ReceiverCode] [int] NULL ,[ReceiveType] [tinyint] NULL ,[InOut] [tinyint] NULL ) ON [PRIMARY]"
+        MyCommand.ExecuteNonQuery()
 
         MyCommand.CommandText = "ALTER TABLE  TELTERA_Posts  ADD  StartShow  datetime  DEFAULT  ''  with  values"
         MyCommand.ExecuteNonQuery()

@@ -220,8 +220,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
         strSql = ("update Output set MailRead = 1  " + TmpCondition);
         Automation.GlUtils.ExecuteNonQuery(strSql, Conversions.ToString(Session["ConnStr"]));
 
-        // noe_name is never assigned in the code shown, so the text inserted here is whatever that
-        // field holds at this point.
+        noe_name = Conversions.ToString(Automation.GlUtils.ExecuteScalar("select NOE_NAME from Output" + TmpCondition, UserSession.ConnStr));
         strSql = "select dscr from typemail where code=" + noe_name;
         lTypeMail.Text = Conversions.ToString(Automation.GlUtils.ExecuteScalar(strSql, UserSession.ConnStr));
 

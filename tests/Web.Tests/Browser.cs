@@ -318,6 +318,17 @@ namespace Web.Tests
             return Click(button, "x", "lstSignersViewState", signers, "lstReciveViewState", "کاربر ارشد|0|1;", "txtSubject", subject);
         }
 
+        /// <summary>Opens DabirAadi (outgoing registration) with a new letterhead picked and its text saved by the editor.</summary>
+        public void NewOutgoingLetter(string name)
+        {
+            string paper = NewLetterhead("سربرگ " + name);
+            Get("DabirAadi.aspx");
+            Post(new Dictionary<string, string> { { "__EVENTTARGET", Content("lstPaper") }, { Content("lstPaper"), paper } });
+            Assert.Contains("DabirAadiWordContainer.aspx", Html);
+            SaveFromEditor("DabirAadiWordContainer.aspx", Docx("@Shomare " + name + " @Emza"));
+            // A letter is keyed by its typist and the second it was registered in.
+            System.Threading.Thread.Sleep(1100);
+        }
         /// <summary>This year's test secretariat, which EnsureSecretariat makes.</summary>
         public static readonly string Database = "WEBTEST_" + Automation.DateTimeSuit.PersianDate.Now.Year;
 

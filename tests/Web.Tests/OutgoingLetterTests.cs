@@ -5,13 +5,13 @@ using Xunit;
 
 namespace Web.Tests
 {
-    /// <summary>Letterheads (020, 054) and the sign cycle in the letter viewer (028, 029).</summary>
+    /// <summary>Letterheads (020, 054), the sign cycle in the letter viewer (028, 029) and the replies to signed letters (048).</summary>
     public class OutgoingLetterTests
     {
         static OutgoingLetterTests()
         {
             Browser.EnsureSecretariat();
-            Browser.GrantAdmin("LQY");
+            Browser.GrantAdmin("BLQY");
         }
 
         static object Db(string sql)
@@ -123,6 +123,47 @@ namespace Web.Tests
             admin.Get("NotFinished.aspx?ID=ESLAHI='1'");
             Assert.Contains("<caption>تایپ نامه های اصلاحی</caption>", admin.Html);
             Assert.NotNull(admin.Row(subject));
+        }
+
+        [Fact]
+        public void AnIncomingReplyMarksTheSignedLetterWhichItsSignerSeesReadsAndClears()
+        {
+            string signer = "p" + Unique();
+            string code = Browser.CreateUser(signer, "pw", "VY");
+            Browser admin = new Browser();
+            admin.LogIn();
+            string subject = "پاسخ " + signer;
+            admin.ComposeLetter(admin.NewLetterhead("سربرگ " + signer), subject, "امضا|" + code + ";", "btnSave");
+            OpenToSign(signer, subject).Post(new Dictionary<string, string> { { "btnSign", "x" } });
+            string where = " where MOZOU = N'" + subject + "'";
+            // Numbering a signed letter is a secretariat step that is not in this tree: it gets a number
+            // the secretariat's "شماره آزاد" (039) reserves, set here directly.
+            admin.Get("DabirAadi.aspx");
+            admin.Click("btnFreeNo", "x");
+            string number = Regex.Match(admin.Message(), "شماره آزاد (\\d+)ثبت شد").Groups[1].Value;
+            Db("update Output set SHOM_SABT = '" + number + "', SABT_DATE = TYPE_DATE" + where);
+            string[] date = Db("select SABT_DATE from Output" + where).ToString().Split('/');
+
+            admin.Get("pInputForm.aspx");
+            admin.Upload("SabteVarede.aspx", "page", "page.jpg", Browser.ScannedPage());
+            admin.Click("btnAddAtfi", "x", "txtShomAtfi", number, "txtAtfiYear", date[0], "txtAtfiMonth", date[1], "txtAtfiDay", date[2]);
+            admin.Click("btnSave", "x", "txtInpSenderOrganization", "پاسخ دهنده", "txtSubject", "پاسخ به " + number, "lstKarbarViewState", "کاربر ارشد|0;");
+            Assert.Matches("با شماره < \\d+ >ثبت شد", admin.Message());
+            Assert.Equal(3, Convert.ToInt32(Db("select ResponseFlag from Output" + where)));
+
+            Browser b = new Browser();
+            b.LogIn(signer, "pw");
+            b.Get("OutgoingResponse.aspx");
+            Assert.Contains(">پاسخ داده شده<", b.Row(number));
+            b.Click("btnDelPaygiri", "x");
+            Assert.Equal("موردی انتخاب نشده", b.Message());
+            b.PostRowLink(number);
+            Assert.Equal(true, Db("select MailRead from Output" + where));
+            b.Click("btnDelPaygiri", "x", b.RowControl(number, "chkSelect").Replace(Browser.Content(""), ""), "on");
+            Assert.Equal("پیگیری یا پیگیریهای مورد نظر حذف شد", b.Message());
+            Assert.Equal(0, Convert.ToInt32(Db("select ResponseFlag from Output" + where)));
+            b.Get("OutgoingResponse.aspx");
+            Assert.Null(b.Row(number));
         }
 
         [Fact]

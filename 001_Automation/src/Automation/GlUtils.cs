@@ -377,8 +377,10 @@ namespace Automation
 
         #region Files
 
+        /// <summary>Writes the bytes to the file, making its folder when missing.</summary>
         public static void CnvByteArrrayToFile(string path, byte[] content)
         {
+            Directory.CreateDirectory(path.Substring(0, path.LastIndexOfAny(new[] { '\\', '/' })));
             File.WriteAllBytes(path, content);
         }
 

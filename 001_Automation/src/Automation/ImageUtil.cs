@@ -301,11 +301,10 @@ namespace Automation
 
         /// <summary>
         /// Same as the byte-array overload, but the page files go next to fileName itself.
-        /// Image.FromFile keeps the TIFF locked until the using block ends.
         /// </summary>
         public static string[] CnvTiffToJpeg(string fileName)
         {
-            using (Image i2 = Image.FromFile(fileName))
+            using (Image i2 = Image.FromStream(new MemoryStream(File.ReadAllBytes(fileName))))
             {
                 FrameDimension frameDimensions = new FrameDimension(i2.FrameDimensionsList[0]);
                 int numberOfFrames = i2.GetFrameCount(frameDimensions);
@@ -322,7 +321,7 @@ namespace Automation
                         {
                             graph.DrawImage(copiedBitmap, 0, 0, tempImage.Width, tempImage.Height);
                         }
-                        tempImage.Save(theFrameName[frame], ImageFormat.Jpeg);
+                        using (FileStream jpeg = File.Create(theFrameName[frame])) tempImage.Save(jpeg, ImageFormat.Jpeg);
                     }
                 }
                 return theFrameName;

@@ -19,7 +19,7 @@ namespace Automation
         {
         }
 
-        /// <summary>Reads the organisation from the user's database; an unknown code leaves the fields empty.</summary>
+        /// <summary>Reads the organisation from the user's database; an unknown code (an internal receiver) throws, as its callers expect.</summary>
         public OrgDefine(int code)
         {
             using (SqlConnection conn = new SqlConnection(UserSession.ConnStr))
@@ -29,7 +29,7 @@ namespace Automation
                 conn.Open();
                 using (SqlDataReader reader = cmd.ExecuteReader())
                 {
-                    if (!reader.Read()) return;
+                    if (!reader.Read()) throw new ArgumentException("No organisation with code " + code);
                     Code = Convert.ToInt32(reader["code"]);
                     Name = reader["sazman"].ToString();
                     Address = reader["address"].ToString();

@@ -92,12 +92,13 @@ namespace Pririnex.Utility.DateTimeSuit
             return year.Length >= 4 ? year : now.Substring(0, 4 - year.Length) + year;
         }
 
-        /// <summary>Puts the year (four digits with fullYear, else two), month and day of yyyy/mm/dd in their boxes.</summary>
+        /// <summary>Puts the year (four digits with fullYear, else two), month and day of yyyy/mm/dd (empty: today, as a new letter's registration date) in their boxes.</summary>
         public static void Date_SetControls(ref System.Web.UI.WebControls.TextBox year, ref System.Web.UI.WebControls.TextBox month, ref System.Web.UI.WebControls.TextBox day, string date, bool fullYear)
         {
-            year.Text = string.IsNullOrEmpty(date) ? string.Empty : fullYear ? GetYear(date) : GetYear(date).Substring(2);
-            month.Text = string.IsNullOrEmpty(date) ? string.Empty : GetMonth(date);
-            day.Text = string.IsNullOrEmpty(date) ? string.Empty : GetDay(date);
+            if (string.IsNullOrEmpty(date)) date = GetCurrentFarsiDate();
+            year.Text = fullYear ? GetYear(date) : GetYear(date).Substring(2);
+            month.Text = GetMonth(date);
+            day.Text = GetDay(date);
         }
 
         /// <summary>Today as yyyy/mm/dd in the Persian calendar.</summary>

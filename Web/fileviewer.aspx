@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="true" CodeFile="fileviewer.aspx.cs" Inherits="fileViewer" %>
+<%@ Page Language="C#" AutoEventWireup="true" Inherits="fileViewer" %>
 
 <!DOCTYPE html>
 <html xmlns="http://www.w3.org/1999/xhtml">

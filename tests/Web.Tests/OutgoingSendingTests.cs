@@ -1,0 +1,171 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Web.Tests
+{
+    /// <summary>Printing and sending a registered outgoing letter (018, 030) by e-mail and ECE, and the ECE intake of incoming letters (015).</summary>
+    public class OutgoingSendingTests
+    {
+        static OutgoingSendingTests()
+        {
+            Browser.EnsureSecretariat();
+            Browser.GrantAdmin("ABCY");
+        }
+
+        static readonly string Maildir = Path.Combine(Environment.GetEnvironmentVariable("DATA_DIR")
+            ?? Path.Combine(Path.GetDirectoryName(typeof(Browser).Assembly.Location), "..", "..", "..", "..", ".data", "db"), "mail", "Maildir");
+
+        static string Unique()
+        {
+            return DateTime.Now.ToString("HHmmssfff");
+        }
+
+        /// <summary>Points the mail settings (022) at this machine's mail servers, receiving by the protocol given.</summary>
+        static void MailSettings(Browser b, string protocol)
+        {
+            b.Get("pSystemSetting.aspx");
+            b.Click("btnTaeed", "x", "txtSend_HostName", "127.0.0.1", "txtSendPortNumber", Environment.GetEnvironmentVariable("SMTP_PORT") ?? "2525",
+                "txtSendEmailAdd", "dabir@localhost", "txtSendEmailPass", "dabir", "cmbSendAuthentication", "None", "cmbSendIntractionType", "Plain",
+                "txtRecvHostName", "127.0.0.1", "txtRecvPortNumber", Environment.GetEnvironmentVariable("POP3_PORT") ?? "1110", "txtRecvEmailAdd", "dabir@localhost",
+                "txtRecvEmailPass", "dabir", "cmbRecvAuthentication", "None", "cmbRecvIntractionType", "Plain", "cmbRecvProtocol", protocol);
+            Assert.Equal("ثبت شد", b.Message());
+        }
+
+        /// <summary>Registers a letter with an attached file to an organisation (051) with this machine's address, or to the receiver given, in DabirAadi; pPrintAndSendLetter is open on it. Returns its number.</summary>
+        static string RegisterToOrganisation(Browser b, string subject, string receiver = null)
+        {
+            string signer = Browser.CreateUser("e" + Unique(), "pw", "V");
+            if (receiver == null)
+            {
+                b.Get("OrgDef.aspx");
+                b.Click("btnTaeed", "x", "txtCode", "", "txtName", "سازمان " + subject, "txtEmail", "dabir@localhost");
+                receiver = "سازمان " + subject + "|" + Browser.Scalar(Browser.Database, "select code from j_sazman where sazman = N'سازمان " + subject + "'") + "|0;";
+            }
+            b.NewOutgoingLetter(subject);
+            b.PostFile(new Dictionary<string, string> { { Browser.Content("btnAttach"), "x" } }, Browser.Content("FilePayvast"), "attached.txt", System.Text.Encoding.UTF8.GetBytes("پیوست " + subject));
+            Assert.Equal("الحاق شد", b.Message());
+            b.Click("btnUplod", "x", "txtKarbarCode", signer, "txtSubject", subject, "txtKeyword", "ece", "lstReciveViewState", receiver);
+            string number = Regex.Match(b.Url, "pPrintAndSendLetter.aspx\\?ID=(\\d+)$").Groups[1].Value;
+            Assert.NotEqual("", number);
+            Assert.Contains("attached.txt", b.Html);
+            return number;
+        }
+
+        /// <summary>Sends the letter open in pPrintAndSendLetter, with its attachment, to its checked first receiver through WordContainerOutPrint, as TIFF (1) or ECE (2).</summary>
+        static void Send(Browser b, string sendType)
+        {
+            b.Click("btnSend_ECE", "x", "lstGirande$0", Box(b, "lstGirande$0"), "chkListAttached$0", Box(b, "chkListAttached$0"));
+            Assert.True(b.Html.Contains("WordContainerOutPrint.aspx?ID=email|pPrintAndSendLetter"), b.Message());
+            b.Get("WordContainerOutPrint.aspx?ID=email|pPrintAndSendLetter");
+            b.Post(new Dictionary<string, string> { { "btnSend_ECE", "x" }, { "rdoList_SendType", sendType } });
+            Assert.True(b.Html.Contains("ارسال ایمیل با موفقیت انجام شد"), b.Html);
+        }
+
+        /// <summary>The value a browser sends for the check box when it is checked.</summary>
+        static string Box(Browser b, string name)
+        {
+            return Regex.Match(b.Html, "name=\"" + Regex.Escape(Browser.Content(name)) + "\" value=\"([^\"]*)\"").Groups[1].Value;
+        }
+
+        static string NewestMail()
+        {
+            return File.ReadAllText(new DirectoryInfo(Path.Combine(Maildir, "new")).GetFiles().OrderBy(f => f.LastWriteTimeUtc).Last().FullName);
+        }
+
+        /// <summary>Runs the ECE intake from pInputForm, picks the letter of the subject and brings it into the form.</summary>
+        static void Receive(Browser b, string subject)
+        {
+            b.Get("pInputForm.aspx");
+            Assert.Contains("ReceiveECE.aspx", b.Html);
+            b.Get("ReceiveECE.aspx");
+            Match item = Regex.Match(b.Html, "<option value=\"(\\d+)\">[^<]*" + subject + "</option>");
+            Assert.True(item.Success, b.Html);
+            b.Post(new Dictionary<string, string> { { "lstReceived", item.Groups[1].Value }, { "btnSelect", "x" } });
+            Assert.Contains("window.opener.__doPostBack('btnReceiveECE', 'true')", b.Html);
+            b.Get("pInputForm.aspx");
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", "btnReceiveECE" }, { "__EVENTARGUMENT", "true" } });
+        }
+
+        [Fact]
+        public void ARegisteredLetterIsSentByEceAndReceivedBackByPop3()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            MailSettings(b, "POP3");
+            string subject = "ECE " + Unique();
+            string number = RegisterToOrganisation(b, subject);
+            Assert.Equal("با شماره <" + number + ">ثبت شد", b.Message());
+            b.Click("btnPrint", "x", "lstGirande$0", Box(b, "lstGirande$0"));
+            Assert.Contains("WordContainerOutPrint.aspx?ID=print|pPrintAndSendLetter", b.Html);
+
+            Send(b, "2");
+            Assert.Equal(5, Convert.ToInt32(Browser.Scalar(Browser.Database, "select SendStatus from Output where SHOM_SABT = '" + number + "'")));
+            string mail = NewestMail();
+            Assert.Contains("X-ECE_SEND: 1.01", mail);
+            Assert.Contains("ECE.xml", mail);
+
+            Receive(b, subject);
+            Assert.Equal(number, b.Value("txtShomMail"));
+            Assert.Equal(subject, b.Value("txtSubject"));
+            b.Click("btnSave", "x", "txtInpSenderOrganization", "سازمان " + subject, "lstKarbarViewState", "کاربر ارشد|0;");
+            Assert.Matches("با شماره < \\d+ >ثبت شد", b.Message());
+            Assert.Equal(0, Browser.Scalar("CommonPDabir", "select count(*) from Received_ECE where eSubject like N'%" + subject + "'"));
+        }
+
+        [Fact]
+        public void ALetterIsSentAsAnImageAndAnEceLetterIsReadByImap()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            MailSettings(b, "IMAP");
+            string subject = "TIFF " + Unique();
+            RegisterToOrganisation(b, subject);
+            Send(b, "1");
+            Assert.Contains("f_.tiff", NewestMail());
+
+            subject = "IMAP " + Unique();
+            string number = RegisterToOrganisation(b, subject);
+            Send(b, "2");
+            Receive(b, subject);
+            Assert.Equal(number, b.Value("txtShomMail"));
+        }
+
+        [Fact]
+        public void AnAttachmentIsShownByTheFileViewers()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            b.NewOutgoingLetter("پیوست " + Unique());
+            byte[] content = System.Text.Encoding.UTF8.GetBytes("متن پیوست");
+            b.PostFile(new Dictionary<string, string> { { Browser.Content("btnAttach"), "x" } }, Browser.Content("FilePayvast"), "shown.txt", content);
+            b.Click("btnShowAttach", "x", "lstAttach", "1");
+            Assert.Contains("pFileViewer.aspx?ID=shown.txt", b.Html);
+            Assert.Equal(content, b.GetBytes("pFileViewer.aspx?ID=shown.txt"));
+            b.Get("fileviewer.aspx");
+            Assert.Equal("متن پیوست", b.Post(new Dictionary<string, string> { { "Button1", "View" } }));
+        }
+
+        [Fact]
+        public void PrintAndSendRefuseAMissingLetterReceiverOrAddress()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            b.Get("pPrintAndSendLetter.aspx");
+            b.Click("btnSearch.x", "1", "btnSearch.y", "1", "txtShom_Sabt", "");
+            Assert.Equal("شماره ثبت وارد نشده است", b.Message());
+            b.Click("btnSearch.x", "1", "btnSearch.y", "1", "txtShom_Sabt", "987654");
+            Assert.NotNull(b.Message());
+            Assert.Contains("نامه مورد نظر وجود ندارد", b.Html);
+
+            string number = RegisterToOrganisation(b, "بی نشانی " + Unique(), "کاربر ارشد|0|1;");
+            b.Click("btnPrint", "x");
+            Assert.Equal("هیچ گیرنده و یا رونوشتی انتخاب نشده است", b.Message());
+            b.Click("btnSend_ECE", "x", "lstGirande$0", Box(b, "lstGirande$0"));
+            Assert.Equal("هیچیک از گیرنده ها و یا رونوشتها آدرس ایمیل ندارد", b.Message());
+        }
+    }
+}
