@@ -101,6 +101,12 @@ namespace Web.Tests
             Assert.Equal("با شماره <" + number + ">ثبت شد", b.Message());
             b.Click("btnPrint", "x", "lstGirande$0", Box(b, "lstGirande$0"));
             Assert.Contains("WordContainerOutPrint.aspx?ID=print|pPrintAndSendLetter", b.Html);
+            b.Get("WordContainerOutPrint.aspx?ID=print|pPrintAndSendLetter");
+            b.Post(new Dictionary<string, string> { { "btnChange", "x" } });
+            byte[] text = Browser.Docx("@Shomare متن چاپی @Emza");
+            b.SaveFromEditor("WordContainerOutPrint.aspx", text);
+            Assert.Equal(text.Length, ((byte[])Browser.Scalar(Browser.Database, "select m.matn from Matn m, Output o where o.SHOM_SABT = '" + number + "' and m.type_code = o.TYPE_CODE and m.type_date = o.TYPE_DATE and m.type_time = o.TYPE_TIME")).Length);
+            b.Get("pPrintAndSendLetter.aspx?ID=" + number);
 
             Send(b, "2");
             Assert.Equal(5, Convert.ToInt32(Browser.Scalar(Browser.Database, "select SendStatus from Output where SHOM_SABT = '" + number + "'")));
