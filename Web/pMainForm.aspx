@@ -38,6 +38,8 @@
                     <a href="Paircarable.aspx" target="ifContent">بایگانی شخصی</a>
                     <a href="printforinput.aspx" target="ifContent">چاپ نامه وارده</a>
                     <a href="pinputlog.aspx" target="ifContent">سابقه ارجاع نامه وارده</a>
+                    <a href="pUserReports.aspx" target="ifContent">گزارش عملکرد کاربران</a>
+                    <a href="ReportPanel.aspx?reportname=DabAmar" target="ifContent">آمار دبیرخانه</a>
                     <a href="UsersDef.aspx" target="ifContent">کاربران</a>
                     <a href="TreeOrganization.aspx" target="ifContent">نمودار سازمانی</a>
                     <a href="OrgDef.aspx" target="ifContent">سازمان ها</a>

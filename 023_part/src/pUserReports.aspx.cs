@@ -663,11 +663,11 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
     object GetCnt_OutCart(string Code)
     {
         string user_filter = string.Format(" output.emza_code=j_karbar.code " +
-                                           " AND  tamam='1' AND eslahi='0' AND z.emza=0 " +
+                                           " AND  tamam='1' AND eslahi='0' AND output.emza=0 " +
                                            " and (select top 1  " +
-                                           " SignerCode  from  ParafTable  where Sign = '0' and (Type_Code = output.type_code) and (Type_Date = output.type_date) and (Type_Time = output.type_time)", Code);
+                                           " SignerCode  from  ParafTable  where Sign = '0' and (Type_Code = output.type_code) and (Type_Date = output.type_date) and (Type_Time = output.type_time)) = {0}", GlUtils.Cnv2Int(Code));
 
-        string QueryCount_InpCart = @"select count (*) from  from output, j_karbar  WHERE " + user_filter;
+        string QueryCount_InpCart = @"select count (*) from output, j_karbar  WHERE " + user_filter;
 
         return GlUtils.Cnv2Int(GlUtils.ExecuteScalar(QueryCount_InpCart, Session["ConnStr"].ToString()));
 

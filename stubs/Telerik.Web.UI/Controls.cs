@@ -62,4 +62,9 @@ namespace Telerik.Web.UI
     public class RadButton : Button
     {
     }
+
+    /// <summary>A text box.</summary>
+    public class RadTextBox : TextBox
+    {
+    }
 }

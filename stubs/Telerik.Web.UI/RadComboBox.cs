@@ -117,6 +117,12 @@ namespace Telerik.Web.UI
             get { return SelectedIndex < 0 ? null : items[SelectedIndex]; }
         }
 
+        /// <summary>The selected item's text.</summary>
+        public string Text
+        {
+            get { return SelectedItem == null ? string.Empty : SelectedItem.Text; }
+        }
+
         /// <summary>The selected item's value; setting it selects the item with that value, if any.</summary>
         public string SelectedValue
         {

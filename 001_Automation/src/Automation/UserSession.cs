@@ -242,6 +242,13 @@ namespace Automation
             set { Session["tmpDataTable"] = value; }
         }
 
+        /// <summary>The title of the report that pReportViewer shows.</summary>
+        public static string tmpReportTitle
+        {
+            get { return Text("tmpReportTitle"); }
+            set { Session["tmpReportTitle"] = value; }
+        }
+
         /// <summary>For an internal letter, the number of the outgoing letter it was made from.</summary>
         public static string pWordForm_TDakheliOutputShomSabt
         {

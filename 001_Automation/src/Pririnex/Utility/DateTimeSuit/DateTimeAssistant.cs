@@ -38,5 +38,11 @@ namespace Pririnex.Utility.DateTimeSuit
             string[] parts = datePart.Split(seperatorChar);
             return int.Parse(parts[0]) * 10000 + int.Parse(parts[1]) * 100 + int.Parse(parts[2]);
         }
+
+        /// <summary>The days from the date from to the date to (both yyyy/mm/dd, Persian).</summary>
+        public static int SubtractDates(string to, string from)
+        {
+            return (int)(DateTimeUtil.ToDateTime(to) - DateTimeUtil.ToDateTime(from)).TotalDays;
+        }
     }
 }

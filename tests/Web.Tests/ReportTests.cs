@@ -1,0 +1,82 @@
+using System;
+using System.Collections.Generic;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Web.Tests
+{
+    /// <summary>The users' statistics (023) shown in the report viewer (019), and the secretariat counts (024).</summary>
+    public class ReportTests
+    {
+        static ReportTests()
+        {
+            Browser.EnsureSecretariat();
+        }
+
+        static string Unique()
+        {
+            return DateTime.Now.ToString("HHmmssfff");
+        }
+
+        /// <summary>A user who registered two incoming letters through pInputForm; his code.</summary>
+        static string UserWithTwoLetters(string name)
+        {
+            string code = Browser.CreateUser(name, "pw", "A");
+            Browser user = new Browser();
+            user.LogIn(name, "pw");
+            user.RegisterLetter("فرستنده", "اول");
+            user.RegisterLetter("فرستنده", "دوم");
+            return code;
+        }
+
+        [Fact]
+        public void TheIncomingRegisteredAndCartableReportsOfAUserOpenInTheViewer()
+        {
+            string name = "r" + Unique();
+            string code = UserWithTwoLetters(name);
+            Browser b = new Browser();
+            b.LogIn();
+            b.Get("pUserReports.aspx");
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("cmbReportModel") }, { Browser.Content("cmbReportModel"), "2" } });
+            Assert.Equal("تعداد نامه های ثبت شده - وارده", b.Value("txtTitle"));
+            string box = Regex.Match(b.Html, "name=\"([^\"]*lstUsers\\$\\d+)\" value=\"" + code + "\"").Groups[1].Value;
+            b.Post(new Dictionary<string, string> { { Browser.Content("btnBuildStatistics"), "x" }, { box, code } });
+            Assert.Contains("pReportViewer.aspx", b.Html);
+
+            b.Get("pReportViewer.aspx");
+            Assert.Contains("<td>تعداد نامه های ثبت شده - وارده</td>", b.Html);
+            Assert.Contains("<td>تعداد نامه های ثبت شده - وارده</td><td>نام و نام خانوادگی</td><td>ردیف</td>", b.Html);
+            Assert.Contains("<td>2</td><td>کاربر " + name + "</td><td>1</td>", b.Html);
+
+            b.Get("pUserReports.aspx");
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("cmbReportModel") }, { Browser.Content("cmbReportModel"), "6" } });
+            b.Post(new Dictionary<string, string> { { Browser.Content("btnBuildStatistics"), "x" }, { box, code } });
+            b.Get("pReportViewer.aspx");
+            Assert.Contains("<td>0</td><td>0</td><td>کاربر " + name + "</td><td>1</td>", b.Html);
+        }
+
+        [Fact]
+        public void TheInactiveUsersReportWithoutAnyShowsTheMessageAndNoViewer()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            b.Get("pUserReports.aspx");
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("cmbReportModel") }, { Browser.Content("cmbReportModel"), "7" } });
+            b.Click("btnBuildStatistics", "x");
+            Assert.Equal("هیچگونه اطلاعاتی استخراج نشد", b.Message());
+            Assert.DoesNotContain("pReportViewer.aspx", b.Html);
+        }
+
+        [Fact]
+        public void TheSecretariatCountsShowEachUsersLetters()
+        {
+            string name = "d" + Unique();
+            UserWithTwoLetters(name);
+            Browser b = new Browser();
+            b.LogIn();
+            b.Get("ReportPanel.aspx?reportname=DabAmar");
+            Assert.Contains("<td>نام و نام خانوادگی</td><td>وارده</td><td>صادره</td>", b.Html);
+            Assert.Contains("<td>کاربر " + name + "</td><td>2</td><td>0</td>", b.Html);
+        }
+    }
+}
