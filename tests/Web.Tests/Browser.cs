@@ -81,12 +81,12 @@ namespace Web.Tests
             }
         }
 
-        /// <summary>Registers an incoming letter to the admin through pInputForm, with a scanned page; returns its number.</summary>
-        public string RegisterLetter(string sender, string subject)
+        /// <summary>Registers an incoming letter to the admin (or the receivers given, "name|code;" each) through pInputForm, with a scanned page; returns its number.</summary>
+        public string RegisterLetter(string sender, string subject, string receivers = "کاربر ارشد|0;")
         {
             Get("pInputForm.aspx");
             Upload("SabteVarede.aspx", "page", "page.jpg", ScannedPage());
-            Click("btnSave", "x", "txtInpSenderOrganization", sender, "txtShomMail", "100", "txtSubject", subject, "lstKarbarViewState", "کاربر ارشد|0;");
+            Click("btnSave", "x", "txtInpSenderOrganization", sender, "txtShomMail", "100", "txtSubject", subject, "lstKarbarViewState", receivers);
             Match number = Regex.Match(Message() ?? "", "با شماره < (\\d+) >ثبت شد");
             Assert.True(number.Success, Message());
             return number.Groups[1].Value;

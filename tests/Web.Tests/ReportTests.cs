@@ -18,14 +18,14 @@ namespace Web.Tests
             return DateTime.Now.ToString("HHmmssfff");
         }
 
-        /// <summary>A user who registered two incoming letters through pInputForm; his code.</summary>
+        /// <summary>A user who registered two incoming letters to himself through pInputForm; his code.</summary>
         static string UserWithTwoLetters(string name)
         {
             string code = Browser.CreateUser(name, "pw", "A");
             Browser user = new Browser();
             user.LogIn(name, "pw");
-            user.RegisterLetter("فرستنده", "اول");
-            user.RegisterLetter("فرستنده", "دوم");
+            user.RegisterLetter("فرستنده", "اول", name + "|" + code + ";");
+            user.RegisterLetter("فرستنده", "دوم", name + "|" + code + ";");
             return code;
         }
 
@@ -52,7 +52,7 @@ namespace Web.Tests
             b.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("cmbReportModel") }, { Browser.Content("cmbReportModel"), "6" } });
             b.Post(new Dictionary<string, string> { { Browser.Content("btnBuildStatistics"), "x" }, { box, code } });
             b.Get("pReportViewer.aspx");
-            Assert.Contains("<td>0</td><td>0</td><td>کاربر " + name + "</td><td>1</td>", b.Html);
+            Assert.Contains("<td>0</td><td>2</td><td>کاربر " + name + "</td><td>1</td>", b.Html);
         }
 
         [Fact]
