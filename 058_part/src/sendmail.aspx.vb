@@ -186,6 +186,9 @@ Partial Class SendMail
         txtSubject.Text = ""
         txtTo.Text = ""
         lstAttach.Items.Clear()
+        lstKarbar.Items.Clear()
+        lstKarbarViewState.Value = ""
+        UserSession.msgObj = New Msg
         DrpDnGrpErja.ClearSelection()
     End Sub
 

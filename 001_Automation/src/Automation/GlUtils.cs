@@ -351,6 +351,13 @@ namespace Automation
             return true;
         }
 
+        /// <summary>A startup script that shows the page's hidden panel (the end of its element id) at top and left.</summary>
+        public static string GetDivReadyToShow(string divId, int top, int left, bool show, string title)
+        {
+            return "<script type=\"text/javascript\">var d = document.querySelector('[id$=\"" + divId + "\"]'); if (d) { d.style.display = '" + (show ? "block" : "none")
+                + "'; d.style.top = '" + top + "px'; d.style.left = '" + left + "px'; d.title = '" + HttpUtility.JavaScriptStringEncode(title) + "'; }</script>";
+        }
+
         /// <summary>Shows a message in the master page's notification at the given place.</summary>
         public static void ShowAlert(MasterPage master, string title, string text, NotificationPosition position, int width)
         {

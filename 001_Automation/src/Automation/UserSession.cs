@@ -242,6 +242,13 @@ namespace Automation
             set { Session["tmpDataTable"] = value; }
         }
 
+        /// <summary>The internal message being written (SendMail) or read (pMailCart).</summary>
+        public static Msg msgObj
+        {
+            get { return Session["msgObj"] as Msg; }
+            set { Session["msgObj"] = value; }
+        }
+
         /// <summary>The title of the report that pReportViewer shows.</summary>
         public static string tmpReportTitle
         {
