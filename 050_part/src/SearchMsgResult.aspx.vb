@@ -192,7 +192,7 @@ Public Class SearchMsgResult
             Dim strFilePath As String = drs(0)("FileName").ToString
             Dim byteFile() As Byte = CType(drs(0)("FileImage"), Byte())
 
-            OpenFile(strFilePath, byteFile)
+            GlUtils.OpenFile(strFilePath, byteFile)
 
         End If
     End Sub

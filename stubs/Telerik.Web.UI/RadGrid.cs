@@ -262,6 +262,12 @@ namespace Telerik.Web.UI
 
         public GridGroupPanel GroupPanel { get; } = new GridGroupPanel();
 
+        /// <summary>The master table's columns.</summary>
+        public GridColumnCollection Columns
+        {
+            get { return master.Columns; }
+        }
+
         public object DataSource { get; set; }
         public bool AllowPaging { get; set; }
         public bool AllowSorting { get; set; }
