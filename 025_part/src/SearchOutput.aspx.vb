@@ -217,7 +217,7 @@ Partial Class SearchOutput
 
     Private Function GetNumericFilter(ByVal value As String) As String
         Dim number As Long
-        If Long.TryParse(value, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, number) Then Return value
+        If Long.TryParse(value, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, number) Then Return value
         Return ""
     End Function
 

@@ -67,6 +67,8 @@ namespace Automation
         public static string NoResid { get; set; }
 
         public static bool HourInLetter { get; set; }
+        /// <summary>Searches may start at the year's first day (the system setting LimitInDateSearch is off).</summary>
+        public static bool UnlimitedDateSearch { get; set; }
         public static int DocDateDirection { get; set; }
 
         public static void SetGlobalVariables()
@@ -82,6 +84,7 @@ namespace Automation
             if (dt.Rows.Count == 0) return;
             DataRow row = dt.Rows[0];
             HourInLetter = GlUtils.Cnv2Int(row["HourInLetter"]) == 1;
+            UnlimitedDateSearch = GlUtils.Cnv2Int(row["LimitInDateSearch"]) == 0;
             DocDateDirection = GlUtils.Cnv2Int(row["DocDateDirection"]);
             FreeNumberIsValid = GlUtils.Cnv2Int(row["FreeNumberIsValid"]) == 1;
             GrantOldYearSabt = GlUtils.Cnv2Int(row["OldYearSabtIsValid"]) == 1;

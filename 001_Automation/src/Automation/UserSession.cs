@@ -100,6 +100,19 @@ namespace Automation
             set { Session["FCurrentDate"] = value; }
         }
 
+        /// <summary>Today in the working year: today in the current year, else that year's last day.</summary>
+        public static string FWorkingDate
+        {
+            get { return WorkingYear == CurrentYear ? FCurrentDate : WorkingYear + "/12/29"; }
+        }
+
+        /// <summary>The search a search form built (its SQL), which its result page runs.</summary>
+        public static string tmpQueryStr
+        {
+            get { return Text("tmpQueryStr"); }
+            set { Session["tmpQueryStr"] = value; }
+        }
+
         /// <summary>The logged-in user, a j_Karbar.</summary>
         public static object Karbar
         {

@@ -16,5 +16,17 @@ namespace Automation
             }
             return dt;
         }
+
+        /// <summary>The state's name (its row of vazname), or empty for an unknown code.</summary>
+        public static string GetVazName(byte code)
+        {
+            using (SqlConnection conn = new SqlConnection(UserSession.ConnStr))
+            using (SqlCommand command = new SqlCommand("select Dscr from vazname where Code = @Code", conn))
+            {
+                command.Parameters.AddWithValue("@Code", code);
+                conn.Open();
+                return System.Convert.ToString(command.ExecuteScalar());
+            }
+        }
     }
 }
