@@ -74,7 +74,8 @@ namespace Telerik.Web.UI
         }
     }
 
-    /// <summary>Shows one of its RadPageViews: the selected one.</summary>
+    /// <summary>Shows one of its RadPageViews, the selected one; the others are rendered hidden, so their fields post back too.</summary>
+    [ParseChildren(false), PersistChildren(true)]
     public class RadMultiPage : WebControl
     {
         public int SelectedIndex
@@ -87,7 +88,11 @@ namespace Telerik.Web.UI
         {
             int index = 0;
             foreach (Control child in Controls)
-                if (!(child is RadPageView) || index++ == SelectedIndex) child.RenderControl(writer);
+            {
+                RadPageView view = child as RadPageView;
+                if (view != null && index++ != SelectedIndex) view.Style["display"] = "none";
+                child.RenderControl(writer);
+            }
         }
     }
 

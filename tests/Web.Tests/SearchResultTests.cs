@@ -1,0 +1,49 @@
+using System;
+using System.Collections.Generic;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Web.Tests
+{
+    /// <summary>The search results: outgoing (041), typed (057), incoming (045).</summary>
+    public class SearchResultTests
+    {
+        static SearchResultTests()
+        {
+            Browser.EnsureSecretariat();
+            Browser.GrantAdmin("BC");
+        }
+
+        static string Unique()
+        {
+            return DateTime.Now.ToString("HHmmssfff");
+        }
+
+        [Fact]
+        public void AnOutgoingResultOpensTheLetterAndItsReportHasPersianCaptions()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            string subject = "نتیجه صادره " + Unique();
+            string signer = Browser.CreateUser("h" + Unique(), "pw", "V");
+            b.NewOutgoingLetter(subject);
+            b.Click("btnUplod", "x", "txtKarbarCode", signer, "txtSubject", subject, "txtSummary", "خلاصه " + subject, "lstReciveViewState", "سازمان|1|0;");
+            string number = Regex.Match(b.Url, "ID=(\\d+)").Groups[1].Value;
+            b.Get("SearchOutput.aspx");
+            b.Click("btnSearchDoc", "x", "txtSubject", subject);
+
+            b.PostRowLink(number);
+            string viewer = Regex.Match(b.Html, "window.open\\('(WordContainerCustom.aspx\\?ID= [^|']+\\|SearchOutResult)'").Groups[1].Value;
+            Assert.NotEqual("", viewer);
+            Assert.Contains("خلاصه " + subject, b.Get(viewer));
+
+            b.Get("SearchOutResult.aspx");
+            b.Click("btnCallRep", "x");
+            Assert.Contains("pReportViewer.aspx", b.Html);
+            b.Get("pReportViewer.aspx");
+            Assert.Contains("<td>موضوع</td>", b.Html);
+            Assert.Contains("<td>امضا کننده</td>", b.Html);
+            Assert.Contains(Automation.GlUtils.Num2Farsi(subject), b.Html);
+        }
+    }
+}

@@ -1,0 +1,35 @@
+''' <summary>The search forms: outgoing (025), typed (026, 057), incoming (044).</summary>
+Public Class SearchTests
+
+    Shared Sub New()
+        Browser.EnsureSecretariat()
+        Browser.GrantAdmin("BC")
+    End Sub
+
+    Private Shared Function Unique() As String
+        Return DateTime.Now.ToString("HHmmssfff")
+    End Function
+
+    ''' <summary>Registers an outgoing letter of that subject in DabirAadi; its number.</summary>
+    Private Shared Function RegisterOutgoing(b As Browser, subject As String) As String
+        Dim signer As String = Browser.CreateUser("g" & Unique(), "pw", "V")
+        b.NewOutgoingLetter(subject)
+        b.Click("btnUplod", "x", "txtKarbarCode", signer, "txtSubject", subject, "lstReciveViewState", "سازمان|1|0;")
+        Return System.Text.RegularExpressions.Regex.Match(b.Url, "ID=(\d+)").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub TheOutgoingSearchFindsARegisteredLetterBySubject()
+        Dim b As New Browser()
+        b.LogIn()
+        Dim subject As String = "جستجوی صادره " & Unique()
+        Dim number As String = RegisterOutgoing(b, subject)
+        Dim other As String = RegisterOutgoing(b, "دیگر " & Unique())
+        b.Get("SearchOutput.aspx")
+        b.Click("btnSearchDoc", "x", "txtSubject", subject)
+        Assert.EndsWith("SearchOutResult.aspx", b.Url)
+        Assert.NotNull(b.Row(number))
+        Assert.Null(b.Row(other))
+    End Sub
+
+End Class
