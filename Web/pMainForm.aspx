@@ -40,6 +40,8 @@
                     <a href="pinputlog.aspx" target="ifContent">سابقه ارجاع نامه وارده</a>
                     <a href="pMailCart.aspx" target="ifContent">پیغام ها</a>
                     <a href="SearchOutput.aspx" target="ifContent">جستجوی نامه های صادره</a>
+                    <a href="SearchType.aspx" target="ifContent">جستجوی نامه های تایپ شده</a>
+                    <a href="SearchTypeResult.aspx?ID=MyType" target="ifContent">نامه های تایپ شده من</a>
                     <a href="searchmsg.aspx" target="ifContent">جستجوی پیغام ها</a>
                     <a href="pUserReports.aspx" target="ifContent">گزارش عملکرد کاربران</a>
                     <a href="ReportPanel.aspx?reportname=DabAmar" target="ifContent">آمار دبیرخانه</a>

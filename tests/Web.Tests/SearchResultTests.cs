@@ -11,7 +11,7 @@ namespace Web.Tests
         static SearchResultTests()
         {
             Browser.EnsureSecretariat();
-            Browser.GrantAdmin("BC");
+            Browser.GrantAdmin("BCLQY");
         }
 
         static string Unique()
@@ -44,6 +44,22 @@ namespace Web.Tests
             Assert.Contains("<td>موضوع</td>", b.Html);
             Assert.Contains("<td>امضا کننده</td>", b.Html);
             Assert.Contains(Automation.GlUtils.Num2Farsi(subject), b.Html);
+        }
+
+        [Fact]
+        public void ATypedResultOpensTheLetter()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            string signer = "z" + Unique();
+            string code = Browser.CreateUser(signer, "pw", "VY");
+            string subject = "نتیجه تایپی " + Unique();
+            b.ComposeLetter(b.NewLetterhead("سربرگ " + signer), subject, "امضا|" + code + ";", "btnTmpSave");
+            b.Get("SearchTypeResult.aspx?ID=MyType");
+            b.PostRowLink(subject);
+            string viewer = Regex.Match(b.Html, "window.open\\('(WordContainerCustom.aspx\\?ID= [^|']+\\|SearchTypeResult)'").Groups[1].Value;
+            Assert.NotEqual("", viewer);
+            Assert.Contains("کاربر " + signer, b.Get(viewer));
         }
     }
 }

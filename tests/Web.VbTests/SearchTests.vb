@@ -3,7 +3,7 @@ Public Class SearchTests
 
     Shared Sub New()
         Browser.EnsureSecretariat()
-        Browser.GrantAdmin("BC")
+        Browser.GrantAdmin("BCLQY")
     End Sub
 
     Private Shared Function Unique() As String
@@ -30,6 +30,25 @@ Public Class SearchTests
         Assert.EndsWith("SearchOutResult.aspx", b.Url)
         Assert.NotNull(b.Row(number))
         Assert.Null(b.Row(other))
+    End Sub
+
+    <Fact>
+    Public Sub TheTypedSearchAndMyTypedLettersFindAnUnregisteredLetter()
+        Dim b As New Browser()
+        b.LogIn()
+        Dim signer As String = Browser.CreateUser("y" & Unique(), "pw", "VY")
+        Dim paper As String = b.NewLetterhead("سربرگ " & Unique())
+        Dim subject As String = "جستجوی تایپی " & Unique()
+        b.ComposeLetter(paper, subject, "امضا|" & signer & ";", "btnTmpSave")
+        b.Get("SearchType.aspx")
+        b.Click("btnSearchDoc", "x", "txtSubject", subject)
+        Assert.EndsWith("SearchTypeResult.aspx", b.Url)
+        Assert.NotNull(b.Row(subject))
+        b.Get("SearchType.aspx")
+        b.Click("btnSearchDoc", "x", "txtSubject", "نیست " & Unique())
+        Assert.Null(b.Row(subject))
+        b.Get("SearchTypeResult.aspx?ID=MyType")
+        Assert.NotNull(b.Row(subject))
     End Sub
 
 End Class
