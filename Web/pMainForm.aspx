@@ -39,6 +39,7 @@
                     <a href="printforinput.aspx" target="ifContent">چاپ نامه وارده</a>
                     <a href="pinputlog.aspx" target="ifContent">سابقه ارجاع نامه وارده</a>
                     <a href="pMailCart.aspx" target="ifContent">پیغام ها</a>
+                    <a href="SearchIncoming.aspx" target="ifContent">جستجوی نامه های وارده</a>
                     <a href="SearchOutput.aspx" target="ifContent">جستجوی نامه های صادره</a>
                     <a href="SearchType.aspx" target="ifContent">جستجوی نامه های تایپ شده</a>
                     <a href="SearchTypeResult.aspx?ID=MyType" target="ifContent">نامه های تایپ شده من</a>

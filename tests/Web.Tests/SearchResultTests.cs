@@ -61,5 +61,27 @@ namespace Web.Tests
             Assert.NotEqual("", viewer);
             Assert.Contains("کاربر " + signer, b.Get(viewer));
         }
+
+        [Fact]
+        public void AnIncomingResultOpensTheLetterForReferralAndItsReportHasPersianCaptions()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            string subject = "نتیجه وارده " + Unique();
+            string number = b.RegisterLetter("فرستنده نتیجه", subject);
+            b.Get("SearchIncoming.aspx");
+            b.Click("btnSearchDoc", "x", "txtSubject", subject);
+            b.PostRowLink(number);
+            Assert.Contains("window.open('InputViewerErja.aspx?ID=erjaAgain'", b.Html);
+            Assert.Contains(subject, b.Get("InputViewerErja.aspx?ID=erjaAgain"));
+
+            b.Get("SearchInputResult.aspx");
+            b.Click("btnCallRep", "x");
+            Assert.Contains("pReportViewer.aspx", b.Html);
+            b.Get("pReportViewer.aspx");
+            Assert.Contains("<td>موضوع</td>", b.Html);
+            Assert.Contains("<td>فرستنده</td>", b.Html);
+            Assert.Contains("فرستنده نتیجه", b.Html);
+        }
     }
 }

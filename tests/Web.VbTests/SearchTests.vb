@@ -51,4 +51,19 @@ Public Class SearchTests
         Assert.NotNull(b.Row(subject))
     End Sub
 
+    <Fact>
+    Public Sub TheIncomingSearchFindsARegisteredLetterBySubject()
+        Dim b As New Browser()
+        b.LogIn()
+        Dim subject As String = "جستجوی وارده " & Unique()
+        Dim number As String = b.RegisterLetter("فرستنده", subject)
+        Dim other As String = b.RegisterLetter("فرستنده", "دیگر " & Unique())
+        b.Get("SearchIncoming.aspx")
+        b.Click("btnSearchDoc", "x", "txtSubject", subject)
+        Assert.EndsWith("SearchInputResult.aspx", b.Url)
+        Assert.NotNull(b.Row(number))
+        Assert.Null(b.Row(other))
+        Assert.Equal("1", b.Value("txtCount"))
+    End Sub
+
 End Class
