@@ -66,4 +66,20 @@ Public Class SearchTests
         Assert.Equal("1", b.Value("txtCount"))
     End Sub
 
+    <Fact>
+    Public Sub TheReferralTabFindsTheLettersTheChosenUsersReferredToTheUser()
+        Dim b As New Browser()
+        b.LogIn()
+        Dim name As String = "w" & Unique()
+        Dim code As String = Browser.CreateUser(name, "pw")
+        Dim mine As String = b.RegisterLetter("فرستنده", "ارجاع به من " & Unique())
+        Dim his As String = b.RegisterLetter("فرستنده", "ارجاع به او " & Unique(), name & "|" & code & ";")
+        b.Get("SearchIncoming.aspx")
+        b.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", Browser.Content("tsVert")}, {"__EVENTARGUMENT", "5"}})
+        b.Click("btnSearchDoc", "x", "lstUserViewState", "کاربر ارشد|0;", "rdo1", "1")
+        Assert.EndsWith("SearchInputResult.aspx", b.Url)
+        Assert.NotNull(b.Row(mine))
+        Assert.Null(b.Row(his))
+    End Sub
+
 End Class
