@@ -4,7 +4,7 @@ using System.Web;
 using System.Web.SessionState;
 using System.Web.UI;
 using Automation;
-using Automation.CSCode;
+using DBManager = Automation.CSCode.DBManager;
 
 public class AjaxEngine : Page, IRequiresSessionState
 {

@@ -10,7 +10,7 @@ using System.Web.UI.WebControls.WebParts;
 using System.IO;
 using Microsoft.VisualBasic.CompilerServices;
 
-using Automation.CSCode;
+using DBManager = Automation.CSCode.DBManager;
 using Automation;
 
 

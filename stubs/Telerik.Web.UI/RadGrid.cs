@@ -128,6 +128,15 @@ namespace Telerik.Web.UI
         }
     }
 
+    /// <summary>Row indexes, kept as text.</summary>
+    public class GridIndexCollection : List<string>
+    {
+        public void Add(int index)
+        {
+            Add(index.ToString());
+        }
+    }
+
     public class GridDataItemCollection : List<GridDataItem>
     {
         /// <summary>The row of that index, given as text (as SelectedIndexes holds them).</summary>
@@ -280,7 +289,7 @@ namespace Telerik.Web.UI
         }
 
         /// <summary>The indexes (as text) of the rows the page marked selected.</summary>
-        public List<string> SelectedIndexes { get; } = new List<string>();
+        public GridIndexCollection SelectedIndexes { get; } = new GridIndexCollection();
 
         public GridDataItemCollection Items
         {

@@ -168,6 +168,12 @@ namespace Automation
             return ExecuteNonQuery(conn, sql, null, cmdTimeout);
         }
 
+        /// <summary>As the string overload, for a connection string read from the session.</summary>
+        public static string ExecuteNonQuery(string sql, object connStr)
+        {
+            return ExecuteNonQuery(sql, Convert.ToString(connStr));
+        }
+
         /// <summary>Returns an empty string, or the error's message when the statement fails.</summary>
         public static string ExecuteNonQuery(string sql, string connStr, int cmdTimeout = 15)
         {
@@ -204,9 +210,15 @@ namespace Automation
                 list.Items.Add(new RadComboBoxItem(row[textField].ToString(), row[valueField == string.Empty ? textField : valueField].ToString()));
         }
 
-        public static void Bind2ListBox(string connStr, ListBox list, string sql, string textField, string valueField, bool withBlankItem)
+        public static void Bind2ListBox(string connStr, ref ListBox list, string sql, string textField, string valueField, bool withBlankItem)
         {
             Bind2ComboList(connStr, list, sql, textField, valueField, withBlankItem);
+        }
+
+        /// <summary>The ORDER BY expression for a text column in Persian order; the databases' Arabic collation already sorts so.</summary>
+        public static string FarsiOrder(string column)
+        {
+            return column;
         }
 
         /// <summary>
@@ -365,6 +377,11 @@ namespace Automation
         }
 
         /// <summary>Shows a message in the master page's notification (RadNotification1); a page without a master shows it in an alert.</summary>
+        public static void ShowMsg(MasterPage master, string title, string text)
+        {
+            ShowMsg(master, title, text, 350);
+        }
+
         public static void ShowMsg(MasterPage master, string title, string text, int width)
         {
             if (master == null)

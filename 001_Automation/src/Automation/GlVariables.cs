@@ -18,6 +18,12 @@ namespace Automation
         }
 
         /// <summary>The folder under which each user gets a temporary folder.</summary>
+        /// <summary>The folder of the files offered for download (the site's Downloads/).</summary>
+        public static string ServerDownloadPath
+        {
+            get { return ConfigurationManager.AppSettings["ServerDownloadPath"]; }
+        }
+
         public static string ServerTmpPath
         {
             get { return ConfigurationManager.AppSettings["ServerTmpPath"]; }

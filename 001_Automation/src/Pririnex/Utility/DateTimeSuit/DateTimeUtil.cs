@@ -38,6 +38,12 @@ namespace Pririnex.Utility.DateTimeSuit
             return (DateTime)PersianDate.Parse(persianDate, '/');
         }
 
+        /// <summary>The Persian yyyy/mm/dd as a Gregorian date and time text.</summary>
+        public static string ToGregorianDateTimeString(string persianDate)
+        {
+            return ToDateTime(persianDate).ToString();
+        }
+
         /// <summary>Whether yyyy/mm/dd is a day of the Persian calendar.</summary>
         public static bool DateIsValid(string date)
         {
