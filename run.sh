@@ -18,7 +18,7 @@ stop() {
 }
 if [ "${1:-}" = stop ]; then stop; echo "stopped"; exit 0; fi
 stop
-mkdir -p "$run" "$DATA_DIR" "$root/Web/App_Data" "$root/Web/Filemine" "$root/Web/layouts" "$root/Web/accactive"
+mkdir -p "$run" "$DATA_DIR" "$root/Web/App_Data" "$root/Web/Filemine" "$root/Web/layouts" "$root/Web/accactive" "$root/Web/Downloads"
 dotnet build "$root/Automation.sln" -nologo -v q 2>&1 | grep -E " error |rror\(s\)" | sort -u
 [ "${PIPESTATUS[0]}" -eq 0 ] || { echo "build failed"; exit 1; }
 cat > "$root/Web/App_Data/local.config" <<CFG
@@ -27,6 +27,7 @@ cat > "$root/Web/App_Data/local.config" <<CFG
   <add key="WebServerAdd" value="127.0.0.1:$WEB_PORT" />
   <add key="ServerPath" value="$root/Web/" />
   <add key="ServerTmpPath" value="$root/Web/Filemine/" />
+  <add key="ServerDownloadPath" value="$root/Web/Downloads/" />
 </appSettings>
 CFG
 export MONO_IOMAP=all

@@ -80,6 +80,24 @@ namespace Telerik.Web.UI
         }
     }
 
+    /// <summary>A column of links: the address from DataNavigateUrlFields (its first field), the text from DataTextField.</summary>
+    public class GridHyperLinkColumn : GridColumn
+    {
+        public string[] DataNavigateUrlFields { get; set; }
+        public string DataTextField { get; set; }
+
+        internal override string CellText(object dataItem)
+        {
+            return Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataNavigateUrlFields[0])) + "\n" + Convert.ToString(DataBinder.GetPropertyValue(dataItem, DataTextField));
+        }
+
+        internal override void InitializeCell(TableCell cell, GridDataItem item, object dataItem)
+        {
+            string[] parts = (((GridTableCell)cell).SavedText ?? "\n").Split('\n');
+            cell.Controls.Add(new HyperLink { NavigateUrl = parts[0], Text = parts[1] });
+        }
+    }
+
     public class GridColumnCollection : List<GridColumn>
     {
     }
@@ -383,6 +401,7 @@ namespace Telerik.Web.UI
 
         protected override object SaveViewState()
         {
+            ViewState["SelectedIndexes"] = SelectedIndexes.ToArray();
             return new Pair(base.SaveViewState(), rowState);
         }
 
@@ -390,6 +409,7 @@ namespace Telerik.Web.UI
         {
             Pair pair = (Pair)savedState;
             base.LoadViewState(pair.First);
+            if (ViewState["SelectedIndexes"] is string[] selected) SelectedIndexes.AddRange(selected);
             rowState = (ArrayList)pair.Second;
             ChildControlsCreated = false;
             EnsureChildControls();
@@ -409,6 +429,12 @@ namespace Telerik.Web.UI
         {
             GridCommandEventArgs command = args as GridCommandEventArgs;
             if (command == null) return false;
+            // The Select command marks its row selected, as Telerik does.
+            if (command.CommandName == "Select" && command.Item != null)
+            {
+                SelectedIndexes.Clear();
+                SelectedIndexes.Add(command.Item.ItemIndex);
+            }
             ItemCommand?.Invoke(this, command);
             return true;
         }
