@@ -65,7 +65,8 @@
                     <a href="about.aspx" target="ifContent">درباره</a>
                     <a href="pLogout.aspx" target="_top">خروج</a>
                 </td>
-                <td><iframe id="ifContent" name="ifContent" runat="server" src="pMainPanel.aspx?ID=1" width="100%" frameborder="0"></iframe></td>
+                <td><iframe id="ifContent" name="ifContent" runat="server" src="pMainPanel.aspx?ID=1" width="100%" frameborder="0"></iframe>
+                    <iframe id="ifRefresh" src="pagerefresh.aspx" style="display:none"></iframe></td>
             </tr>
         </table>
     </form>

@@ -242,7 +242,7 @@ private int i;
                         " Input  WHERE  ltrim(rtrim(SHOM_SABT)) <> '" + strParameters[1].Replace("'","''")  + "'" +
                         " AND ltrim(rtrim(SHOM_NAME)) = '" + strParameters[2].Replace("'","''") + "'" +
                         " AND TAR_NAMEH = '" + strParameters[3].Replace("'","''") + "'";
-                      string strReplicationResult = GlUtils.ExecuteScalar(strSql, UserSession.ConnStr).ToString();
+                      string strReplicationResult = Convert.ToString(GlUtils.ExecuteScalar(strSql, UserSession.ConnStr));
                         if (strReplicationResult != "")
                         {
                             Response.Write    ( "این نامه قبلا باشماره  " +  strReplicationResult  + "  ثبت شده   " );

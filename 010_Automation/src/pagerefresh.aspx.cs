@@ -22,7 +22,7 @@ namespace Automation
 
         protected void Page_Load(object sender, EventArgs e)
         {
-            string UserCode = UserInfo.Code.ToString().Trim();
+            string UserCode = Convert.ToString(UserInfo.Code).Trim();
             // The meta refresh makes the browser reload this page every 60 seconds, which is what
             // drives the polling. It is written before the user check, so the page keeps reloading
             // even when no one is signed in.
