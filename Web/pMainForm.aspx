@@ -44,6 +44,8 @@
                     <a href="SearchType.aspx" target="ifContent">جستجوی نامه های تایپ شده</a>
                     <a href="SearchTypeResult.aspx?ID=MyType" target="ifContent">نامه های تایپ شده من</a>
                     <a href="searchmsg.aspx" target="ifContent">جستجوی پیغام ها</a>
+                    <a href="TELTERA_User.aspx" target="ifContent">تابلوی اعلانات</a>
+                    <a href="admin.aspx" target="ifContent">مدیریت اعلانات</a>
                     <a href="download.aspx" target="ifContent">دریافت فایل</a>
                     <a href="DownloadsManage.aspx" target="ifContent">مدیریت فایل ها</a>
                     <a href="pUserReports.aspx" target="ifContent">گزارش عملکرد کاربران</a>
