@@ -329,6 +329,16 @@ namespace Web.Tests
             // A letter is keyed by its typist and the second it was registered in.
             System.Threading.Thread.Sleep(1100);
         }
+        /// <summary>Registers an outgoing letter of that subject in DabirAadi, signed by a new user with V, to the receivers ("name|code|internal;"), with the other fields given; its number.</summary>
+        public string RegisterOutgoing(string subject, string receivers, params string[] fields)
+        {
+            string signer = CreateUser("g" + DateTime.Now.ToString("HHmmssfff"), "pw", "V");
+            NewOutgoingLetter(subject);
+            List<string> all = new List<string> { "btnUplod", "x", "txtKarbarCode", signer, "txtSubject", subject, "lstReciveViewState", receivers };
+            all.AddRange(fields);
+            Click(all.ToArray());
+            return Regex.Match(Url, "ID=(\\d+)").Groups[1].Value;
+        }
         /// <summary>This year's test secretariat, which EnsureSecretariat makes.</summary>
         public static readonly string Database = "WEBTEST_" + Automation.DateTimeSuit.PersianDate.Now.Year;
 

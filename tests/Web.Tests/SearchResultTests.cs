@@ -25,10 +25,7 @@ namespace Web.Tests
             Browser b = new Browser();
             b.LogIn();
             string subject = "نتیجه صادره " + Unique();
-            string signer = Browser.CreateUser("h" + Unique(), "pw", "V");
-            b.NewOutgoingLetter(subject);
-            b.Click("btnUplod", "x", "txtKarbarCode", signer, "txtSubject", subject, "txtSummary", "خلاصه " + subject, "lstReciveViewState", "سازمان|1|0;");
-            string number = Regex.Match(b.Url, "ID=(\\d+)").Groups[1].Value;
+            string number = b.RegisterOutgoing(subject, "سازمان|1|0;", "txtSummary", "خلاصه " + subject);
             b.Get("SearchOutput.aspx");
             b.Click("btnSearchDoc", "x", "txtSubject", subject);
 

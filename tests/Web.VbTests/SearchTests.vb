@@ -10,21 +10,13 @@ Public Class SearchTests
         Return DateTime.Now.ToString("HHmmssfff")
     End Function
 
-    ''' <summary>Registers an outgoing letter of that subject in DabirAadi; its number.</summary>
-    Private Shared Function RegisterOutgoing(b As Browser, subject As String) As String
-        Dim signer As String = Browser.CreateUser("g" & Unique(), "pw", "V")
-        b.NewOutgoingLetter(subject)
-        b.Click("btnUplod", "x", "txtKarbarCode", signer, "txtSubject", subject, "lstReciveViewState", "سازمان|1|0;")
-        Return System.Text.RegularExpressions.Regex.Match(b.Url, "ID=(\d+)").Groups(1).Value
-    End Function
-
     <Fact>
     Public Sub TheOutgoingSearchFindsARegisteredLetterBySubject()
         Dim b As New Browser()
         b.LogIn()
         Dim subject As String = "جستجوی صادره " & Unique()
-        Dim number As String = RegisterOutgoing(b, subject)
-        Dim other As String = RegisterOutgoing(b, "دیگر " & Unique())
+        Dim number As String = b.RegisterOutgoing(subject, "سازمان|1|0;")
+        Dim other As String = b.RegisterOutgoing("دیگر " & Unique(), "سازمان|1|0;")
         b.Get("SearchOutput.aspx")
         b.Click("btnSearchDoc", "x", "txtSubject", subject)
         Assert.EndsWith("SearchOutResult.aspx", b.Url)
