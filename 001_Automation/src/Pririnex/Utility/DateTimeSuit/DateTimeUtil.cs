@@ -35,7 +35,7 @@ namespace Pririnex.Utility.DateTimeSuit
         /// <summary>The Gregorian day of a Persian yyyy/mm/dd.</summary>
         public static DateTime ToDateTime(string persianDate)
         {
-            return (DateTime)PersianDate.Parse(persianDate, '/');
+            return PersianDate.Parse(persianDate, '/').GregorianDate;
         }
 
         /// <summary>The Persian yyyy/mm/dd as a Gregorian date and time text.</summary>
