@@ -214,6 +214,18 @@ namespace Web.Tests
             }
         }
 
+        /// <summary>A value read from the test secretariat's database.</summary>
+        public static object Db(string sql)
+        {
+            return Scalar(Database, sql);
+        }
+
+        /// <summary>A part of a name that no earlier run used: the time to the millisecond.</summary>
+        public static string Unique()
+        {
+            return DateTime.Now.ToString("HHmmssfff");
+        }
+
         /// <summary>The value of an input of the current page.</summary>
         public string Value(string id)
         {

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -10,11 +11,6 @@ namespace Web.Tests
         static ErjaOrderTests()
         {
             Browser.EnsureSecretariat();
-        }
-
-        static object Db(string sql)
-        {
-            return Browser.Scalar(Browser.Database, sql);
         }
 
         [Fact]

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using Automation;
 using Automation.DateTimeSuit;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -12,11 +13,6 @@ namespace Web.Tests
         static ForwardingTests()
         {
             Browser.EnsureSecretariat();
-        }
-
-        static object Db(string sql)
-        {
-            return Browser.Scalar(Browser.Database, sql);
         }
 
         static string Today()

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Text.RegularExpressions;
 using Automation;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -12,11 +13,6 @@ namespace Web.Tests
         static IncomingLetterTests()
         {
             Browser.EnsureSecretariat();
-        }
-
-        static object Db(string sql)
-        {
-            return Browser.Scalar(Browser.Database, sql);
         }
 
         static Browser Admin()

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -12,16 +13,6 @@ namespace Web.Tests
         {
             Browser.EnsureSecretariat();
             Browser.GrantAdmin("BLQY");
-        }
-
-        static object Db(string sql)
-        {
-            return Browser.Scalar(Browser.Database, sql);
-        }
-
-        static string Unique()
-        {
-            return DateTime.Now.ToString("HHmmssfff");
         }
 
         /// <summary>The user logged in, with the letter of that subject opened from his sign cartable in WordContainerCustom.aspx.</summary>

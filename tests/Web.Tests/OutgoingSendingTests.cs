@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -18,11 +19,6 @@ namespace Web.Tests
 
         static readonly string Maildir = Path.Combine(Environment.GetEnvironmentVariable("DATA_DIR")
             ?? Path.Combine(Path.GetDirectoryName(typeof(Browser).Assembly.Location), "..", "..", "..", "..", ".data", "db"), "mail", "Maildir");
-
-        static string Unique()
-        {
-            return DateTime.Now.ToString("HHmmssfff");
-        }
 
         /// <summary>Points the mail settings (022) at this machine's mail servers, receiving by the protocol given.</summary>
         static void MailSettings(Browser b, string protocol)

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -11,11 +12,6 @@ namespace Web.Tests
         static ReportTests()
         {
             Browser.EnsureSecretariat();
-        }
-
-        static string Unique()
-        {
-            return DateTime.Now.ToString("HHmmssfff");
         }
 
         /// <summary>A user who registered two incoming letters to himself through pInputForm; his code.</summary>

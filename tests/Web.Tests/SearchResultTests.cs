@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -12,11 +13,6 @@ namespace Web.Tests
         {
             Browser.EnsureSecretariat();
             Browser.GrantAdmin("BCLQY");
-        }
-
-        static string Unique()
-        {
-            return DateTime.Now.ToString("HHmmssfff");
         }
 
         [Fact]

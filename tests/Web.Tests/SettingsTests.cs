@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Web.Tests.Browser;
 
 namespace Web.Tests
 {
@@ -11,16 +12,6 @@ namespace Web.Tests
         static SettingsTests()
         {
             Browser.EnsureSecretariat();
-        }
-
-        static object Db(string sql)
-        {
-            return Browser.Scalar(Browser.Database, sql);
-        }
-
-        static string Unique()
-        {
-            return DateTime.Now.ToString("HHmmssfff");
         }
 
         static Browser LoggedIn(string page, string user = "1", string password = "100")

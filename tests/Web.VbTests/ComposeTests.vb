@@ -6,14 +6,6 @@ Public Class ComposeTests
         Browser.GrantAdmin("LQY")
     End Sub
 
-    Private Shared Function Db(sql As String) As Object
-        Return Browser.Scalar(Browser.Database, sql)
-    End Function
-
-    Private Shared Function Unique() As String
-        Return DateTime.Now.ToString("HHmmssfff")
-    End Function
-
     <Fact>
     Public Sub ComposeRefusesEachMissingPartAndATempSaveIsListedOpenedAndDeleted()
         Dim signer As String = "c" & Unique()

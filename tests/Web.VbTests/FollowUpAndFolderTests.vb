@@ -5,14 +5,6 @@ Public Class FollowUpAndFolderTests
         Browser.EnsureSecretariat()
     End Sub
 
-    Private Shared Function Db(sql As String) As Object
-        Return Browser.Scalar(Browser.Database, sql)
-    End Function
-
-    Private Shared Function Unique() As String
-        Return DateTime.Now.ToString("HHmmssfff")
-    End Function
-
     <Fact>
     Public Sub FollowUpCartableListsVisitsRedatesReinstructsAndDeletes()
         Dim b As New Browser()

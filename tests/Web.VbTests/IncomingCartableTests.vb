@@ -5,14 +5,6 @@ Public Class IncomingCartableTests
         Browser.EnsureSecretariat()
     End Sub
 
-    Private Shared Function Db(sql As String) As Object
-        Return Browser.Scalar(Browser.Database, sql)
-    End Function
-
-    Private Shared Function Unique() As String
-        Return DateTime.Now.ToString("HHmmssfff")
-    End Function
-
     ''' <summary>A personal archive folder of the admin, made through PerBayganDef; its code.</summary>
     Friend Shared Function NewFolder(b As Browser, name As String) As String
         b.Get("PerBayganDef.aspx")

@@ -6,14 +6,6 @@ Public Class OutgoingRegistrationTests
         Browser.GrantAdmin("BCY")
     End Sub
 
-    Private Shared Function Db(sql As String) As Object
-        Return Browser.Scalar(Browser.Database, sql)
-    End Function
-
-    Private Shared Function Unique() As String
-        Return DateTime.Now.ToString("HHmmssfff")
-    End Function
-
     <Fact>
     Public Sub ALetterIsRegisteredWithItsCopiesAndTheCopyIsListedOpenedAndArchived()
         Dim signer As String = "s" & Unique()

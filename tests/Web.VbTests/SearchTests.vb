@@ -6,10 +6,6 @@ Public Class SearchTests
         Browser.GrantAdmin("BCLQY")
     End Sub
 
-    Private Shared Function Unique() As String
-        Return DateTime.Now.ToString("HHmmssfff")
-    End Function
-
     <Fact>
     Public Sub TheOutgoingSearchFindsARegisteredLetterBySubject()
         Dim b As New Browser()

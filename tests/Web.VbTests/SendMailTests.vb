@@ -5,10 +5,6 @@ Public Class SendMailTests
         Browser.EnsureSecretariat()
     End Sub
 
-    Private Shared Function Db(sql As String) As Object
-        Return Browser.Scalar(Browser.Database, sql)
-    End Function
-
     <Fact>
     Public Sub AMessageWithAFileGoesToEverybodyUnderOneCode()
         Dim b As New Browser()

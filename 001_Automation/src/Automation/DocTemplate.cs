@@ -37,12 +37,7 @@ namespace Automation
         /// <summary>The letterheads (Serial, Dscr) by name; with withBlank an empty one (Serial 0) first.</summary>
         public static DataTable GetDataTable(SqlConnection conn, bool withBlank, int cmdTimeout = 15)
         {
-            DataTable dt = new DataTable();
-            using (SqlCommand command = new SqlCommand("select Serial, Dscr from UserPaper order by Dscr", conn))
-            {
-                command.CommandTimeout = cmdTimeout;
-                using (SqlDataReader reader = command.ExecuteReader()) { dt.Load(reader); }
-            }
+            DataTable dt = CSCode.DBManager.TableHandler.GetDataTable("select Serial, Dscr from UserPaper order by Dscr", conn, null, cmdTimeout);
             if (withBlank)
             {
                 DataRow blank = dt.NewRow();

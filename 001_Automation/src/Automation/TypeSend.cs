@@ -8,13 +8,7 @@ namespace Automation
     {
         public static DataTable GetDataTable(SqlConnection conn, int cmdTimeout = 15)
         {
-            DataTable dt = new DataTable();
-            using (SqlCommand command = new SqlCommand("select code as Code, send from typeSend order by code", conn))
-            {
-                command.CommandTimeout = cmdTimeout;
-                using (SqlDataReader reader = command.ExecuteReader()) { dt.Load(reader); }
-            }
-            return dt;
+            return CSCode.DBManager.TableHandler.GetDataTable("select code as Code, send from typeSend order by code", conn, null, cmdTimeout);
         }
     }
 }

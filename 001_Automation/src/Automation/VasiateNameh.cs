@@ -8,13 +8,7 @@ namespace Automation
     {
         public static DataTable GetDataTable(SqlConnection conn, int cmdTimeout = 15)
         {
-            DataTable dt = new DataTable();
-            using (SqlCommand command = new SqlCommand("select Code, Dscr from vazname order by Code", conn))
-            {
-                command.CommandTimeout = cmdTimeout;
-                using (SqlDataReader reader = command.ExecuteReader()) { dt.Load(reader); }
-            }
-            return dt;
+            return CSCode.DBManager.TableHandler.GetDataTable("select Code, Dscr from vazname order by Code", conn, null, cmdTimeout);
         }
 
         /// <summary>The state's name (its row of vazname), or empty for an unknown code.</summary>
