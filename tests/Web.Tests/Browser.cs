@@ -92,11 +92,15 @@ namespace Web.Tests
             return number.Groups[1].Value;
         }
 
-        /// <summary>The grid row that shows the letter's number (in Persian or Latin digits), or null.</summary>
+        /// <summary>The grid row that shows the text, or whose first number is the letter's number (in Persian or Latin
+        /// digits), or null: a later cell, such as a received letter's sender number, may hold another letter's number.</summary>
         public string Row(string number)
         {
             foreach (Match row in Regex.Matches(Html, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline))
-                if (row.Value.Contains(">" + Automation.GlUtils.Num2Farsi(number) + "<") || row.Value.Contains(">" + number + "<")) return row.Value;
+            {
+                string shown = Regex.IsMatch(number, "^[0-9]+$") ? Regex.Match(row.Value, ">[0-9۰-۹]+<").Value : row.Value;
+                if (shown.Contains(">" + Automation.GlUtils.Num2Farsi(number) + "<") || shown.Contains(">" + number + "<")) return row.Value;
+            }
             return null;
         }
 
