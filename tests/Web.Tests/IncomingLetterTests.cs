@@ -139,5 +139,20 @@ namespace Web.Tests
             Assert.Equal(0, Db("select count(*)" + where));
             Assert.Equal(1, Db("select count(*) from FileInput where ShomSabt = '" + other + "'"));
         }
+
+        [Fact]
+        public void AnEditedLetterKeepsOneRowPerAttachment()
+        {
+            Browser b = Admin();
+            b.Get("pInputForm.aspx");
+            foreach (string file in new[] { "a.txt", "b.txt" })
+                b.PostFile(new Dictionary<string, string> { { Browser.Content("btnAttach"), "x" } }, Browser.Content("FilePayvast"), file, new byte[] { 1 });
+            b.Click("btnSave", "x", "txtInpSenderOrganization", "بیمه", "txtSubject", "دو پیوست", "lstKarbarViewState", "کاربر ارشد|0;");
+            string number = Regex.Match(b.Message() ?? "", "با شماره < (\\d+) >ثبت شد").Groups[1].Value;
+            b.Click("btnSearch.x", "1", "btnSearch.y", "1", "txtSearch", number);
+            b.Click("btnSave", "x", "txtSubject", "دو پیوست اصلاحی");
+            Assert.Equal("نامه شما اصلاح گرديد", b.Message());
+            Assert.Equal(2, Db("select count(*) from FileInput where ShomSabt = '" + number + "'"));
+        }
     }
 }

@@ -48,5 +48,20 @@ namespace Web.Tests
             Assert.Equal("1", b.Value("hdnAlarmActivated"));
             Assert.Equal("pMailCart.aspx;پیغام جدید دارید;کاربر ارشد", b.Value("hdnParam2RightPnl"));
         }
+
+        [Fact]
+        public void ThePollAnnouncesALetterRegisteredToTheUser()
+        {
+            string name = "r" + Browser.Unique();
+            string code = Browser.CreateUser(name, "pw");
+            Browser admin = new Browser();
+            admin.LogIn();
+            admin.RegisterLetter("اداره پست", "خبر " + name, "کاربر " + name + "|" + code + ";");
+            Browser b = new Browser();
+            b.LogIn(name, "pw");
+            b.Get("pagerefresh.aspx");
+            Assert.Equal("1", b.Value("hdnAlarmActivated"));
+            Assert.Equal("pInputCartable.aspx;نامه وارده جدید دارید;دبیرخانه", b.Value("hdnParam2RightPnl"));
+        }
     }
 }

@@ -5,19 +5,24 @@ Public Class IncomingCartableTests
         Browser.EnsureSecretariat()
     End Sub
 
-    ''' <summary>A personal archive folder of the admin, made through PerBayganDef; its code.</summary>
-    Friend Shared Function NewFolder(b As Browser, name As String) As String
+    ''' <summary>A personal archive folder of the user logged in (the admin by default), made through PerBayganDef; its code.</summary>
+    Friend Shared Function NewFolder(b As Browser, name As String, Optional user As String = "0") As String
         b.Get("PerBayganDef.aspx")
         b.Click("btnSave", "x", "txtName", name)
-        Return Db("select Code from TypeOfBaygani where CodeUser = 0 and Dscr = N'" & name & "'").ToString()
+        Return Db("select Code from TypeOfBaygani where CodeUser = " & user & " and Dscr = N'" & name & "'").ToString()
     End Function
 
     <Fact>
     Public Sub CartableListsOpensAndArchivesALetterIntoAFolder()
+        ' A user of his own: the admin's cartable lists his many unread letters before a read one.
+        Dim name As String = "b" & Unique()
+        Dim code As String = Browser.CreateUser(name, "pw")
+        Dim admin As New Browser()
+        admin.LogIn()
+        Dim number As String = admin.RegisterLetter("سازمان برنامه", "بودجه", "کاربر " & name & "|" & code & ";")
         Dim b As New Browser()
-        b.LogIn()
-        Dim number As String = b.RegisterLetter("سازمان برنامه", "بودجه")
-        Dim folder As String = NewFolder(b, "بودجه " & Unique())
+        b.LogIn(name, "pw")
+        Dim folder As String = NewFolder(b, "بودجه " & Unique(), code)
         b.Get("pInputCartable.aspx")
         Dim open As String = b.RowControl(number, "ctl00")
         Assert.NotNull(open)

@@ -79,4 +79,23 @@ Public Class OutgoingRegistrationTests
         Assert.Equal("این شماره در لیست شماره های آزاد نیست", b.Message())
     End Sub
 
+    <Fact>
+    Public Sub InternalReceiverAndCopyFindTheLetterInTheirIncomingCartables()
+        Dim receiver As String = "r" & Unique()
+        Dim receiverCode As String = Browser.CreateUser(receiver, "pw")
+        Dim copy As String = "c" & Unique()
+        Dim copyCode As String = Browser.CreateUser(copy, "pw")
+        Dim b As New Browser()
+        b.LogIn()
+        Dim number As String = b.RegisterOutgoing("داخلی " & receiver, "گیرنده|" & receiverCode & "|1;", "lstReciveRooViewState", "رونوشت|" & copyCode & "|1;")
+        For Each user As String() In {New String() {receiver, receiverCode, "0"}, New String() {copy, copyCode, "1"}}
+            Dim inbox As New Browser()
+            inbox.LogIn(user(0), "pw")
+            inbox.Get("pInputCartable.aspx")
+            inbox.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", Browser.Content("inCartableTap")}, {"__EVENTARGUMENT", user(2)}})
+            Dim incoming As String = Db("select SHOM_SABT from Input where DakheliOutPutShomSabt = '" & number & "' and GIRANDE = " & user(1)).ToString().Trim()
+            Assert.NotNull(inbox.Row(incoming))
+        Next
+    End Sub
+
 End Class

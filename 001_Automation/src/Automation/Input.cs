@@ -63,7 +63,8 @@ namespace Automation
         public Input()
         {
             SHOM_SABT = string.Empty;
-            SABT_DATE = string.Empty;
+            SABT_DATE = DateTimeUtil.GetCurrentFarsiDate();
+            VAZ_NAMEH = 1;
             Dakheli = "0";
             DakheliOutPutShomSabt = string.Empty;
             ActivateDate = string.Empty;
@@ -163,18 +164,19 @@ namespace Automation
             command.Parameters.AddWithValue("@GIRANDE", GIRANDE);
         }
 
-        /// <summary>Adds this receiver's copy of a newly registered letter (serial 1), registered by the current user.</summary>
+        /// <summary>Adds this receiver's copy of a newly registered letter (serial 1), registered by the current user now: the registration is its first referral.</summary>
         public void Insert(SqlConnection conn, SqlTransaction trn)
         {
             SerialNo = 1;
             USER_CODE = GlUtils.Cnv2Int(UserInfo.Code);
-            string sql = "insert into Input (" + string.Join(", ", Columns) + ", GIRANDE, LOCATION, SHOM_SABT, SerialNo, SABT_TIME, USER_CODE, MARK, MailRead, CHANGE, Roonevesht, Unit_Code, Erja_Code, Dakheli, TotalErjaCode, ActivateDate, DakheliOutPutShomSabt, Text_Shape) values (@"
-                + string.Join(", @", Columns) + ", @GIRANDE, @LOCATION, @SHOM_SABT, 1, @SABT_TIME, @USER_CODE, 0, 0, 0, @Roonevesht, @Unit_Code, @USER_CODE, @Dakheli, @TotalErjaCode, '', @DakheliOutPutShomSabt, @Text_Shape)";
+            SABT_TIME = DateTimeUtil.GetTime();
+            string sql = "insert into Input (" + string.Join(", ", Columns) + ", GIRANDE, LOCATION, SHOM_SABT, SerialNo, SABT_TIME, ERJA_DATE, ERJA_TIME, USER_CODE, MARK, MailRead, CHANGE, Roonevesht, Unit_Code, Erja_Code, Dakheli, TotalErjaCode, ActivateDate, DakheliOutPutShomSabt, Text_Shape) values (@"
+                + string.Join(", @", Columns) + ", @GIRANDE, @LOCATION, @SHOM_SABT, 1, @SABT_TIME, @SABT_DATE, @SABT_TIME, @USER_CODE, 0, 0, 0, @Roonevesht, @Unit_Code, @USER_CODE, @Dakheli, @TotalErjaCode, '', @DakheliOutPutShomSabt, @Text_Shape)";
             using (SqlCommand command = new SqlCommand(sql, conn, trn))
             {
                 AddFields(command);
                 command.Parameters.AddWithValue("@LOCATION", LOCATION);
-                command.Parameters.AddWithValue("@SABT_TIME", DateTimeUtil.GetTime());
+                command.Parameters.AddWithValue("@SABT_TIME", SABT_TIME);
                 command.Parameters.AddWithValue("@USER_CODE", USER_CODE);
                 command.Parameters.AddWithValue("@Unit_Code", Unit_Code ?? "");
                 command.Parameters.AddWithValue("@Dakheli", Dakheli ?? "0");
@@ -339,13 +341,18 @@ namespace Automation
             }
         }
 
-        /// <summary>Removes the letter's references, follow-ups and scans (POASP_DeleteAtfiPayroMailInput).</summary>
+        /// <summary>Removes the letter's references, follow-ups and scans (POASP_DeleteAtfiPayroMailInput) and its attachments, which the edit stores again.</summary>
         public static void DeleteAtfiPayroMailInputHistory(string ShomSabt, SqlConnection Conn, SqlTransaction trn)
         {
             using (SqlCommand command = new SqlCommand("POASP_DeleteAtfiPayroMailInput", Conn, trn))
             {
                 command.CommandType = CommandType.StoredProcedure;
                 command.Parameters.Add("@ShomareSabteVarede", SqlDbType.NVarChar, 20).Value = ShomSabt.Trim();
+                command.ExecuteNonQuery();
+            }
+            using (SqlCommand command = new SqlCommand("delete from FileInput where ltrim(rtrim(ShomSabt)) = @ShomSabt", Conn, trn))
+            {
+                command.Parameters.AddWithValue("@ShomSabt", ShomSabt.Trim());
                 command.ExecuteNonQuery();
             }
         }
