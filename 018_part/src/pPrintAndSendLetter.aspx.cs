@@ -327,9 +327,9 @@ public partial class pPrintAndSendLetter : System.Web.UI.Page
             else
             {
                 if (Girandes != string.Empty)
-                    Girandes = Girandes.Remove(Girandes.Length - 2, 2);//حذف آخرین اینتر به اضافه برگشت بعدی! یعنی ۲ تا
+                    Girandes = Girandes.Remove(Girandes.Length - Environment.NewLine.Length);//حذف آخرین اینتر
                 if (GirandeRoos != string.Empty)
-                    GirandeRoos = GirandeRoos.Remove(GirandeRoos.Length - 2, 2);//حذف آخرین اینتر به اضافه برگشت بعدی! یعنی ۲ تا
+                    GirandeRoos = GirandeRoos.Remove(GirandeRoos.Length - Environment.NewLine.Length);//حذف آخرین اینتر
 
                 outP.Girande_all = Girandes;
                 outP.GirandeRoo_all = GirandeRoos;

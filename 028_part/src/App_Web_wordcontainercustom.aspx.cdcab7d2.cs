@@ -548,11 +548,12 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
         {
             connection.Open();
             Thread.Sleep(1500);
+            bool changed = !GlUtils.ByteArrayCompare(output.OutMatn.matn, (byte[])UserSession.uploadAction1DocByteArray);
             output.OutMatn.matn = (byte[])UserSession.uploadAction1DocByteArray;
             try
             {
                 output.OutMatn.Update(output, connection, null);
-                if (!GlUtils.ByteArrayCompare(output.OutMatn.matn, (byte[])UserSession.uploadAction1DocByteArray))
+                if (changed)
                     output.SetSharhErja_Output("محتویات متن توسط این کاربر در کارتابل صادره تغییر کرده", "اصلاح", connection, null, null);
                 UserSession.outputObj = output;
                 GlUtils.RegLog(" SaveToDB() / محتویات متن توسط این کاربر تغییر کرده ", Path.GetFileName(Request.Path), "", "", "", "", "");

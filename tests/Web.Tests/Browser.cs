@@ -320,18 +320,18 @@ namespace Web.Tests
         }
 
         /// <summary>
-        /// Composes a letter to the admin in pDetailsOutPutCart: the letterhead picked, its text saved
-        /// by the editor, the signers ("name|code;" each, the last one signing); then the button
-        /// (btnTmpSave or btnSave).
+        /// Composes a letter to the admin (or the receivers given, "name|code|internal;" each) in
+        /// pDetailsOutPutCart: the letterhead picked, its text (which names the receivers) saved by the
+        /// editor, the signers ("name|code;" each, the last one signing); then the button (btnTmpSave or btnSave).
         /// </summary>
-        public string ComposeLetter(string paper, string subject, string signers, string button)
+        public string ComposeLetter(string paper, string subject, string signers, string button, string receivers = "کاربر ارشد|0|1;")
         {
             Get("pDetailsOutPutCart.aspx");
             Post(new Dictionary<string, string> { { "__EVENTTARGET", Content("lstPaper") }, { Content("lstPaper"), paper } });
-            SaveFromEditor("TypeWordContainer.aspx", Docx("@Shomare " + subject));
+            SaveFromEditor("TypeWordContainer.aspx", Docx("@Shomare " + subject + " @Girande"));
             // A letter is keyed by its typist and the second it was typed in.
             System.Threading.Thread.Sleep(1100);
-            return Click(button, "x", "lstSignersViewState", signers, "lstReciveViewState", "کاربر ارشد|0|1;", "txtSubject", subject);
+            return Click(button, "x", "lstSignersViewState", signers, "lstReciveViewState", receivers, "txtSubject", subject);
         }
 
         /// <summary>Opens DabirAadi (outgoing registration) with a new letterhead picked and its text saved by the editor.</summary>

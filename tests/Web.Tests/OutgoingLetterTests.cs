@@ -69,7 +69,9 @@ namespace Web.Tests
 
             Browser b = OpenToSign(signer, subject);
             Assert.Contains("WordContainerCustom.aspx", b.Url);
+            b.Post(new Dictionary<string, string> { { "btnChange", "x" } });
             b.SaveFromEditor("WordContainerCustom.aspx", Browser.Docx("@Shomare متن تازه"));
+            Assert.Equal(1, Db("select count(*) from SharhErjaOutput s, Output o" + where + " and s.type_code = o.TYPE_CODE and s.type_date = o.TYPE_DATE and s.type_time = o.TYPE_TIME and s.sharherja like N'محتویات متن%'"));
             Assert.Equal(Browser.Docx("@Shomare متن تازه").Length, ((byte[])Db("select m.matn from Matn m, Output o" + where.Replace("where", "where m.type_code = o.TYPE_CODE and m.type_date = o.TYPE_DATE and m.type_time = o.TYPE_TIME and"))).Length);
 
             b.PostFile(new Dictionary<string, string> { { "btnAttach", "x" } }, "FilePayvast", "a.txt", new byte[] { 1, 2 });
@@ -86,6 +88,25 @@ namespace Web.Tests
             Assert.Equal(1, Db("select EMZA from Output" + where));
             b.Get("pOutputCartable.aspx");
             Assert.Equal("نامه مورد نظر امضا شد", b.Message());
+        }
+
+        [Fact]
+        public void TheSignWindowShowsEveryReceiverWhole()
+        {
+            string signer = "w" + Unique();
+            string code = Browser.CreateUser(signer, "pw", "VY");
+            Browser admin = new Browser();
+            admin.LogIn();
+            string subject = "گیرندگان " + signer;
+            admin.ComposeLetter(admin.NewLetterhead("سربرگ " + signer), subject, "امضا|" + code + ";", "btnSave", "وزارت صنعت|1|0;کاربر ارشد|0|1;");
+            Browser b = OpenToSign(signer, subject);
+            using (System.IO.Compression.ZipArchive zip = new System.IO.Compression.ZipArchive(new System.IO.MemoryStream(b.GetBytes("UploadAction.aspx"))))
+            using (System.IO.StreamReader reader = new System.IO.StreamReader(zip.GetEntry("word/document.xml").Open()))
+            {
+                string text = Regex.Replace(reader.ReadToEnd(), "<[^>]+>", " ");
+                Assert.Contains("وزارت صنعت ", text);
+                Assert.Contains("کاربر ارشد ", text);
+            }
         }
 
         [Fact]

@@ -73,4 +73,21 @@ Public Class ComposeTests
         Assert.Matches("window.open\('WordContainerCustom.aspx\?ID= [^|']+\|pOutputCartable'", user.Html)
     End Sub
 
+    <Fact>
+    Public Sub AReopenedUnfinishedLetterHandsTheEditorItsStoredText()
+        Dim signer As String = "e" & Unique()
+        Dim signerCode As String = Browser.CreateUser(signer, "pw", "VY")
+        Dim subject As String = "ناتمام " & signer
+        Dim typist As New Browser()
+        typist.LogIn()
+        typist.ComposeLetter(typist.NewLetterhead("سربرگ " & signer), subject, "امضا|" & signerCode & ";", "btnTmpSave")
+        Dim b As New Browser()
+        b.LogIn()
+        b.Get("NotFinished.aspx?ID=TAMAM='0'")
+        b.PostRowLink(subject)
+        b.Click("btnOpenWord", "x")
+        Assert.Contains("TypeWordContainer.aspx", b.Html)
+        Assert.Equal(CType(Db("select m.matn from Matn m, Output o where o.MOZOU = N'" & subject & "' and m.type_code = o.TYPE_CODE and m.type_date = o.TYPE_DATE and m.type_time = o.TYPE_TIME"), Byte()), b.GetBytes("UploadAction.aspx"))
+    End Sub
+
 End Class

@@ -251,7 +251,7 @@ namespace Automation{
                         this.Girande_all += dr["GirandeAshkhas"].ToString() + Environment.NewLine;
                     }
                     if (this.Girande_all != string.Empty)
-                        this.Girande_all = this.Girande_all.Remove(this.Girande_all.Length - 2, 2);
+                        this.Girande_all = this.Girande_all.Remove(this.Girande_all.Length - Environment.NewLine.Length);
                     // Each slash inside a recipient entry also becomes a line break, so "X/Y"
                     // prints on two lines.
                     this.Girande_all = this.Girande_all.Replace("/", Environment.NewLine);
@@ -262,7 +262,7 @@ namespace Automation{
                         this.GirandeRoo_all += dr["GirandeAshkhas"].ToString() + Environment.NewLine;
                     }
                     if (this.GirandeRoo_all != string.Empty)
-                        this.GirandeRoo_all = this.GirandeRoo_all.Remove(this.GirandeRoo_all.Length - 2, 2);
+                        this.GirandeRoo_all = this.GirandeRoo_all.Remove(this.GirandeRoo_all.Length - Environment.NewLine.Length);
                     this.GirandeRoo_all = this.GirandeRoo_all.Replace("/", Environment.NewLine);
 
                     AtPayShom = string.Empty;

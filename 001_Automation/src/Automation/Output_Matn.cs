@@ -91,7 +91,8 @@ namespace Automation
 
         /// <summary>
         /// Writes the text into the folder of that name in the user's temporary folder: the
-        /// document as matn.docx, or the pages as 0.jpg, 1.jpg, ...; returns the folder.
+        /// document as matn.docx, or the pages as 0.jpg, 1.jpg, ...; returns the folder. With openAfter
+        /// the document is the one the editor opens (UploadAction.aspx).
         /// </summary>
         public string CreateDocOrImagesInUserTmpPath(string folderName, bool clearFirst, bool openAfter)
         {
@@ -102,6 +103,7 @@ namespace Automation
                 GlUtils.CnvByteArrrayToFile(folder + "matn.docx", matn ?? new byte[0]);
             else
                 for (int i = 0; i < OutpImageList.Count; i++) GlUtils.CnvByteArrrayToFile(folder + i + ".jpg", OutpImageList[i]);
+            if (openAfter && TextShape == eMatnType.Doc) UserSession.uploadAction1DocByteArray = matn;
             return folder;
         }
 
