@@ -203,6 +203,8 @@ public partial class pInputForm : System.Web.UI.Page
                     hdnImgFiles.Value += System.IO.Path.GetFileName(imgs[i]) + "|";
                 }
             }
+            // The received pages are the letter's pages, as the scan window's uploads are.
+            UserSession.tmpImageArray = hdnImgFiles.Value.Split(new[] { '|' }, StringSplitOptions.RemoveEmptyEntries).Select(f => GlUtils.ConvertFileToByteArray(UserInfo.TmpDirectory + @"pInputForm\" + f)).ToList();
             //give  Attachment
             Input objInp = (Input)UserSession.InputObj;
             int cnt = 1;

@@ -31,8 +31,8 @@ namespace Web.Tests
             Assert.Equal("ثبت شد", b.Message());
         }
 
-        /// <summary>Registers a letter with an attached file to an organisation (051) with this machine's address, or to the receiver given, in DabirAadi; pPrintAndSendLetter is open on it. Returns its number.</summary>
-        static string RegisterToOrganisation(Browser b, string subject, string receiver = null)
+        /// <summary>Registers a letter (with an attached file unless told) to an organisation (051) with this machine's address, or to the receiver given, in DabirAadi; pPrintAndSendLetter is open on it. Returns its number.</summary>
+        static string RegisterToOrganisation(Browser b, string subject, string receiver = null, bool attach = true)
         {
             string signer = Browser.CreateUser("e" + Unique(), "pw", "V");
             if (receiver == null)
@@ -42,19 +42,23 @@ namespace Web.Tests
                 receiver = "سازمان " + subject + "|" + Browser.Scalar(Browser.Database, "select code from j_sazman where sazman = N'سازمان " + subject + "'") + "|0;";
             }
             b.NewOutgoingLetter(subject);
-            b.PostFile(new Dictionary<string, string> { { Browser.Content("btnAttach"), "x" } }, Browser.Content("FilePayvast"), "attached.txt", System.Text.Encoding.UTF8.GetBytes("پیوست " + subject));
-            Assert.Equal("الحاق شد", b.Message());
+            if (attach)
+            {
+                b.PostFile(new Dictionary<string, string> { { Browser.Content("btnAttach"), "x" } }, Browser.Content("FilePayvast"), "attached.txt", System.Text.Encoding.UTF8.GetBytes("پیوست " + subject));
+                Assert.Equal("الحاق شد", b.Message());
+            }
             b.Click("btnUplod", "x", "txtKarbarCode", signer, "txtSubject", subject, "txtKeyword", "ece", "lstReciveViewState", receiver);
             string number = Regex.Match(b.Url, "pPrintAndSendLetter.aspx\\?ID=(\\d+)$").Groups[1].Value;
             Assert.NotEqual("", number);
-            Assert.Contains("attached.txt", b.Html);
+            Assert.Equal(attach, b.Html.Contains("attached.txt"));
             return number;
         }
 
-        /// <summary>Sends the letter open in pPrintAndSendLetter, with its attachment, to its checked first receiver through WordContainerOutPrint, as TIFF (1) or ECE (2).</summary>
+        /// <summary>Sends the letter open in pPrintAndSendLetter, with its attachment if any, to its checked first receiver through WordContainerOutPrint, as TIFF (1) or ECE (2).</summary>
         static void Send(Browser b, string sendType)
         {
-            b.Click("btnSend_ECE", "x", "lstGirande$0", Box(b, "lstGirande$0"), "chkListAttached$0", Box(b, "chkListAttached$0"));
+            // A browser sends the attachment's box only where the letter has one.
+            b.Click("btnSend_ECE", "x", "lstGirande$0", Box(b, "lstGirande$0"), b.Html.Contains("chkListAttached$0") ? "chkListAttached$0" : "x", Box(b, "chkListAttached$0"));
             Assert.True(b.Html.Contains("WordContainerOutPrint.aspx?ID=email|pPrintAndSendLetter"), b.Message());
             b.Get("WordContainerOutPrint.aspx?ID=email|pPrintAndSendLetter");
             b.Post(new Dictionary<string, string> { { "btnSend_ECE", "x" }, { "rdoList_SendType", sendType } });
@@ -130,10 +134,18 @@ namespace Web.Tests
             Assert.Contains("f_.tiff", NewestMail());
 
             subject = "IMAP " + Unique();
-            string number = RegisterToOrganisation(b, subject);
+            string number = RegisterToOrganisation(b, subject, null, false);
             Send(b, "2");
             Receive(b, subject);
             Assert.Equal(number, b.Value("txtShomMail"));
+            b.Click("btnSave", "x", "txtInpSenderOrganization", "سازمان " + subject, "lstKarbarViewState", "کاربر ارشد|0;");
+            string registered = Regex.Match(b.Message() ?? "", "با شماره < (\\d+) >ثبت شد").Groups[1].Value;
+            Assert.NotEqual("", registered);
+            // The stored page is the sent letter's TIFF page, made a 1000x750 JPEG.
+            byte[] zip = (byte[])Browser.Scalar(Browser.Database, "select ImgName from MailInput where SHOM_SABT = '" + registered + "'");
+            using (System.IO.Compression.ZipArchive pages = new System.IO.Compression.ZipArchive(new MemoryStream(zip)))
+            using (System.Drawing.Image page = System.Drawing.Image.FromStream(pages.Entries[0].Open()))
+                Assert.Equal(1000, page.Width);
         }
 
         [Fact]
