@@ -31,13 +31,13 @@
         <tr><td><asp:Label ID="Label20" runat="server" Text="تاریخ ثبت" /></td><td><asp:TextBox ID="txtDateSabtYear" runat="server" Columns="4" />/<asp:TextBox ID="txtDateSabtMonth" runat="server" Columns="2" />/<asp:TextBox ID="txtDateSabtDay" runat="server" Columns="2" /></td></tr>
         <tr><td><asp:Label ID="Label11" runat="server" Text="موضوع" /></td><td><asp:TextBox ID="txtSubject" runat="server" Columns="60" /></td></tr>
         <tr><td><asp:Label ID="Label17" runat="server" Text="کلاسه" /></td><td><telerik:RadComboBox ID="cmdClass" runat="server" /></td></tr>
-        <tr><td><asp:Label ID="lblEmza" runat="server" Text="امضاکننده" /></td><td>کد <asp:TextBox ID="txtKarbarCode" runat="server" Columns="4" /> نام <input type="text" id="txtSignerName" runat="server" /></td></tr>
+        <tr><td><asp:Label ID="lblEmza" runat="server" Text="امضاکننده" /></td><td>کد <asp:TextBox ID="txtKarbarCode" runat="server" Columns="4" /> نام <input type="text" id="txtSignerName" runat="server" onkeyup="Lookup(this, 'outpSignerAdi', this.id, 'ctl00_ContentPlaceHolder1_txtKarbarCode')" /></td></tr>
         <tr><td><asp:Label ID="Label6" runat="server" Text="سربرگ" /></td><td><asp:DropDownList ID="lstPaper" runat="server" AutoPostBack="true" /> <telerik:RadButton ID="btnOpenWord" runat="server" Text="متن نامه" /> <telerik:RadButton ID="btnImgContent" runat="server" Text="تصویر متن" /></td></tr>
         <tr><td><asp:Label ID="Label9" runat="server" Text="فوریت" /></td><td><asp:DropDownList ID="cmdNoName" runat="server" /></td></tr>
         <tr><td><asp:Label ID="Label1" runat="server" Text="شکل متن" /></td><td><asp:DropDownList ID="cmbText_Shape1" runat="server" /></td></tr>
         <tr><td><asp:Label ID="Label18" runat="server" Text="نحوه ارسال" /></td><td><asp:DropDownList ID="cmdTypeSend" runat="server" /></td></tr>
         <tr><td><asp:Label ID="Label2" runat="server" Text="کلمات کلیدی" /></td><td><asp:TextBox ID="txtKeyword" runat="server" /></td></tr>
-        <tr><td>گیرنده</td><td>کد <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverCode" size="4" /> نام <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverName" />
+        <tr><td>گیرنده</td><td>کد <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverCode" size="4" /> نام <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverName" onkeyup="Lookup(this, byId('cmbReceiverKind').value == '1' ? 'inpGirandeNameDakheli' : 'outpReceiver', this.id, 'ctl00_ContentPlaceHolder1_txtReceiverCode')" />
             <select id="ctl00_ContentPlaceHolder1_cmbReceiverKind"><option value="1">داخلی</option><option value="0">سازمان</option></select>
             <input type="button" value="گیرنده" onclick="addReceiver('lstRecive')" /> <input type="button" value="رونوشت" onclick="addReceiver('lstReciveRoo')" />
             <span id="lblGirande" runat="server">گیرندگان</span> <asp:ListBox ID="lstRecive" runat="server" Rows="3" />

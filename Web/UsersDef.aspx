@@ -10,10 +10,10 @@
     <input type="hidden" id="hdnShowMsg" runat="server" />
     <table>
         <tr><td>کد</td><td><asp:TextBox ID="txtCode" runat="server" /></td></tr>
-        <tr><td>نام کاربری</td><td><asp:TextBox ID="txtName" runat="server" /></td></tr>
+        <tr><td>نام کاربری</td><td><asp:TextBox ID="txtName" runat="server" /> <asp:RequiredFieldValidator ID="RequiredFieldValidator1" runat="server" ControlToValidate="txtName" ErrorMessage="نام کاربری وارد نشده" ValidationGroup="Save" /></td></tr>
         <tr><td>رمز عبور</td><td><asp:TextBox ID="txtPass" runat="server" TextMode="Password" /></td></tr>
         <tr><td>تکرار رمز عبور</td><td><asp:TextBox ID="txtRePass" runat="server" TextMode="Password" /></td></tr>
-        <tr><td>نام و نام خانوادگی</td><td><asp:TextBox ID="txtFull_NAme" runat="server" /></td></tr>
+        <tr><td>نام و نام خانوادگی</td><td><asp:TextBox ID="txtFull_NAme" runat="server" /> <asp:RequiredFieldValidator ID="RequiredFieldValidator3" runat="server" ControlToValidate="txtFull_NAme" ErrorMessage="نام و نام خانوادگی وارد نشده" ValidationGroup="Save" /></td></tr>
         <tr><td>نام داخلی</td><td><asp:TextBox ID="txtDakheli_Name" runat="server" /></td></tr>
         <tr><td>جنسیت</td><td><telerik:RadComboBox ID="DrpDnSex" runat="server" /></td></tr>
         <tr><td>وضعیت</td><td><telerik:RadComboBox ID="DrpDnStatus" runat="server"><Items><telerik:RadComboBoxItem Value="0" Text="فعال" /><telerik:RadComboBoxItem Value="1" Text="غیرفعال" /></Items></telerik:RadComboBox></td></tr>
@@ -58,7 +58,7 @@
         </Items>
     </telerik:RadListBox>
     <telerik:RadButton ID="btnNew" runat="server" Text="جدید" />
-    <telerik:RadButton ID="btnSave" runat="server" Text="ثبت" />
+    <telerik:RadButton ID="btnSave" runat="server" Text="ثبت" ValidationGroup="Save" />
     <telerik:RadButton ID="btnDel" runat="server" Text="حذف" />
     <telerik:RadButton ID="btnSignOut" runat="server" Text="SignOut" />
     <div>کد جدید: <asp:TextBox ID="txtNewCode" runat="server" /> <input type="submit" id="btnTaeedChange" runat="server" value="تغییر کد کاربر" /></div>

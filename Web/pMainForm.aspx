@@ -1,7 +1,18 @@
 <%@ Page Language="C#" AutoEventWireup="true" Inherits="pMainForm" %>
 <!DOCTYPE html>
 <html dir="rtl">
-<head runat="server"><title>اتوماسیون اداری</title></head>
+<head runat="server"><title>اتوماسیون اداری</title>
+    <script type="text/javascript">
+        // The poll's news (pagerefresh.aspx): its text and sender; a click opens its page in the content frame.
+        function ShowAlarm(param) {
+            var parts = param.split(';'), link = document.getElementById('lnkAlarm');
+            link.href = parts[0];
+            link.innerHTML = '';
+            link.appendChild(document.createTextNode(parts[1] + (parts[2] ? ' - ' + parts[2] : '')));
+            document.getElementById('divAlarm').style.display = '';
+        }
+    </script>
+</head>
 <body>
     <form id="form1" runat="server">
         <input type="hidden" id="hdnExit" runat="server" />
@@ -17,6 +28,7 @@
             جانشینی: <asp:DropDownList ID="cmbReplacement" runat="server" AutoPostBack="true" OnSelectedIndexChanged="cmbReplacement_SelectedIndexChanged" />
             <asp:Button ID="btnRet" runat="server" Text="بازگشت" OnClick="btnRet_Click" />
         </div>
+        <div id="divAlarm" style="display:none"><a id="lnkAlarm" target="ifContent" onclick="document.getElementById('divAlarm').style.display = 'none';"></a></div>
         <table width="100%">
             <tr>
                 <td class="menu" valign="top" width="150" onclick="if (event.target.target == 'ifContent') document.getElementById('hdnPageName').value = event.target.getAttribute('href');">

@@ -23,7 +23,11 @@
     </div>
     <fieldset><legend>تاریخ پیگیری جدید</legend>
         <asp:TextBox ID="txtDateMail3" runat="server" Columns="4" />/<asp:TextBox ID="txtDateMail2" runat="server" Columns="2" />/<asp:TextBox ID="txtDateMail1" runat="server" Columns="2" />
-        <asp:Button ID="btnTaeedChange" runat="server" Text="ثبت" />
+        <asp:Button ID="btnTaeedChange" runat="server" Text="ثبت" ValidationGroup="Date" />
+        <asp:RangeValidator ID="RangeDate1" runat="server" ControlToValidate="txtDateMail1" Type="Integer" MinimumValue="1" MaximumValue="31" ErrorMessage="روز نامعتبر است" ValidationGroup="Date" />
+        <asp:RangeValidator ID="RangeDate2" runat="server" ControlToValidate="txtDateMail2" Type="Integer" MinimumValue="1" MaximumValue="12" ErrorMessage="ماه نامعتبر است" ValidationGroup="Date" />
+        <asp:RequiredFieldValidator ID="RequiredDate1" runat="server" ControlToValidate="txtDateMail1" ErrorMessage="روز وارد نشده" ValidationGroup="Date" />
+        <asp:RequiredFieldValidator ID="RequiredDate2" runat="server" ControlToValidate="txtDateMail2" ErrorMessage="ماه وارد نشده" ValidationGroup="Date" />
     </fieldset>
     <fieldset><legend>دستور مجدد</legend>
         <asp:TextBox ID="txtNote" runat="server" Columns="60" /> <asp:Button ID="btnDastoorTaeed" runat="server" Text="ثبت" />

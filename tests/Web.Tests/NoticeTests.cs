@@ -42,5 +42,20 @@ namespace Web.Tests
             b.Click("Button1", "x", "ddlYear", "1404", "ddlMonth", "01", "ddlDay", "02");
             Assert.Contains(title, b.Html);
         }
+
+        [Fact]
+        public void ANoticeEditedByItsTitleKeepsItsDay()
+        {
+            string title = "ویرایش " + DateTime.Now.ToString("HHmmssfff");
+            Browser b = new Browser();
+            b.LogIn();
+            b.Get("admin.aspx");
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", "ctl00$ContentPlaceHolder1$LinkButton1" } });
+            b.Get("admin.aspx");
+            b.PostBackLink("Edit");
+            string view = Browser.Content("DetailsView1$");
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", view + "ctl03" }, { view + "ctl01", title } });
+            Assert.Contains(title, b.Get("TELTERA_User.aspx"));
+        }
     }
 }
