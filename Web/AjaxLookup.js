@@ -1,4 +1,4 @@
-// The forms' lookups (AjaxEngine.aspx): as the user types in a box, the matches of its kind show
+// The forms' lookups (AjaxEngine.aspx): as the user types in a box (oninput), the matches of its kind show
 // under it; a click on one calls UpdateAjaxControl('text|returnControl|caller|code[|kind]'), which
 // puts the choice where the page's save reads it. caller is the id of the code box, if any.
 function Lookup(box, kind, returnControl, codeBox) {
@@ -10,9 +10,10 @@ function Lookup(box, kind, returnControl, codeBox) {
         list.style.position = 'absolute';
         box.parentNode.insertBefore(list, box.nextSibling);
     }
-    var request = new XMLHttpRequest();
-    request.open('GET', 'AjaxEngine.aspx?param=' + encodeURIComponent(kind + '|' + returnControl + '|' + box.value.replace(/\|/g, '') + '|' + (codeBox || '')), true);
-    request.onload = function () { list.innerHTML = request.responseText; list.style.display = ''; };
+    var request = new XMLHttpRequest(), text = box.value;
+    request.open('GET', 'AjaxEngine.aspx?param=' + encodeURIComponent(kind + '|' + returnControl + '|' + text.replace(/\|/g, '') + '|' + (codeBox || '')), true);
+    // An answer for an older text, come late, is not shown.
+    request.onload = function () { if (box.value == text) { list.innerHTML = request.responseText; list.style.display = ''; } };
     request.send();
 }
 

@@ -45,7 +45,7 @@
         <asp:ImageButton ID="btnPrint" runat="server" AlternateText="چاپ" OnClick="btnPrint_Click" />
         <asp:Button ID="btnPrint2" runat="server" Text="PDF" OnClick="btnPrint2_Click" />
         <fieldset><legend><input type="button" id="btnShowPanelErja" runat="server" value="ارجاع" /></legend>
-            گیرنده (کد): <asp:TextBox ID="txtKarbarCode" runat="server" Columns="6" onkeyup="Lookup(this, 'karbar', this.id, 'txtKarbarCode')" /> <input type="button" value="افزودن" onclick="addReceiver()" />
+            گیرنده (کد): <asp:TextBox ID="txtKarbarCode" runat="server" Columns="6" oninput="Lookup(this, 'karbar', this.id, 'txtKarbarCode')" /> <input type="button" value="افزودن" onclick="addReceiver()" />
             گروه: <asp:DropDownList ID="cmbGrpErja" runat="server" AutoPostBack="true" OnSelectedIndexChanged="cmbGrpErja_SelectedIndexChanged" />
             <asp:ListBox ID="lstKarbar" runat="server" Rows="4" />
             <input type="hidden" id="lstKarbarViewState" runat="server" />

@@ -17,10 +17,10 @@
     </telerik:RadTabStrip>
     <telerik:RadMultiPage ID="RadMultiPage1" runat="server">
         <telerik:RadPageView ID="RadPageView1" runat="server">
-            موضوع <input type="text" id="txtSubject" runat="server" onkeyup="Lookup(this, 'inpSubject', this.id)" /> کلاسه <telerik:RadComboBox ID="cmdClass" runat="server" /> کلمات کلیدی <asp:TextBox ID="txtKeyword" runat="server" />
+            موضوع <input type="text" id="txtSubject" runat="server" oninput="Lookup(this, 'inpSubject', this.id)" /> کلاسه <telerik:RadComboBox ID="cmdClass" runat="server" /> کلمات کلیدی <asp:TextBox ID="txtKeyword" runat="server" />
         </telerik:RadPageView>
         <telerik:RadPageView ID="RadPageView2" runat="server">
-            فرستنده <input type="text" id="txtSender" runat="server" onkeyup="Lookup(this, 'inpSender', this.id)" /> گیرنده <input type="text" id="txtGirande" runat="server" onkeyup="Lookup(this, 'karbarAll', this.id, 'ctl00_ContentPlaceHolder1_txtKarbarCode')" /> کد <asp:TextBox ID="txtKarbarCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtGirande')" />
+            فرستنده <input type="text" id="txtSender" runat="server" oninput="Lookup(this, 'inpSender', this.id)" /> گیرنده <input type="text" id="txtGirande" runat="server" oninput="Lookup(this, 'karbarAll', this.id, 'ctl00_ContentPlaceHolder1_txtKarbarCode')" /> کد <asp:TextBox ID="txtKarbarCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtGirande')" />
         </telerik:RadPageView>
         <telerik:RadPageView ID="RadPageView3" runat="server">
             از <asp:TextBox ID="txtShomMail1" runat="server" /> تا <asp:TextBox ID="txtShomMail2" runat="server" />
@@ -45,7 +45,7 @@
             <asp:Label ID="lblShomAtfi" runat="server" Text="شماره عطف" /> <asp:TextBox ID="txtShomAtfi" runat="server" /> <asp:Label ID="Label40" runat="server" Text="شماره پیرو" /> <asp:TextBox ID="txtshomPayro" runat="server" />
         </telerik:RadPageView>
         <telerik:RadPageView ID="RadPageView8" runat="server">
-            <asp:Label ID="Label41" runat="server" Text="ثبت کننده" /> <input type="text" id="txtSabtKonandeh" runat="server" onkeyup="Lookup(this, 'sabtKonandeh', this.id, 'ctl00_ContentPlaceHolder1_txtSabtCode')" /> <asp:TextBox ID="txtSabtCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtSabtKonandeh')" />
+            <asp:Label ID="Label41" runat="server" Text="ثبت کننده" /> <input type="text" id="txtSabtKonandeh" runat="server" oninput="Lookup(this, 'sabtKonandeh', this.id, 'ctl00_ContentPlaceHolder1_txtSabtCode')" /> <asp:TextBox ID="txtSabtCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtSabtKonandeh')" />
         </telerik:RadPageView>
         <telerik:RadPageView ID="RadPageView9" runat="server">
             <asp:Panel ID="pnlDaste" runat="server"><asp:Label ID="Label2" runat="server" Text="دسته ها" /> <asp:ListBox ID="lstDaste" runat="server" Rows="4" SelectionMode="Multiple" /></asp:Panel>

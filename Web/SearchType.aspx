@@ -10,14 +10,14 @@
     </telerik:RadTabStrip>
     <telerik:RadMultiPage ID="RadMultiPage1" runat="server">
         <telerik:RadPageView ID="RadPageView1" runat="server">
-            موضوع <input type="text" id="txtSubject" runat="server" onkeyup="Lookup(this, 'outpSubject', this.id)" /> کلاسه <telerik:RadComboBox ID="cmdClass" runat="server" /> کلمات کلیدی <asp:TextBox ID="txtKeyword" runat="server" />
+            موضوع <input type="text" id="txtSubject" runat="server" oninput="Lookup(this, 'outpSubject', this.id)" /> کلاسه <telerik:RadComboBox ID="cmdClass" runat="server" /> کلمات کلیدی <asp:TextBox ID="txtKeyword" runat="server" />
         </telerik:RadPageView>
         <telerik:RadPageView ID="RadPageView2" runat="server">
-            امضاکننده <input type="text" id="txtKarbar" runat="server" onkeyup="Lookup(this, 'karbarAll', this.id, 'ctl00_ContentPlaceHolder1_txtKarbarCode')" /> کد <asp:TextBox ID="txtKarbarCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtKarbar')" /> گیرنده <input type="text" id="txtReceiver" runat="server" onkeyup="Lookup(this, 'outpReceiver', this.id)" />
+            امضاکننده <input type="text" id="txtKarbar" runat="server" oninput="Lookup(this, 'karbarAll', this.id, 'ctl00_ContentPlaceHolder1_txtKarbarCode')" /> کد <asp:TextBox ID="txtKarbarCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtKarbar')" /> گیرنده <input type="text" id="txtReceiver" runat="server" oninput="Lookup(this, 'outpReceiver', this.id)" />
         </telerik:RadPageView>
         <telerik:RadPageView ID="RadPageView5" runat="server">
-            <asp:Label ID="Label41" runat="server" Text="ثبت کننده" /> <input type="text" id="txtSabtkonandeh" runat="server" onkeyup="Lookup(this, 'sabtKonandeh', this.id, 'ctl00_ContentPlaceHolder1_txtSabtCode')" /> <asp:TextBox ID="txtSabtCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtSabtkonandeh')" />
-            <asp:Label ID="Label6" runat="server" Text="تایپیست" /> <input type="text" id="txtTypekonande" runat="server" onkeyup="Lookup(this, 'typekonande', this.id, 'ctl00_ContentPlaceHolder1_txtTypeCode')" /> <asp:TextBox ID="txtTypeCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtTypekonande')" />
+            <asp:Label ID="Label41" runat="server" Text="ثبت کننده" /> <input type="text" id="txtSabtkonandeh" runat="server" oninput="Lookup(this, 'sabtKonandeh', this.id, 'ctl00_ContentPlaceHolder1_txtSabtCode')" /> <asp:TextBox ID="txtSabtCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtSabtkonandeh')" />
+            <asp:Label ID="Label6" runat="server" Text="تایپیست" /> <input type="text" id="txtTypekonande" runat="server" oninput="Lookup(this, 'typekonande', this.id, 'ctl00_ContentPlaceHolder1_txtTypeCode')" /> <asp:TextBox ID="txtTypeCode" runat="server" Columns="4" onchange="LookupCode(this, 'ctl00_ContentPlaceHolder1_txtTypekonande')" />
             <asp:Label ID="Label11" runat="server" Text="کاربر" /> <asp:TextBox ID="txtUser" runat="server" /> <asp:DropDownList ID="DrpDnTypeCode" runat="server" />
         </telerik:RadPageView>
     </telerik:RadMultiPage>

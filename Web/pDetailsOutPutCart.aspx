@@ -25,9 +25,9 @@
         <tr><td>فوریت</td><td><telerik:RadComboBox ID="cmdNoName" runat="server" /></td></tr>
         <tr><td>موضوع</td><td><asp:TextBox ID="txtSubject" runat="server" Columns="60" /></td></tr>
         <tr><td>خلاصه</td><td><asp:TextBox ID="txtSummary" runat="server" TextMode="MultiLine" /></td></tr>
-        <tr><td>امضاکنندگان</td><td>کد <asp:TextBox ID="txtSignerCode" runat="server" Columns="4" /> نام <input type="text" id="txtSignerName" runat="server" onkeyup="Lookup(this, 'outpSigner', this.id, 'ctl00_ContentPlaceHolder1_txtSignerCode')" />
+        <tr><td>امضاکنندگان</td><td>کد <asp:TextBox ID="txtSignerCode" runat="server" Columns="4" /> نام <input type="text" id="txtSignerName" runat="server" oninput="Lookup(this, 'outpSigner', this.id, 'ctl00_ContentPlaceHolder1_txtSignerCode')" />
             <input type="button" value="افزودن" onclick="addSigner()" /> <asp:ListBox ID="lstSigners" runat="server" Rows="3" /></td></tr>
-        <tr><td>گیرنده</td><td>کد <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverCode" size="4" /> نام <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverName" onkeyup="Lookup(this, byId('cmbReceiverKind').value == '1' ? 'inpGirandeNameDakheli' : 'outpReceiver', this.id, 'ctl00_ContentPlaceHolder1_txtReceiverCode')" />
+        <tr><td>گیرنده</td><td>کد <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverCode" size="4" /> نام <input type="text" id="ctl00_ContentPlaceHolder1_txtReceiverName" oninput="Lookup(this, byId('cmbReceiverKind').value == '1' ? 'inpGirandeNameDakheli' : 'outpReceiver', this.id, 'ctl00_ContentPlaceHolder1_txtReceiverCode')" />
             <select id="ctl00_ContentPlaceHolder1_cmbReceiverKind"><option value="1">داخلی</option><option value="0">سازمان</option></select>
             <input type="button" value="گیرنده" onclick="addReceiver('lstRecive')" /> <input type="button" value="رونوشت" onclick="addReceiver('lstReciveRoo')" />
             <asp:ListBox ID="lstRecive" runat="server" Rows="3" /> <asp:ListBox ID="lstReciveRoo" runat="server" Rows="3" /></td></tr>

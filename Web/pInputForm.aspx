@@ -20,8 +20,8 @@
         <tr><td>شماره نامه</td><td><asp:TextBox ID="txtShomMail" runat="server" /></td></tr>
         <tr><td>تاریخ نامه</td><td><asp:TextBox ID="txtDateMail3" runat="server" Columns="4" />/<asp:TextBox ID="txtDateMail2" runat="server" Columns="2" />/<asp:TextBox ID="txtDateMail1" runat="server" Columns="2" /></td></tr>
         <tr><td>نحوه ارسال</td><td><telerik:RadComboBox ID="cmdTypeSend" runat="server" /> فوریت <telerik:RadComboBox ID="cmdNoName" runat="server" /> وضعیت <telerik:RadComboBox ID="DropDnVazName" runat="server" /></td></tr>
-        <tr><td>فرستنده</td><td><input type="text" id="txtInpSenderOrganization" runat="server" onkeyup="Lookup(this, 'inpSenderOrg', this.id, 'ctl00_ContentPlaceHolder1_txtOrgCode')" /> کد <asp:TextBox ID="txtOrgCode" runat="server" Columns="6" /></td></tr>
-        <tr><td>گیرندگان</td><td><asp:TextBox ID="txtGirande" runat="server" onkeyup="Lookup(this, 'inpGirande', 'ctl00_ContentPlaceHolder1_lstKarbar')" /> گروه <asp:DropDownList ID="cmbGrpErja" runat="server" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" />
+        <tr><td>فرستنده</td><td><input type="text" id="txtInpSenderOrganization" runat="server" oninput="Lookup(this, 'inpSenderOrg', this.id, 'ctl00_ContentPlaceHolder1_txtOrgCode')" /> کد <asp:TextBox ID="txtOrgCode" runat="server" Columns="6" /></td></tr>
+        <tr><td>گیرندگان</td><td><asp:TextBox ID="txtGirande" runat="server" oninput="Lookup(this, 'inpGirande', 'ctl00_ContentPlaceHolder1_lstKarbar')" /> گروه <asp:DropDownList ID="cmbGrpErja" runat="server" AutoPostBack="true" OnSelectedIndexChanged="DropDownList1_SelectedIndexChanged" />
             <asp:ListBox ID="lstKarbar" runat="server" Rows="4" /></td></tr>
         <tr><td>کلاسه</td><td><asp:TextBox ID="txtClass" runat="server" Columns="6" /> <telerik:RadComboBox ID="cmdClass" runat="server" /></td></tr>
         <tr><td>موضوع</td><td><asp:TextBox ID="txtSubject" runat="server" Columns="60" /></td></tr>
