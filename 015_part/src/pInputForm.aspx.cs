@@ -187,12 +187,13 @@ public partial class pInputForm : System.Web.UI.Page
             {
                 byte[] img = Convert.FromBase64String(ds.Tables["Origin"].Rows[0]["Origin_Text"].ToString());
 
-                GemBox.Document.DocumentModel DocumentModel = GemBox.Document.DocumentModel.Load(new MemoryStream((byte[])UserSession.uploadAction1DocByteArray), GemBox.Document.LoadOptions.DocxDefault);
+                GemBox.Document.DocumentModel DocumentModel = GemBox.Document.DocumentModel.Load(new MemoryStream(img), GemBox.Document.LoadOptions.DocxDefault);
 
                 //Set document background color to white.
                 OpenXmlGemBox.SetSectionBackgroundColor(DocumentModel, new GemBox.Document.Color(255, 255, 255));
 
                 GemBox.Document.ImageSaveOptions JpgSaveOptions = new GemBox.Document.ImageSaveOptions(GemBox.Document.ImageSaveFormat.Tiff);
+                Directory.CreateDirectory(UserInfo.TmpDirectory + "pInputForm");
 
                 DocumentModel.Save(UserInfo.TmpDirectory+"pInputForm\\f_.tiff", JpgSaveOptions);
 

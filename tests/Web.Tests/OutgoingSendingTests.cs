@@ -149,6 +149,30 @@ namespace Web.Tests
         }
 
         [Fact]
+        public void AnEceLetterWhosePageIsAWordDocumentRegistersWithItsPage()
+        {
+            Browser b = new Browser();
+            b.LogIn();
+            MailSettings(b, "IMAP");
+            string subject = "WORD " + Unique();
+            string xml = "<?xml version=\"1.0\" encoding=\"utf-8\"?><Letter><Sender Organization=\"سازمان ورد\" Code=\"7\" /><LetterNo>555</LetterNo><LetterDateTime ShowAs=\"gregorian\">"
+                + DateTime.Now + "</LetterDateTime><Subject>" + subject + "</Subject><Origins><Origin ContentType=\"application/msword\" Extension=\"docx\">"
+                + Convert.ToBase64String(Browser.Docx("متن ورد")) + "</Origin></Origins></Letter>";
+            using (System.Net.Mail.MailMessage mail = new System.Net.Mail.MailMessage("other@localhost", "dabir@localhost", subject, "ece"))
+            using (System.Net.Mail.SmtpClient smtp = new System.Net.Mail.SmtpClient("127.0.0.1", int.Parse(Environment.GetEnvironmentVariable("SMTP_PORT") ?? "2525")))
+            {
+                mail.Headers.Add("X-ECE_SEND", "1.01");
+                mail.Attachments.Add(new System.Net.Mail.Attachment(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(xml)), "ECE.xml"));
+                smtp.Send(mail);
+            }
+            Receive(b, subject);
+            b.Click("btnSave", "x", "lstKarbarViewState", "کاربر ارشد|0;");
+            string registered = Regex.Match(b.Message() ?? "", "با شماره < (\\d+) >ثبت شد").Groups[1].Value;
+            Assert.NotEqual("", registered);
+            Assert.Equal("zipjpgs", Browser.Scalar(Browser.Database, "select FileName from MailInput where SHOM_SABT = '" + registered + "'"));
+        }
+
+        [Fact]
         public void AnAttachmentIsShownByTheFileViewers()
         {
             Browser b = new Browser();
