@@ -87,9 +87,15 @@ namespace Web.Tests
             Get("pInputForm.aspx");
             Upload("SabteVarede.aspx", "page", "page.jpg", ScannedPage());
             Click("btnSave", "x", "txtInpSenderOrganization", sender, "txtShomMail", "100", "txtSubject", subject, "lstKarbarViewState", receivers);
-            Match number = Regex.Match(Message() ?? "", "با شماره < (\\d+) >ثبت شد");
-            Assert.True(number.Success, Message());
-            return number.Groups[1].Value;
+            string number = RegisteredNumber();
+            Assert.True(number != "", Message());
+            return number;
+        }
+
+        /// <summary>The number that the message of pInputForm's save gives a registered letter, or "".</summary>
+        public string RegisteredNumber()
+        {
+            return Regex.Match(Message() ?? "", "با شماره < (\\d+) >ثبت شد").Groups[1].Value;
         }
 
         /// <summary>The grid row that shows the text, or whose first number is the letter's number (in Persian or Latin

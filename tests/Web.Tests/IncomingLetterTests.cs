@@ -148,7 +148,7 @@ namespace Web.Tests
             foreach (string file in new[] { "a.txt", "b.txt" })
                 b.PostFile(new Dictionary<string, string> { { Browser.Content("btnAttach"), "x" } }, Browser.Content("FilePayvast"), file, new byte[] { 1 });
             b.Click("btnSave", "x", "txtInpSenderOrganization", "بیمه", "txtSubject", "دو پیوست", "lstKarbarViewState", "کاربر ارشد|0;");
-            string number = Regex.Match(b.Message() ?? "", "با شماره < (\\d+) >ثبت شد").Groups[1].Value;
+            string number = b.RegisteredNumber();
             b.Click("btnSearch.x", "1", "btnSearch.y", "1", "txtSearch", number);
             b.Click("btnSave", "x", "txtSubject", "دو پیوست اصلاحی");
             Assert.Equal("نامه شما اصلاح گرديد", b.Message());

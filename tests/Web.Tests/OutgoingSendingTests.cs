@@ -139,7 +139,7 @@ namespace Web.Tests
             Receive(b, subject);
             Assert.Equal(number, b.Value("txtShomMail"));
             b.Click("btnSave", "x", "txtInpSenderOrganization", "سازمان " + subject, "lstKarbarViewState", "کاربر ارشد|0;");
-            string registered = Regex.Match(b.Message() ?? "", "با شماره < (\\d+) >ثبت شد").Groups[1].Value;
+            string registered = b.RegisteredNumber();
             Assert.NotEqual("", registered);
             // The stored page is the sent letter's TIFF page, made a 1000x750 JPEG.
             byte[] zip = (byte[])Browser.Scalar(Browser.Database, "select ImgName from MailInput where SHOM_SABT = '" + registered + "'");
@@ -167,7 +167,7 @@ namespace Web.Tests
             }
             Receive(b, subject);
             b.Click("btnSave", "x", "lstKarbarViewState", "کاربر ارشد|0;");
-            string registered = Regex.Match(b.Message() ?? "", "با شماره < (\\d+) >ثبت شد").Groups[1].Value;
+            string registered = b.RegisteredNumber();
             Assert.NotEqual("", registered);
             Assert.Equal("zipjpgs", Browser.Scalar(Browser.Database, "select FileName from MailInput where SHOM_SABT = '" + registered + "'"));
         }
