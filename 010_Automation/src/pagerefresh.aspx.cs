@@ -40,6 +40,8 @@ namespace Automation
                 using (SqlConnection conn = new SqlConnection(UserSession.ConnStr))
                 {
                     conn.Open();
+                    // A user with no UserSummary row gets one, so the updates below store what he has seen.
+                    ExecuteNonQuery("insert into UserSummary (USER_CODE) select @UserCode where not exists (select * from UserSummary where USER_CODE = @UserCode)", conn, new SqlParameter("@UserCode", UserCode));
                     // The scalar is "date+time;code". Only the first row of the descending order
                     // is used, so it is the newest letter. str() pads the code with leading
                     // blanks, which is why each part is trimmed after the split.
@@ -195,8 +197,7 @@ namespace Automation
         }
 
         /// <summary>
-        /// Returns the number of rows affected. If the user has no UserSummary row, nothing is
-        /// stored, and the same item is alerted again on the next refresh.
+        /// Returns the number of rows affected.
         /// </summary>
         private static int ExecuteNonQuery(string sqlstr, SqlConnection conn, params SqlParameter[] parameters)
         {

@@ -30,27 +30,7 @@ namespace Web.Tests
         }
 
         [Fact]
-        public void ThePollAnnouncesANewMessage()
-        {
-            string name = "n" + DateTime.Now.ToString("HHmmssfff");
-            Browser.CreateUser(name, "pw");
-            Browser b = new Browser();
-            b.LogIn(name, "pw");
-            b.Get("pagerefresh.aspx");
-            Assert.Equal("", b.Value("hdnAlarmActivated"));
-
-            Browser admin = new Browser();
-            admin.LogIn();
-            admin.Get("SendMail.aspx");
-            admin.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("chkEverybody") }, { Browser.Content("chkEverybody"), "on" } });
-            admin.Click("btnSend", "x", "txtSubject", "خبر " + name);
-            b.Get("pagerefresh.aspx");
-            Assert.Equal("1", b.Value("hdnAlarmActivated"));
-            Assert.Equal("pMailCart.aspx;پیغام جدید دارید;کاربر ارشد", b.Value("hdnParam2RightPnl"));
-        }
-
-        [Fact]
-        public void ThePollAnnouncesALetterRegisteredToTheUser()
+        public void ThePollAnnouncesEachNewItemOnce()
         {
             string name = "r" + Browser.Unique();
             string code = Browser.CreateUser(name, "pw");
@@ -62,6 +42,15 @@ namespace Web.Tests
             b.Get("pagerefresh.aspx");
             Assert.Equal("1", b.Value("hdnAlarmActivated"));
             Assert.Equal("pInputCartable.aspx;نامه وارده جدید دارید;دبیرخانه", b.Value("hdnParam2RightPnl"));
+            b.Get("pagerefresh.aspx");
+            Assert.Equal("", b.Value("hdnAlarmActivated"));
+
+            admin.Get("SendMail.aspx");
+            admin.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("chkEverybody") }, { Browser.Content("chkEverybody"), "on" } });
+            admin.Click("btnSend", "x", "txtSubject", "خبر " + name);
+            b.Get("pagerefresh.aspx");
+            Assert.Equal("1", b.Value("hdnAlarmActivated"));
+            Assert.Equal("pMailCart.aspx;پیغام جدید دارید;کاربر ارشد", b.Value("hdnParam2RightPnl"));
         }
     }
 }
