@@ -465,12 +465,21 @@ namespace Automation.CSCode.DBManager
 			this.dvDeleted = new DataView();
 			this.dvUndeleted.Table = dSet.Tables[tableName];
 			this.dvDeleted.Table = dSet.Tables[tableName];
+			if (dSet.Tables[tableName].Columns.Contains("Deleted"))
+			{
+				this.dvUndeleted.RowFilter = "Deleted = 0";
+				this.dvDeleted.RowFilter = "Deleted = 1";
+			}
 			addedViews = new ViewCollection(dSet.Tables[tableName]);
 		}
 		void AttacheEvents()
 		{
 			this.dSet.Tables[tableName].ColumnChanged += new DataColumnChangeEventHandler(DBHandler_ColumnChanged);
 			this.dSet.Tables[tableName].ColumnChanging += new DataColumnChangeEventHandler(DBHandler_ColumnChanging);
+			this.dSet.Tables[tableName].RowDeleted += new DataRowChangeEventHandler(DBHandler_RowDeleted);
+			this.dSet.Tables[tableName].RowDeleting += new DataRowChangeEventHandler(DBHandler_RowDeleting);
+			this.dSet.Tables[tableName].RowChanged += new DataRowChangeEventHandler(DBHandler_RowChanged);
+			this.dSet.Tables[tableName].RowChanging += new DataRowChangeEventHandler(DBHandler_RowChanging);
 		}
 		void InitializeDataAdapter()
 		{
