@@ -491,13 +491,13 @@ namespace Automation
                     this.sHOM_SABTField = reader["sHOM_SABT"].ToString();
                     this.mailInputIDField = GlUtils.Cnv2Long(reader["mailInputID"]);
                     this.fileNameField = reader["fileName"].ToString();
-                    imgField = (byte[])reader["ImgName"];
+                    imgField = reader["ImgName"] != System.DBNull.Value ? (byte[])reader["ImgName"] : new byte[0];
 
                     List<MemoryStream> imageMemoryStreamList = new List<MemoryStream>();
                     UnCompressedImgSize = Img.Length;
                     if (this.FileName != "zipjpgs")
                         imageMemoryStreamList.Add(new MemoryStream(Img));
-                    else
+                    else if (Img.Length > 0)
                         imageMemoryStreamList = Zip.ReadZip(new MemoryStream(Img));
 
                     this.InpImageList = new List<byte[]>();
