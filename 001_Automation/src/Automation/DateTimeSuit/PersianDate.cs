@@ -167,10 +167,14 @@ using Pririnex.Utility.DateTimeSuit;
 
 
         /// <summary>
-        /// Both operands are dereferenced, so a null on either side throws instead of comparing.
+        /// Two nulls are equal, and a null on only one side gives false.
         /// </summary>
         public static bool operator ==(PersianDate rhs, PersianDate lhs)
         {
+            if (ReferenceEquals(rhs, lhs))
+                return true;
+            if (ReferenceEquals(rhs, null) || ReferenceEquals(lhs, null))
+                return false;
             return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs.ToInt32()) == 0;
         }
 
@@ -186,7 +190,7 @@ using Pririnex.Utility.DateTimeSuit;
 
         public static bool operator !=(PersianDate rhs, PersianDate lhs)
         {
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs.ToInt32()) != 0;
+            return !(rhs == lhs);
         }
 
         public static bool operator !=(PersianDate rhs, int lhs)
@@ -313,13 +317,11 @@ using Pririnex.Utility.DateTimeSuit;
         }
 
         /// <summary>
-        /// The Jalali parts are passed straight to the DateTime constructor and are read as
-        /// Gregorian, so the result is not the converted date. For example, 1398/10/26 becomes year
-        /// 1398 of DateTime. ToGregorianDate returns the converted date.
+        /// Returns the converted Gregorian date, the same value as ToGregorianDate.
         /// </summary>
         public static explicit operator DateTime(PersianDate operand)
         {
-            return new DateTime(operand.Year, operand.Month, operand.Day);
+            return operand.gregorianDate;
         }
 
         public static explicit operator int(PersianDate operand)
@@ -436,12 +438,11 @@ using Pririnex.Utility.DateTimeSuit;
         }
 
         /// <summary>
-        /// This is reference-based while Equals compares the date value, so equal dates can hash
-        /// differently in dictionaries and sets.
+        /// Based on the same yyyymmdd value that Equals compares, so equal dates hash alike.
         /// </summary>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return ToInt32();
         }
 
         /// <summary>
@@ -453,10 +454,9 @@ using Pririnex.Utility.DateTimeSuit;
         /// <returns>True or False.</returns>
         public override bool Equals(object obj)
         {
-            // A non-PersianDate argument throws instead of returning false, and a null argument
-            // throws too.
+            // A null or non-PersianDate argument gives false.
             if (!(obj is PersianDate))
-                throw new ArgumentException("Comparing value is not of type PersianDate.");
+                return false;
 
             return this == (PersianDate)obj;
         }
@@ -572,7 +572,7 @@ using Pririnex.Utility.DateTimeSuit;
 
         /// <summary>
         /// Checks the basic ranges first. Months 7 to 12 allow at most 30 days. Day 30 of month 12
-        /// is accepted even in non-leap years.
+        /// is accepted only in leap years.
         /// </summary>
         private bool DateIsValid()
         {
@@ -582,6 +582,9 @@ using Pririnex.Utility.DateTimeSuit;
                 return false;
 
             if (month > 6 && day > 30)
+                return false;
+
+            if (month == 12 && day == 30 && !IsLeapYear())
                 return false;
 
             // Compares through the int operators, which call ToInt32 on this partly built
