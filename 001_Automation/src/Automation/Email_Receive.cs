@@ -299,7 +299,8 @@ namespace Automation
                                     dsff.ReadXml(srff);
                                     DateTime dt = Convert.ToDateTime(dsff.Tables["LetterDateTime"].Rows[0]["LetterDateTime_Text"]);
 
-                                    this.ReseivedMessages.Rows.Add(dr);
+                                    if (dr.RowState == DataRowState.Detached)
+                                        this.ReseivedMessages.Rows.Add(dr);
                                 }
                                 dr["eAttachFiles"] = dr["eAttachFiles"].ToString().Remove(dr["eAttachFiles"].ToString().Length - 1, 1);
                             }
