@@ -104,7 +104,11 @@ namespace Automation
             ImageFlags flags = (ImageFlags)image.Flags;
 
             if (StrToAdd != string.Empty)
-                image = PaintOnImage(image, StrToAdd);
+            {
+                System.Drawing.Image painted = PaintOnImage(image, StrToAdd);
+                image.Dispose();
+                image = painted;
+            }
 
             if (fileNames.Length == 1)
             {
