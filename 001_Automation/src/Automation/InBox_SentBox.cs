@@ -17,9 +17,10 @@ namespace Automation
             using (SqlConnection LocalConn = new SqlConnection(UserSession.SecurityConnectionString))
             {
                 LocalConn.Open();
-                string LocalSQL = "select * from Sent_ECE ";
+                string LocalSQL = "select * from Sent_ECE where ShomSabt = @ShomSabt";
                 using (SqlCommand LocalCm = new SqlCommand(LocalSQL, LocalConn))
                 {
+                    LocalCm.Parameters.AddWithValue("@ShomSabt", ShomSabt);
                     // SingleRow returns at most one row, and only that first row is read.
                     using (SqlDataReader LocalRecord = LocalCm.ExecuteReader(System.Data.CommandBehavior.SingleRow))
                     {
@@ -125,22 +126,20 @@ namespace Automation
 
         public void Insert()
         {
-            // The new ID is the current maximum plus one (a maximum of 41 gives 42). It is stored
-            // on this object before the insert, so Id holds the stored key afterwards.
-            id = GetMaxID() + 1;
+            // The new ID is the current maximum plus one (a maximum of 41 gives 42). It is computed
+            // within the insert statement and stored on this object, so Id holds the stored key afterwards.
             using (SqlConnection LocalConn = new SqlConnection(UserSession.SecurityConnectionString))
             {
                 using (SqlCommand cm = new SqlCommand())
                 {
                     cm.Connection = LocalConn;
-                    cm.CommandText = "Insert INTO Sent_ECE (ID, ShomSabt,ReceiverCode,ReceiveType,InOut) values (@ID, @ShomSabt,@ReceiverCode,@ReceiveType,@InOut)";
-                    cm.Parameters.AddWithValue("@ID", id);
+                    cm.CommandText = "Insert INTO Sent_ECE (ID, ShomSabt,ReceiverCode,ReceiveType,InOut) OUTPUT inserted.ID select ISNULL(MAX(ID), 0) + 1, @ShomSabt,@ReceiverCode,@ReceiveType,@InOut from Sent_ECE WITH (UPDLOCK, HOLDLOCK)";
                     cm.Parameters.AddWithValue("@shomSabt", shomSabt);
                     cm.Parameters.AddWithValue("@receiverCode", receiverCode);
                     cm.Parameters.AddWithValue("@receiveType", receiveType);
                     cm.Parameters.AddWithValue("@inOut", inOut);
                     LocalConn.Open();
-                    cm.ExecuteNonQuery();
+                    id = GlUtils.Cnv2Long(cm.ExecuteScalar());
                 }
             }
         }
