@@ -138,7 +138,9 @@ namespace Automation{
 				this.vAZ_NAMEHField = 1;
 			}
 			public Output(string ShomSabt,SqlConnection Conn, SqlTransaction trn, bool WithAllDependencies = false){
-                // A blank number loads nothing, and every field keeps its language default.
+                // A blank number loads nothing. The number becomes empty, and every other field
+                // keeps its language default.
+                this.sHOM_SABTField = String.Empty;
                 if (ShomSabt.Trim() != String.Empty){
                     var FillQuery = $"select * from Output where ltrim(rtrim(SHOM_SABT))='{EscapeSql(ShomSabt.Trim())}'";
                     GetData(FillQuery, WithAllDependencies, Conn,trn);
@@ -209,12 +211,12 @@ namespace Automation{
                     // signer is loaded only when ReplacementCode equals the session user's code.
                     if (UserSession.Karbar_Janeshinkonande == null)
                     {
-                        JKarbar_Signer = new j_Karbar(this.EMZA_CODE, Conn,null);
+                        JKarbar_Signer = new j_Karbar(this.EMZA_CODE, Conn, trn);
                     }
                     else
                     {
                         if (UserInfo.ReplacementCode == GlUtils.Cnv2Int(((j_Karbar)UserSession.Karbar).Code))
-                            JKarbar_Signer = new j_Karbar(UserInfo.ReplacementCode, Conn, null);
+                            JKarbar_Signer = new j_Karbar(UserInfo.ReplacementCode, Conn, trn);
                     }
 
 
@@ -223,7 +225,7 @@ namespace Automation{
                         // The scalar comes back as "code;name", for example "12;Finance", which
                         // gives DepartmentCode "12" and DepartmentName "Finance". Only the first
                         // two parts are used. A DBNull or missing result leaves both values empty.
-                        object o = GlUtils.ExecuteScalar($"select (DepartmentCode+';'+ DepartmentName) as Department from OrganizationTree where unit_code = '{EscapeSql(Convert.ToString(JKarbar_Signer.Unit_Code))}'", Conn, trn);
+                        object o = JKarbar_Signer == null ? null : GlUtils.ExecuteScalar($"select (DepartmentCode+';'+ DepartmentName) as Department from OrganizationTree where unit_code = '{EscapeSql(Convert.ToString(JKarbar_Signer.Unit_Code))}'", Conn, trn);
                         if (o != null && o != DBNull.Value)
                         {
                             string[] myArr = o.ToString().Split(';');
