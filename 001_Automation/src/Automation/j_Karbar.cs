@@ -653,7 +653,7 @@ namespace Automation
                 myCommand.Connection = Conn;
                 if (trn != null)
                     myCommand.Transaction = trn;
-                myCommand.CommandText = " INSERT INTO J_KARBAR (Code, Vahed, Name, Full_Name, Dakheli_Name, Password, Emza, ZirEmza, Unit_Code, Acc_right, LimitAccess, EmzaImg, datestart, Address, Tel, ReplacementCode, ReportFormat, Sex, Status, IsDefaultUserCode, UserTheme)VALUES(@Code, @Vahed, @Name, @Full_Name, @Dakheli_Name, @Password, @Emza, @ZirEmza, @Unit_Code, @Acc_right, @LimitAccess, @EmzaImg, @datestart, @Address, @Tel, @ReplacementCode, @ReportFormat, @Sex, @Status, @IsDefaultUserCode, @UserTheme)";
+                myCommand.CommandText = " INSERT INTO J_KARBAR (Code, Vahed, Name, Full_Name, Dakheli_Name, Password, Emza, ZirEmza, Unit_Code, Acc_right, LimitAccess, EmzaImg, datestart, Address, Tel, Email, ReplacementCode, ReportFormat, Sex, Status, IsDefaultUserCode, UserTheme)VALUES(@Code, @Vahed, @Name, @Full_Name, @Dakheli_Name, @Password, @Emza, @ZirEmza, @Unit_Code, @Acc_right, @LimitAccess, @EmzaImg, @datestart, @Address, @Tel, @Email, @ReplacementCode, @ReportFormat, @Sex, @Status, @IsDefaultUserCode, @UserTheme)";
 
                 myCommand.Parameters.Add("@Code", this.Code);
                 myCommand.Parameters.Add("@Vahed", this.Vahed);
@@ -678,6 +678,7 @@ namespace Automation
                 myCommand.Parameters.Add("@Status", this.Status);
                 myCommand.Parameters.Add("@IsDefaultUserCode", this.IsDefaultUserCode);
                 myCommand.Parameters.Add("@UserTheme", this.UserTheme);
+                myCommand.Parameters.Add("@Email", (object)this.Email ?? string.Empty);
                 myCommand.ExecuteNonQuery();
                 GlVariables.SetSystemSetting();
             }
@@ -708,7 +709,7 @@ namespace Automation
                 myCommand.Connection = Conn;
                 if (trn != null)
                     myCommand.Transaction = trn;
-                myCommand.CommandText = "UPDATE  j_Karbar SET Vahed = @Vahed,Name = @Name,Full_Name=@Full_Name,Dakheli_Name=@Dakheli_Name,Password=@Password,Emza=@EmzaTitle,ZirEmza=@ZirEmza,Unit_Code=@Unit_Code,Acc_right=@Acc_right,LimitAccess=@LimitAccess,EmzaImg=@EmzaImg,datestart=@datestart,Address=@Address,Tel=@Tel,ReplacementCode=@ReplacementCode,ReportFormat=@ReportFormat,Sex=@Sex,Status=@Status,IsDefaultUserCode=@IsDefaultUserCode  WHERE Code = @Code";
+                myCommand.CommandText = "UPDATE  j_Karbar SET Vahed = @Vahed,Name = @Name,Full_Name=@Full_Name,Dakheli_Name=@Dakheli_Name,Password=@Password,Emza=@EmzaTitle,ZirEmza=@ZirEmza,Unit_Code=@Unit_Code,Acc_right=@Acc_right,LimitAccess=@LimitAccess,EmzaImg=@EmzaImg,datestart=@datestart,Address=@Address,Tel=@Tel,Email=@Email,ReplacementCode=@ReplacementCode,ReportFormat=@ReportFormat,Sex=@Sex,Status=@Status,IsDefaultUserCode=@IsDefaultUserCode  WHERE Code = @Code";
                 myCommand.Parameters.Add("@Code", this.Code);
                 myCommand.Parameters.Add("@Vahed", this.Vahed);
                 myCommand.Parameters.Add("@Name", this.Name);
@@ -731,6 +732,7 @@ namespace Automation
                 myCommand.Parameters.Add("@Sex", this.Sex);
                 myCommand.Parameters.Add("@Status", this.Status);
                 myCommand.Parameters.Add("@IsDefaultUserCode", this.IsDefaultUserCode);
+                myCommand.Parameters.Add("@Email", (object)this.Email ?? string.Empty);
                 myCommand.ExecuteNonQuery();
                 GlVariables.SetSystemSetting();
             }
