@@ -147,18 +147,18 @@ public static class OpenXml
 								foreach (Text t in r.Descendants<Text>())
 								{
 
-									// If the run holds the replacement from the match offset
+									// If the run holds the whole match from the match offset
 									// onward, it is replaced in place. Otherwise the run is cut at
 									// the offset and the replacement is appended, and is2nidge4L
 									// records how many characters to delete from the start of the
 									// runs that follow.
-									if ((t.Text.Length - tnum) >= replacementText.Length)
+									if ((t.Text.Length - tnum) >= searchString.Length)
 									{
 										t.Text = t.Text.Replace(searchString, replacementText);
 									}
 									else
 									{
-										is2nidge4L = searchString.Length - t.Text.Length;
+										is2nidge4L = searchString.Length - (t.Text.Length - tnum);
 										t.Text = t.Text.Substring(0, tnum) + replacementText;
 									}
 									isFind = true;
@@ -169,13 +169,12 @@ public static class OpenXml
 								foreach (Text t in r.Descendants<Text>())
 								{
 									int y = 0;
-									while (k < is2nidge4L && y <= t.Text.Length)
+									while (k < is2nidge4L && y < t.Text.Length)
 									{
 
 										t.Text = t.Text.Remove(y, 1);
 
 										k++;
-										y++;
 									}
 
 								}
@@ -228,7 +227,7 @@ public static class OpenXml
 	{
 		using (MemoryStream ms = new MemoryStream(matn))
 		{
-			using (var newDoc = WordprocessingDocument.Open(ms, true))
+			using (var newDoc = WordprocessingDocument.Open(ms, false))
 			{
 				bool isFind = false;
 				foreach (HeaderPart header in newDoc.MainDocumentPart.HeaderParts)
@@ -321,7 +320,14 @@ public static class OpenXml
 
 							r.Remove();
 						}
-						p.AppendChild<Run>(new Run(new DocumentFormat.OpenXml.Wordprocessing.Text(paragraphText)));
+						string[] lines = paragraphText.Split(new string[] { Environment.NewLine }, StringSplitOptions.None);
+						Run newRun = new Run(new DocumentFormat.OpenXml.Wordprocessing.Text(lines[0]));
+						for (int n = 1; n < lines.Length; n++)
+						{
+							newRun.Append(new DocumentFormat.OpenXml.Wordprocessing.Break());
+							newRun.Append(new DocumentFormat.OpenXml.Wordprocessing.Text(lines[n]));
+						}
+						p.AppendChild<Run>(newRun);
 					}
 				}
 				d.Document.Save();
@@ -433,9 +439,9 @@ public static class OpenXml
 						 EditId = "50D07946"
 					 });
 
-		// First() throws if no body Text node equals the placeholder exactly. Text inside headers
-		// is not searched.
-		var tElement = wordDoc.MainDocumentPart.Document.Body.Descendants<Text>().Where(x => x.Text == placeHolderText).First();
+		// First() throws if no body Text node equals the placeholder, with or without a leading
+		// "@". Text inside headers is not searched.
+		var tElement = wordDoc.MainDocumentPart.Document.Body.Descendants<Text>().Where(x => x.Text == placeHolderText || x.Text == "@" + placeHolderText).First();
 		//replace and add image
 		tElement.Parent.InsertAfter(element, tElement);
 
@@ -602,7 +608,7 @@ public static class OpenXml
 		matn = ReplaceStringInWordBody_OpenXml(matn, "@MatnE", outp.AtPayShom != string.Empty ? System.Environment.NewLine + " عطفی" + GlUtils.Num2Farsi(outp.AtPayShom) : string.Empty);
 		matn = ReplaceStringInWordBody_OpenXml(matn, "@Girande", outp.Girande_all);
 
-		// The image path looks for a Text node equal to "Emza" without the "@", and removes a
+		// The image path looks for a Text node equal to "Emza" or "@Emza", and removes a
 		// preceding "@" run if there is one. The text path replaces "@Emza".
 		if (outp.PrintWithEmzaImage)
 			matn = InsertAPicture(matn, outp.JKarbar_Signer.EmzaImg, "Emza");
