@@ -13,7 +13,7 @@ namespace Pririnex.Utility.DateTimeSuit
 
 		#region TimeDuration Properties
 
-		public int IntValue { get { return ToInteger(); } set { string fIntValue = value.ToString(); while (fIntValue.Length < 6) { fIntValue = "0" + fIntValue; } hours = int.Parse(fIntValue.Substring(0, 2)); minuts = int.Parse(fIntValue.Substring(2, 2)); seconds = int.Parse(fIntValue.Substring(4, 2)); } }
+		public int IntValue { get { return ToInteger(); } set { string fIntValue = value.ToString(); while (fIntValue.Length < 6) { fIntValue = "0" + fIntValue; } hours = int.Parse(fIntValue.Substring(0, fIntValue.Length - 4)); minuts = int.Parse(fIntValue.Substring(fIntValue.Length - 4, 2)); seconds = int.Parse(fIntValue.Substring(fIntValue.Length - 2, 2)); } }
 
 		public int Hours { get { return hours; } set { hours = value; } }
 
