@@ -245,7 +245,7 @@ private int i;
                       string strReplicationResult = Convert.ToString(GlUtils.ExecuteScalar(strSql, UserSession.ConnStr));
                         if (strReplicationResult != "")
                         {
-                            Response.Write    ( "این نامه قبلا باشماره  " +  strReplicationResult  + "  ثبت شده   " );
+                            Response.Write    ( "این نامه قبلا باشماره  " +  EncodeHtml(strReplicationResult)  + "  ثبت شده   " );
                         }
                 break;
         }
