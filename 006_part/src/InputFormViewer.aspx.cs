@@ -145,8 +145,8 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
                 else
                     dr["FileInputID"] = 1;
 
-                // The list and the session table are updated before the database insert runs, so a
-                // failed insert still leaves the file shown and in the table for this session.
+                // The list and the session table are updated before the database insert runs; a
+                // failed insert removes the file from both again.
                 lstAttach.Items.Add(self);
                 lstAttach.Items[lstAttach.Items.Count - 1].Value = dr["FileInputID"].ToString();
                 // The whole upload is held in memory; the cast to int limits a single read to
@@ -181,6 +181,9 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
                     {
                         tr.Rollback();
                         errMsg = " خطا  " + ex.Message;
+                        inp.InpAttachedFiles.dtInpAttachedFiles.Rows.Remove(dr);
+                        lstAttach.Items.RemoveAt(lstAttach.Items.Count - 1);
+                        ScriptManager.RegisterStartupScript(this, this.GetType(), "attachErr", "alert('" + HttpUtility.JavaScriptStringEncode(errMsg) + "');", true);
                     }
                 }
             }
@@ -203,10 +206,7 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
             // expects KarbarCode to hold a boxed int.
             if (((int)drArr[0]["KarbarCode"]) == inp.LOCATION)
             {
-                // The row and the list item are removed before the database delete, so a
-                // rolled-back delete still hides the file until the data is reloaded.
-                TableHandler.DeleteDatatableRowsByCondition(ref dt, string.Format("FileInputID = {0}", fileInputID));
-                lstAttach.Items.RemoveAt(lstAttach.SelectedIndex);
+                bool deleted = false;
 
                 // edit DB
                 using (SqlConnection cn = new SqlConnection(UserSession.ConnStr))
@@ -219,12 +219,20 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
                         // the FileInputID taken from the list.
                         Input_AttachedFiles.Delete(inp.SHOM_SABT.Trim(), fileInputID, cn, tr);
                         tr.Commit();
+                        deleted = true;
                     }
                     catch (Exception ex)
                     {
                         tr.Rollback();
                         msg = " خطا  " + ex.Message;
+                        ScriptManager.RegisterStartupScript(this, this.GetType(), "delErr", "alert('" + HttpUtility.JavaScriptStringEncode(msg) + "');", true);
                     }
+                }
+                // The row and the list item are removed only after the database delete commits.
+                if (deleted)
+                {
+                    TableHandler.DeleteDatatableRowsByCondition(ref dt, string.Format("FileInputID = {0}", fileInputID));
+                    lstAttach.Items.RemoveAt(lstAttach.SelectedIndex);
                 }
             }
         }
