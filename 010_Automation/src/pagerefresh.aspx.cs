@@ -84,7 +84,7 @@ namespace Automation
                                          " from  j_karbar " +
                                          " WHERE  CODE = @Code";
                                 obj = ExecuteScalar(sqlstr, conn, new SqlParameter("@Code", vals[1].Trim()));
-                                hdnParam2RightPnl.Value = @"pInputCartable.aspx;نامه وارده جدید دارید;" + obj.ToString();
+                                hdnParam2RightPnl.Value = @"pInputCartable.aspx;نامه وارده جدید دارید;" + Convert.ToString(obj);
                             }
                             // Storing the newest time seen is what stops the same letter from
                             // being alerted on every refresh.
@@ -106,7 +106,8 @@ namespace Automation
                             " and (Type_Code = output.type_code) " +
                             " and (Type_Date = output.type_date) " +
                             " and (Type_Time = output.type_time) " +
-                            " order by SerialNo)= @UserCode";
+                            " order by SerialNo)= @UserCode" +
+                     " order by TYPE_DATE + TYPE_TIME DESC";
                     obj = ExecuteScalar(sqlstr, conn, new SqlParameter("@UserCode", UserCode));
 
                     if (obj != null && obj != DBNull.Value)
