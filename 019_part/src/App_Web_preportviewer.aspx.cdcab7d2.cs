@@ -24,8 +24,13 @@ public class pReportViewer : System.Web.UI.Page, System.Web.SessionState.IRequir
 
 		#region create report
 		// Reads the table and title prepared earlier in the session; the cast returns null if none
-		// was stored, and the code then fails at RegData's later use.
+		// was stored, and a message is then shown instead of the report.
 		DataTable tmpDataTable = (DataTable)UserSession.tmpDataTable;
+		if(tmpDataTable == null)
+		{
+			Response.Write("No report data is available. Please prepare the report again.");
+			return;
+		}
 		StiReport report = new StiReport();
 		Stimulsoft.Report.Components.StiPage page1 = report.Pages[0];
 
