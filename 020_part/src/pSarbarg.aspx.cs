@@ -142,6 +142,7 @@ public class pSarbarg : System.Web.UI.Page, IRequiresSessionState
     protected void btnDel_Click(object sender, EventArgs e)
     {
         // Deletes by the value of the selected list item.
+        if (lstSarbarg.SelectedItem == null) return;
         MyMsg= DocTemplate.Delete( GlUtils.Cnv2Int(lstSarbarg.SelectedItem.Value));
         FillGrid();
         GlUtils.ShowMsg(Master, "توجه", MyMsg, 350);
