@@ -61,11 +61,13 @@ public partial class TypeWordContainer : System.Web.UI.Page
         }
         catch (Exception)
         {
-          // Any read or validation exception clears the stored document and only logs, with no
-          // message shown.
+          // Any read or validation exception clears the stored document, records the error, logs
+          // and shows a message.
           UserSession.uploadAction1DocByteArray = null;
+          UserSession.MatnError = ("uploadAction1DocByteArrayIsNull");
           GlUtils.RegLog("uploadAction1DocByteArrayIsNull", Path.GetFileName(Request.Path) + " / Line : 73", string.Empty,
             send_OutPutObj.SHOM_SABT, send_OutPutObj.TYPE_CODE.ToString(), send_OutPutObj.TYPE_DATE, send_OutPutObj.TYPE_TIME);
+          GlUtils.ShowMsg(this.Master, "توجه", "خطای متن نامعتبر", 350);
         }
       }
       else
