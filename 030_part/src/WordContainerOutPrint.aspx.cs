@@ -211,11 +211,11 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
         {
             conn.Open();
             System.Threading.Thread.Sleep(1500);//don't remove  turtle.........
+            bool same = GlUtils.ByteArrayCompare(o.OutMatn.matn, (byte[])UserSession.uploadAction1DocByteArray);
             o.OutMatn.matn = (byte[])UserSession.uploadAction1DocByteArray;
             try
             {
                 o.OutMatn.Update(o, conn, null);
-                bool same = GlUtils.ByteArrayCompare(o.OutMatn.matn, (byte[])UserSession.uploadAction1DocByteArray);
                 if (!same)
                     o.SetSharhErja_Output("محتویات متن توسط این کاربر در کارتابل صادره تغییر کرده", "اصلاح", conn, null, null);
 
@@ -327,7 +327,7 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
                 }
 
                 xmlWriter.WriteStartElement("LetterNo");
-                xmlWriter.WriteRaw(sendXml.LetterNo);
+                xmlWriter.WriteString(sendXml.LetterNo);
                 xmlWriter.WriteFullEndElement();
 
                 xmlWriter.WriteStartElement("LetterDateTime");
@@ -336,7 +336,7 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
                 xmlWriter.WriteFullEndElement();
 
                 xmlWriter.WriteStartElement("Subject");
-                xmlWriter.WriteRaw(sendXml.Subject);
+                xmlWriter.WriteString(sendXml.Subject);
                 xmlWriter.WriteFullEndElement();
 
                 xmlWriter.WriteStartElement("Priority");
@@ -355,7 +355,7 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
                     foreach (var itemKeyword in sendXml.Keyword)
                     {
                         xmlWriter.WriteStartElement("Keyword");
-                        xmlWriter.WriteRaw(itemKeyword);
+                        xmlWriter.WriteString(itemKeyword);
                         xmlWriter.WriteFullEndElement();
                     }
                     xmlWriter.WriteFullEndElement();
