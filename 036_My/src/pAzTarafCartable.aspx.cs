@@ -202,10 +202,10 @@ using Telerik.Web.UI;
             // The new page index must be set before DataBind so the grid shows the requested page.
             this.grdCartable.CurrentPageIndex = e.NewPageIndex;
 
-            // This query leaves out the J.CODE > 0 filter and the order by dDate that FillForm
-            // uses, so after a page change the rows can differ in set and order from the first
-            // load, and the remembered index may point at another letter.
-            this.strSql = "SELECT   S.Shom_sabt, (S.SHOM_SABT+\';\'+str(S.Girande)+\';\'+str(S.SerialNo))  as  gg, S.Girande, J.FULL_NAME FROM  SharhErjaInput  S, J_KARBAR J WHERE (S.AzUser_Code = J.CODE) And (S.USER_CODE=" + Automation.GlUtils.Cnv2Int(UserInfo.Code).ToString() + ")";
+            // This query uses the same J.CODE > 0 filter and order by dDate as FillForm, so the
+            // rows keep the same set and order as the first load.
+            this.strSql = "SELECT   S.Shom_sabt, (S.SHOM_SABT+\';\'+str(S.Girande)+\';\'+str(S.SerialNo))  as  gg, S.Girande, J.FULL_NAME FROM  SharhErjaInput  S, J_KARBAR J WHERE (S.AzUser_Code = J.CODE) And (J.CODE > 0) And (S.USER_CODE=" + Automation.GlUtils.Cnv2Int(UserInfo.Code).ToString() + ")";
+            this.strSql = (this.strSql + " order by dDate");
 
             Automation.CSCode.DBManager.TableHandler th = new Automation.CSCode.DBManager.TableHandler(UserSession.ConnStr, "pTimeCartable", this.strSql);
 
@@ -213,7 +213,7 @@ using Telerik.Web.UI;
             this.grdCartable.DataSource = MyTab;
             this.grdCartable.DataBind();
             if ((this.grdCartable.Items.Count > 0))
-                if ((Session["AzTarafCartableIndex"] != null)) {
+                if ((Session["AzTarafCartableIndex"] != null) && (Convert.ToInt32(Session["AzTarafCartableIndex"]) < this.grdCartable.Items.Count)) {
                     NewLateBinding.LateCall(this.grdCartable.SelectedIndexes, null, "Add", new object[] { RuntimeHelpers.GetObjectValue(Session["AzTarafCartableIndex"]) }, null, null, null, true);
                     ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[this.grdCartable.SelectedIndexes[0]])).BackColor = System.Drawing.Color.FromArgb(((int)(255)), ((int)(255)), ((int)(153)));
                 }
