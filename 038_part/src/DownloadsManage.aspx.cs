@@ -65,7 +65,7 @@ public partial class DownloadsManage : System.Web.UI.Page
 
         private void FillGrid()
         {
-            this.strSql = "SELECT  right(Title,60)as Title ,right(FileName,60) as FileName ,UsersCode, DownLoadsID" +
+            this.strSql = "SELECT  right(Title,60)as Title ,FileName ,UsersCode, DownLoadsID" +
                           " FROM Downloads ";
             grdCartable.DataSource = DBManager.TableHandler.GetDataTable(strSql, UserSession.ConnStr);
             grdCartable.DataBind();
@@ -215,6 +215,11 @@ public partial class DownloadsManage : System.Web.UI.Page
             try
             {
                 strSql = Conversions.ToString(GlUtils.ExecuteNonQuery(strSql, Session["ConnStr"]));
+                if (strSql != string.Empty)
+                {
+                    MyMsg = strSql + "خطا !!! .......";
+                    GlUtils.ShowMsg(this.Master, "توجه", MyMsg);
+                }
                 lstKarbar.ClearSelection();
             }
             catch (Exception ex)
@@ -235,6 +240,8 @@ public partial class DownloadsManage : System.Web.UI.Page
                 return;
             }
 
+            if (grdCartable.SelectedIndexes.Count <= 0)
+                return;
             int i = 0;
             while (i <= lstMembers.Items.Count - 1)
             {
@@ -258,6 +265,11 @@ public partial class DownloadsManage : System.Web.UI.Page
             try
             {
                 strSql = Conversions.ToString(GlUtils.ExecuteNonQuery(strSql, Session["ConnStr"]));
+                if (strSql != string.Empty)
+                {
+                    MyMsg = strSql + "خطا !!! .......";
+                    GlUtils.ShowMsg(this.Master, "توجه", MyMsg);
+                }
             }
             catch (Exception ex)
             {
