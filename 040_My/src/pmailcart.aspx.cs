@@ -169,6 +169,7 @@ public partial class pMailCart : System.Web.UI.Page
 		}
 		catch (Exception Exp)
 		{
+			Automation.GlUtils.ShowMsg(Master, "توجه", "خطا! نمایش پیغام‌ها انجام نشد", 350);
 		}
 	}
 
