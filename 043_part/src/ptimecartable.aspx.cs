@@ -75,10 +75,12 @@ public partial class pTimeCartable : System.Web.UI.Page
         }
         catch (Exception ex)
         {
-            // Any exception during first load is cleared and dropped, so the page renders without
-            // a grid and no error is shown.
+            // Any exception during first load is cleared, traced and its message shown, so the page
+            // renders without a grid but the error is visible.
             Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(ex);
             Exception ex2 = ex;
+            System.Diagnostics.Trace.TraceError(ex2.ToString());
+            GlUtils.ShowMsg(this.Master, "توجه", ex2.Message, 350);
             Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
         }
     }
