@@ -241,6 +241,9 @@ public partial class SearchInputResult : System.Web.UI.Page, IRequiresSessionSta
          }
         catch (Exception ex)
         {
+            txtCount.Text = "0";
+            grdCartable.DataSource = new DataTable("pTimeCartable");
+            ScriptManager.RegisterStartupScript(this, this.GetType(), "searchError", "alert('خطا در اجرای جستجو');", true);
         }
     }
 
