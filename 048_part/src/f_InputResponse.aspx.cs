@@ -159,6 +159,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
         }
         catch (Exception ex)
         {
+            Automation.GlUtils.ShowMsg(this.Master, "توجه", "خطا !!! .......", 350);
         }
     }
 
