@@ -17,6 +17,7 @@ namespace Automation.Tests
             PersianDate p = PersianDate.FromGregorianDate(new DateTime(gy, gm, gd));
             Assert.Equal(new[] { py, pm, pd }, new[] { p.Year, p.Month, p.Day });
             Assert.Equal(new DateTime(gy, gm, gd), new PersianDate(py, pm, pd).ToGregorianDate());
+            Assert.Equal(new DateTime(gy, gm, gd), (DateTime)new PersianDate(py, pm, pd));
         }
 
         [Fact]
@@ -52,6 +53,7 @@ namespace Automation.Tests
             Assert.True(a == b && a.Equals(b) && a <= b && a >= b);
             Assert.True(a < new PersianDate(1403, 2, 11) && a > 14030209 && a != 14030211);
             Assert.Equal(-1, a.CompareTo(new PersianDate(1404, 1, 1)));
+            Assert.True(a != null && !a.Equals(null) && a.GetHashCode() == b.GetHashCode());
         }
 
         [Fact]
@@ -69,6 +71,7 @@ namespace Automation.Tests
         {
             Assert.Throws<InvalidPersianDateException>(() => new PersianDate(1403, 13, 1));
             Assert.Throws<InvalidPersianDateException>(() => new PersianDate(1403, 7, 31));
+            Assert.Throws<InvalidPersianDateException>(() => new PersianDate(1402, 12, 30));
             Assert.Throws<InvalidPersianDateException>(() => new PersianDate(979, 12, 1));
             Assert.Throws<ParsingException>(() => PersianDate.Parse("1403/xx/01", '/'));
         }
@@ -91,6 +94,7 @@ namespace Automation.Tests
             TimeDuration t = new TimeDuration { IntValue = 93005 };
             Assert.Equal("09:30:05", t.ToString());
             Assert.Equal(93005, t.ToInteger());
+            Assert.Equal(1203005, new TimeDuration { IntValue = 1203005 }.ToInteger());
         }
     }
 

@@ -26,7 +26,7 @@ namespace Web.Tests
             b.Click("btnDel", "x");
             Assert.Equal("موردی انتخاب نشده", b.Message());
 
-            string file = name + ".txt";
+            string file = name + "_annual_report_of_the_archive_unit_for_all_staff.txt";
             byte[] content = System.Text.Encoding.UTF8.GetBytes("فایل " + name);
             b.PostFile(new Dictionary<string, string> { { Browser.Content("btnTaeedUpLoad"), "x" }, { Browser.Content("txtOnvan"), "عنوان " + name } }, Browser.Content("File1"), file, content);
             Assert.NotNull(b.Row(file));

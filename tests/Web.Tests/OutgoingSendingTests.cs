@@ -106,6 +106,7 @@ namespace Web.Tests
             byte[] text = Browser.Docx("@Shomare متن چاپی @Emza");
             b.SaveFromEditor("WordContainerOutPrint.aspx", text);
             Assert.Equal(text.Length, ((byte[])Browser.Scalar(Browser.Database, "select m.matn from Matn m, Output o where o.SHOM_SABT = '" + number + "' and m.type_code = o.TYPE_CODE and m.type_date = o.TYPE_DATE and m.type_time = o.TYPE_TIME")).Length);
+            Assert.Equal(1, Convert.ToInt32(Browser.Scalar(Browser.Database, "select count(*) from SharhErjaOutput s, Output o where o.SHOM_SABT = '" + number + "' and s.type_code = o.TYPE_CODE and s.type_date = o.TYPE_DATE and s.type_time = o.TYPE_TIME and s.noErja = N'اصلاح'")));
             b.Get("pPrintAndSendLetter.aspx?ID=" + number);
 
             Send(b, "2");

@@ -105,8 +105,9 @@ Public Class AdminPagesTests
         b.Click("btnLoad", "x", "txtKarbarViewState", code)
         Assert.Equal("کاربر " & name, b.Value("txtFull_NAme"))
         Assert.Contains("value=""A"" checked=""checked""", b.Html)
-        b.Click("btnSave", "x", "txtFull_NAme", "ویرایش " & name)
+        b.Click("btnSave", "x", "txtFull_NAme", "ویرایش " & name, "txtEmail", name & "@example.com")
         Assert.Equal("ویرایش " & name, Db("select Full_Name from j_karbar where Code = " & code))
+        Assert.Equal(name & "@example.com", Db("select Email from j_karbar where Code = " & code))
 
         Dim newCode As String = CStr(CInt(Db("select max(Code) from j_karbar")) + 100)
         b.Click("btnTaeedChange", "x", "txtNewCode", newCode)
