@@ -119,57 +119,54 @@ public static class OpenXml
 						// Maps each character of the paragraph to "runIndex,offsetInRun,char". For
 						// example, runs "Hi " and "@Name" give entry 3 = "1,0,@", so the match at
 						// paragraph index 3 begins at offset 0 of run 1.
-						List<string> tat = new List<string>();
+						List<string> charPositions = new List<string>();
 						int i = 0;
 						foreach (Run run in p.Descendants<Run>())
 						{
-							Run r = run;
-							for (var j = 0; j < r.InnerText.Length; j++)
+							for (var j = 0; j < run.InnerText.Length; j++)
 							{
-								tat.Add(i + "," + j + "," + r.InnerText[j]);
+								charPositions.Add(i + "," + j + "," + run.InnerText[j]);
 							}
 							i++;
 						}
 						var x = runNodeTxt.IndexOf(searchString);
-						var dd = tat[x].Split(',');
+						var matchStart = charPositions[x].Split(',');
 						var isFind = false;
 						i = 0;
 						var k = 0;
-						var is2nidge4L = 0;
+						var charsToRemove = 0;
 						foreach (Run run in p.Descendants<Run>())
 						{
-							Run r = run;
-
-							var rnum = int.Parse(dd[0]);
-							var tnum = int.Parse(dd[1]);
-							if (i >= rnum && !isFind)
+							var matchRun = int.Parse(matchStart[0]);
+							var matchOffset = int.Parse(matchStart[1]);
+							if (i >= matchRun && !isFind)
 							{
-								foreach (Text t in r.Descendants<Text>())
+								foreach (Text t in run.Descendants<Text>())
 								{
 
 									// If the run holds the whole match from the match offset
 									// onward, it is replaced in place. Otherwise the run is cut at
-									// the offset and the replacement is appended, and is2nidge4L
+									// the offset and the replacement is appended, and charsToRemove
 									// records how many characters to delete from the start of the
 									// runs that follow.
-									if ((t.Text.Length - tnum) >= searchString.Length)
+									if ((t.Text.Length - matchOffset) >= searchString.Length)
 									{
 										t.Text = t.Text.Replace(searchString, replacementText);
 									}
 									else
 									{
-										is2nidge4L = searchString.Length - (t.Text.Length - tnum);
-										t.Text = t.Text.Substring(0, tnum) + replacementText;
+										charsToRemove = searchString.Length - (t.Text.Length - matchOffset);
+										t.Text = t.Text.Substring(0, matchOffset) + replacementText;
 									}
 									isFind = true;
 								}
 							}
 							else if (isFind)
 							{
-								foreach (Text t in r.Descendants<Text>())
+								foreach (Text t in run.Descendants<Text>())
 								{
 									int y = 0;
-									while (k < is2nidge4L && y < t.Text.Length)
+									while (k < charsToRemove && y < t.Text.Length)
 									{
 
 										t.Text = t.Text.Remove(y, 1);
@@ -265,9 +262,7 @@ public static class OpenXml
 						string paragraphText = "";
 						foreach (Run run in p.Descendants<Run>())
 						{
-							Run r = run;
-
-							foreach (Text txt1 in r.Descendants<Text>())
+							foreach (Text txt1 in run.Descendants<Text>())
 								paragraphText += txt1.Text;
 						}
 						if (paragraphText.Contains(searchString))
@@ -278,8 +273,7 @@ public static class OpenXml
 							// elements keep their text alongside the new one.
 							foreach (Run run in p.Elements<Run>().ToList())
 							{
-								Run r = run;
-								r.Remove();
+								run.Remove();
 							}
 							p.AppendChild<Run>(new Run(new DocumentFormat.OpenXml.Wordprocessing.Text(paragraphText)));
 						}
@@ -306,9 +300,7 @@ public static class OpenXml
 					string paragraphText = "";
 					foreach (Run run in p.Descendants<Run>())
 					{
-						Run r = run;
-
-						foreach (Text txt1 in r.Descendants<Text>())
+						foreach (Text txt1 in run.Descendants<Text>())
 							paragraphText += txt1.Text;
 					}
 					if (paragraphText.Contains(searchString))
@@ -316,9 +308,7 @@ public static class OpenXml
 						paragraphText = paragraphText.Replace(searchString, replacementText);
 						foreach (Run run in p.Elements<Run>().ToList())
 						{
-							Run r = run;
-
-							r.Remove();
+							run.Remove();
 						}
 						string[] lines = paragraphText.Split(new string[] { Environment.NewLine }, StringSplitOptions.None);
 						Run newRun = new Run(new DocumentFormat.OpenXml.Wordprocessing.Text(lines[0]));
