@@ -89,7 +89,7 @@ Partial Class pPaygiriCartable
             grdCartable.DataSource = MyTable
             grdCartable.DataBind()
 
-            Dim UnVisited As Short = 0, ALL As Short = 0
+            Dim VisitedCount As Short = 0, ALL As Short = 0
 
             ' The counter counts rows whose Visited is True. The label shows the total, then the
             ' total minus the visited rows. For example, 5 rows with 2 visited gives "5 - 3". A
@@ -98,12 +98,12 @@ Partial Class pPaygiriCartable
 
                 If Not (MyRow("VISITED") Is DBNull.Value) Then
                     If MyRow("VISITED") = True Then
-                        UnVisited += 1
+                        VisitedCount += 1
                     End If
                 End If
                 ALL += 1
             Next
-            lblUnVisited.InnerText = ALL.ToString & " - " & (ALL - UnVisited).ToString
+            lblUnVisited.InnerText = ALL.ToString & " - " & (ALL - VisitedCount).ToString
             If ALL = 0 Then
                 grdTitle.Visible = False
             Else
@@ -184,7 +184,7 @@ Partial Class pPaygiriCartable
         Dim objLetterPaygiri As Input_Paygiri
 
         tarPeygiri = DateTimeUtil.BuildDateFormat_long(txtDateMail3.Text, txtDateMail2.Text, txtDateMail1.Text, True)
-        objLetter = CType(UserSession.tmpInpObject, Input)
+        objLetter = UserSession.tmpInpObject
         objLetterPaygiri = CType(UserSession.Input_PeygiriObj, Input_Paygiri)
 
         Using MyConnection As New SqlClient.SqlConnection(UserSession.ConnStr)
@@ -240,13 +240,13 @@ Partial Class pPaygiriCartable
             Dim paygiriSerial As Integer = GlUtils.Cnv2Int(aData(2))
             Dim tarPeygiri As String = aData(3)
             Dim CodePeygiri As Integer = GlUtils.Cnv2Int(aData(4))
-            Dim FromUser As Integer = GlUtils.Cnv2Int(aData(5))
+            Dim ToUser As Integer = GlUtils.Cnv2Int(aData(5))
             Dim visited As Boolean = Convert.ToBoolean(GlUtils.Cnv2Int(aData(6)))
             Dim Girande As Integer = GlUtils.Cnv2Int(aData(1))
 
             Using MyConnection As New SqlClient.SqlConnection(UserSession.ConnStr)
                 MyConnection.Open()
-                Dim objLetter As New Input(paygiriInput, Girande, CType(paygiriSerial, Integer), MyConnection, Nothing, True)
+                Dim objLetter As New Input(paygiriInput, Girande, paygiriSerial, MyConnection, Nothing, True)
                 UserSession.tmpInpObject = objLetter
 
                 txtSharheErja.Value = objLetter.SharheErjaIn.Sharh
@@ -254,7 +254,7 @@ Partial Class pPaygiriCartable
                 Dim objLetterPaygiri As New Input_Paygiri(objLetter)
                 objLetterPaygiri.CODE = CodePeygiri
                 objLetterPaygiri.TarPaygir = tarPeygiri
-                objLetterPaygiri.ToUser = FromUser
+                objLetterPaygiri.ToUser = ToUser
                 UserSession.Input_PeygiriObj = objLetterPaygiri
 
                 ' Only the first opening of an unvisited item writes to the database and rebinds
@@ -300,26 +300,26 @@ Partial Class pPaygiriCartable
         Dim ErrJaneshin As String
         ' Trimming SHOM_SABT lets stored values with padding still match the parameter.
         Dim strWhere As String = "WHERE ltrim(rtrim(SHOM_SABT))=@ShomSabt AND Girande=@Girande AND  SerialNo = @SerialNo"
-        Dim MyConStr As String = "(*)" & Environment.NewLine
+        Dim strDastoor As String = "(*)" & Environment.NewLine
 
         ' In VB, a missing session value compares equal to "", so that case takes the Else branch.
         If Session("JaneshinName") <> "" Then
 
             ErrJaneshin = " (توسط: " + Session("JaneshinName") + ")"
-            MyConStr = " دستور مجدد  توسط جانشین: " + Session("JaneshinName") + Chr(13)
+            strDastoor = " دستور مجدد  توسط جانشین: " + Session("JaneshinName") + Chr(13)
 
         Else
             ErrJaneshin = String.Empty
-            MyConStr = " دستور مجدد توسط:  " & UserInfo.FullName & ErrJaneshin & Chr(13)
+            strDastoor = " دستور مجدد توسط:  " & UserInfo.FullName & ErrJaneshin & Chr(13)
         End If
-        If txtNote.Text <> "" Then MyConStr = MyConStr & " دستور مجدد:  " & txtNote.Text & Chr(13)
+        If txtNote.Text <> "" Then strDastoor = strDastoor & " دستور مجدد:  " & txtNote.Text & Chr(13)
         ' FCurrentDate is expected as YYYY/MM/DD and is rewritten here as DD/MM/YYYY.
-        MyConStr = MyConStr & " تاريخ دستور:  " & Right(UserSession.FCurrentDate, 2) & "/" & Mid(UserSession.FCurrentDate, 6, 2) & "/" & Left(UserSession.FCurrentDate, 4) & Chr(13)
-        MyConStr = MyConStr & " ساعت دستور:  " & DateTimeUtil.GetTime() & Chr(13) & Chr(13) & Chr(13)
+        strDastoor = strDastoor & " تاريخ دستور:  " & Right(UserSession.FCurrentDate, 2) & "/" & Mid(UserSession.FCurrentDate, 6, 2) & "/" & Left(UserSession.FCurrentDate, 4) & Chr(13)
+        strDastoor = strDastoor & " ساعت دستور:  " & DateTimeUtil.GetTime() & Chr(13) & Chr(13) & Chr(13)
 
         ' The text area now holds the full note, and that whole text replaces the stored Sharh
         ' below.
-        txtSharheErja.Value &= MyConStr
+        txtSharheErja.Value &= strDastoor
 
 
         Using MyConnection As New SqlClient.SqlConnection(UserSession.ConnStr)

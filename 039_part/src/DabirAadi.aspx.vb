@@ -119,8 +119,7 @@ Partial Public Class DabirAadi
             btnFreeNo.Enabled = True
             UserSession.outputObj_Old = Nothing
             UserSession.uploadAction1DocByteArray = Nothing
-            Dim OutputObj As New Automation.Output()
-            UserSession.outputObj = OutputObj
+            UserSession.outputObj = New Automation.Output()
             Pririnex.Utility.DateTimeSuit.DateTimeUtil.Date_SetControls(txtDateSabtYear, txtDateSabtMonth, txtDateSabtDay, String.Empty, True)
             lstPaper.ClearSelection()
             lstPaper.Items(0).Selected = True
@@ -299,7 +298,7 @@ Partial Public Class DabirAadi
             MyMsg = "گيرنده نامه مشخص نيست"
         ElseIf txtKarbarCode.Text.Trim = "" Then
             MyMsg = "امضاء کننده نامه مشخص نيست"
-        ElseIf GlUtils.Cnv2Int(cmbText_Shape1.SelectedValue) = 1 And CDbl(Me.lstPaper.SelectedValue) = 0 Then
+        ElseIf GlUtils.Cnv2Int(cmbText_Shape1.SelectedValue) = eMatnType.Doc And CDbl(Me.lstPaper.SelectedValue) = 0 Then
             MyMsg = "سربرگ انتخاب نشده!"
         ElseIf CDbl(Me.lstPaper.SelectedValue) > 0 And CDbl(Me.cmbText_Shape1.SelectedValue) <> 1 Then
             MyMsg = "شکل متن بایستی تایپی باشد"
@@ -315,7 +314,7 @@ Partial Public Class DabirAadi
         End If
         Dim OutputObj As Automation.Output = UserSession.outputObj
         If GlUtils.Cnv2Int(cmbText_Shape1.SelectedValue) <> 0 Then
-            If GlUtils.Cnv2Int(cmbText_Shape1.SelectedValue) = 1 Then
+            If GlUtils.Cnv2Int(cmbText_Shape1.SelectedValue) = eMatnType.Doc Then
                 If OutputObj.OutMatn.matn Is Nothing OrElse OutputObj.OutMatn.matn.Length < 10 Then
                     MyMsg = "متن نامه وجود ندارد"
                 End If
@@ -637,9 +636,9 @@ Partial Public Class DabirAadi
 
     Protected Sub btnAddPayro_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnAddPayro.ServerClick
         Dim SabtDate As String = DateTimeUtil.BuildDateFormat_long(Me.txtPayroYear.Text, txtPayroMonth.Text, txtPayroDay.Text, True)
-        Dim AtfiYEARDBMyName As String = Automation.Dabirkhaneha.GetNewDatabaseName(UserSession.DatabaseName, DateTimeUtil.GetYearFixed(txtPayroYear.Text))
+        Dim PayroYEARDBMyName As String = Automation.Dabirkhaneha.GetNewDatabaseName(UserSession.DatabaseName, DateTimeUtil.GetYearFixed(txtPayroYear.Text))
 
-        Dim connstrMY As String = "uid=db_user;pwd=db_password;;Connection Timeout=15;Max Pool Size = 2000;Initial Catalog= " & AtfiYEARDBMyName & ";Data Source=" & UserSession.DatabaseServerAdd
+        Dim connstrMY As String = "uid=db_user;pwd=db_password;;Connection Timeout=15;Max Pool Size = 2000;Initial Catalog= " & PayroYEARDBMyName & ";Data Source=" & UserSession.DatabaseServerAdd
         Try
             strSql = "SELECT count(*) FROM OUTPUT where ltrim(rtrim(shom_SABT))= @ShomSabt and ltrim(rtrim(SABT_DATE))= @SabtDate"
             Dim RecordetcExists As Integer
@@ -687,8 +686,8 @@ Partial Public Class DabirAadi
     Protected Sub btnShowPayro_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnShowPayro.Click
         If txtShomPayro.Value.Trim <> String.Empty Then
             Try
-                Dim AtfiYEARDBMyName As String = Automation.Dabirkhaneha.GetNewDatabaseName(UserSession.DatabaseName, DateTimeUtil.GetYearFixed(txtPayroYear.Text))
-                Using conn = New SqlClient.SqlConnection(GlUtils.GetConnStr(AtfiYEARDBMyName))
+                Dim PayroYEARDBMyName As String = Automation.Dabirkhaneha.GetNewDatabaseName(UserSession.DatabaseName, DateTimeUtil.GetYearFixed(txtPayroYear.Text))
+                Using conn = New SqlClient.SqlConnection(GlUtils.GetConnStr(PayroYEARDBMyName))
                     conn.Open()
 
                     Dim Output As New Automation.Output(Me.txtShomPayro.Value, conn, Nothing, True)

@@ -70,8 +70,8 @@ Partial Public Class PerBayganDef
           & " ='" & Replace(Trim(Replace(txtName.Text, " ", "")), "'", "''") _
           & "' And  CodeUser = " & UserInfo.Code.ToString()
 
-            Dim iiiSel As Integer = GlUtils.Cnv2Int(GlUtils.ExecuteScalar(strSql, cN, Nothing, 15))
-            If (iiiSel > 0) Then
+            Dim DupCount As Integer = GlUtils.Cnv2Int(GlUtils.ExecuteScalar(strSql, cN, Nothing, 15))
+            If (DupCount > 0) Then
                 MyMsg = "تکراری است "
                 ShowMsg(Master, "توجه", MyMsg, 350)
                 Exit Sub
@@ -120,8 +120,8 @@ Partial Public Class PerBayganDef
         Try
             strSql = "select count(*) FROM MYBAY WHERE   User_Code= " & UserInfo.Code.ToString() & " AND  SHAKH_COD = " & Me.lstOrg.SelectedItem.Value
 
-            Dim iiiSel As Integer = GlUtils.Cnv2Int(GlUtils.ExecuteScalar(strSql, Session("ConnStr")))
-            If (iiiSel > 0) Then
+            Dim DocCount As Integer = GlUtils.Cnv2Int(GlUtils.ExecuteScalar(strSql, Session("ConnStr")))
+            If (DocCount > 0) Then
                 MyMsg = "در این شاخه قبلا اسنادی ذخیره شده!!"
                 GlUtils.ShowMsg(Master, "توجه", MyMsg, 350)
                 Exit Sub

@@ -103,7 +103,7 @@ Partial Class pInputCartable
 
         Dim NumOfRow As Int16, i, j As Int16
         Dim params As String()
-        Dim MyOrgUnit As String, Girande As String, SerialNo As String
+        Dim ShomSabt As String, Girande As String, SerialNo As String
 
         NumOfRow = grdCartable.Items.Count
 
@@ -137,8 +137,7 @@ Partial Class pInputCartable
                     Next
                 End If
 
-                Dim temp As Telerik.Web.UI.GridDataItem = grdCartable.Items(i)
-                Dim img As Web.UI.WebControls.ImageButton = temp("visitedImg").Controls(0)
+                Dim img As Web.UI.WebControls.ImageButton = grdCartable.Items(i)("visitedImg").Controls(0)
                 img.ImageUrl = "Images/mail-open.png"
 
             Else
@@ -148,17 +147,16 @@ Partial Class pInputCartable
                     grdCartable.Items(i).Cells(j).Font.Size = 8
                 Next
 
-                Dim temp As Telerik.Web.UI.GridDataItem = grdCartable.Items(i)
-                Dim img As Web.UI.WebControls.ImageButton = temp("visitedImg").Controls(0)
+                Dim img As Web.UI.WebControls.ImageButton = grdCartable.Items(i)("visitedImg").Controls(0)
                 img.ImageUrl = "Images/mail.png"
 
             End If
 
             grdCartable.Items(i).Cells(8).ID = i.ToString()
             params = Split(DirectCast(grdCartable.MasterTableView.DataKeyValues(i), Hashtable)("gg").ToString, ";")
-            MyOrgUnit = params(0) : Girande = params(1) : SerialNo = params(2)
-            strSql = "select Sharh  from  SharhErjaIn  WHERE ltrim(rtrim(SHOM_SABT))='" & MyOrgUnit & "' AND GIRANDE=" & Girande & " AND SerialNo =" & SerialNo
-            grdCartable.Items(i).Attributes.Add("oncontextmenu", "Test(" & MyOrgUnit & "," & Girande & "," & SerialNo & ")")
+            ShomSabt = params(0) : Girande = params(1) : SerialNo = params(2)
+            strSql = "select Sharh  from  SharhErjaIn  WHERE ltrim(rtrim(SHOM_SABT))='" & ShomSabt & "' AND GIRANDE=" & Girande & " AND SerialNo =" & SerialNo
+            grdCartable.Items(i).Attributes.Add("oncontextmenu", "Test(" & ShomSabt & "," & Girande & "," & SerialNo & ")")
         Next
     End Sub
 
@@ -194,7 +192,7 @@ Partial Class pInputCartable
     Protected Sub grdCartableEghdam_ItemCommand(ByVal sender As Object, ByVal e As GridCommandEventArgs) Handles grdCartable.ItemCommand
 
         Dim ch As CheckBox, gg As String()
-        Dim MyOrgUnit As String
+        Dim ShomSabt As String
         Dim params As String, WasErja As Boolean, i As Integer
         Dim tmpGirande As Integer, tmpSerialNo As Integer
         If Not (e.Item Is Nothing) And e.Item.ItemIndex <> -1 Then
@@ -211,11 +209,11 @@ Partial Class pInputCartable
             params = DirectCast(grdCartable.MasterTableView.DataKeyValues(e.Item.ItemIndex), Hashtable)("gg").ToString
 
             gg = params.Split(";"c)
-            MyOrgUnit = gg(0) : tmpGirande = Cnv2Int(gg(1)) : tmpSerialNo = Cnv2Int(gg(2))
+            ShomSabt = gg(0) : tmpGirande = Cnv2Int(gg(1)) : tmpSerialNo = Cnv2Int(gg(2))
             WasErja = False
             Using MyCn As New SqlClient.SqlConnection(ConnStr)
                 MyCn.Open()
-                Dim objInput As New Automation.Input(MyOrgUnit, tmpGirande, tmpSerialNo, MyCn, Nothing, True)
+                Dim objInput As New Automation.Input(ShomSabt, tmpGirande, tmpSerialNo, MyCn, Nothing, True)
                 If objInput.LOCATION = Cnv2Int(UserInfo.Code) Then
                     InputObj = objInput
                     If objInput.MailRead = False Then

@@ -184,7 +184,7 @@ Public Class SearchMsgResult
 
     Protected Sub btnShowAttach_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnShowAttach.Click
 
-        Dim objMsg As Msg = CType(UserSession.msgObj, Msg)
+        Dim objMsg As Msg = UserSession.msgObj
         If lstAttach.SelectedValue <> String.Empty Then
             Dim drs() As DataRow
             drs = objMsg.MsgAttachedFiles.dtMsgAttachedFiles.Select(String.Format("AttachID = {0}", lstAttach.SelectedValue))

@@ -161,7 +161,7 @@ Public Class pDetailsOutPutCart
     End Sub
 
     Private Sub btnDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDelete.Click
-        Dim MyOutput = CType(UserSession.outputObj, Output)
+        Dim MyOutput = UserSession.outputObj
         If MyOutput.MOZOU Is Nothing Then
             MyMsg = "نامه مورد نظرحذف شد!"
             ClearForm()
@@ -192,8 +192,7 @@ Public Class pDetailsOutPutCart
     Private Sub ClearForm()
 
         GlUtils.ClearAllOutputElements()
-        Dim MyOutput As New Output
-        UserSession.outputObj = MyOutput
+        UserSession.outputObj = New Output
 
         Ttxt.Text = ""
         Me.lstAtfi.Items.Clear()
@@ -254,7 +253,7 @@ Public Class pDetailsOutPutCart
         Next
 
         inTime = DateTimeUtil.GetTime
-        Dim MyOutput As Output = CType(UserSession.outputObj, Output)
+        Dim MyOutput As Output = UserSession.outputObj
 
         If MyOutput.OutMatn.matn Is Nothing Then
             MyMsg = "متن نامه وجود ندارد"
@@ -279,8 +278,8 @@ Public Class pDetailsOutPutCart
                     MyOutput.DeleteAll(MyConn, MyTrans)
                 End If
 
-                Dim Serial As String = IIf(SendDoc, "تایپ و ارسال", "ثبت موقت")
-                MyOutput.SetSharhErja_Output(Serial, "ارسال", MyConn, MyTrans, Nothing)
+                Dim SharheErja As String = IIf(SendDoc, "تایپ و ارسال", "ثبت موقت")
+                MyOutput.SetSharhErja_Output(SharheErja, "ارسال", MyConn, MyTrans, Nothing)
 
                 MyOutput.Priority = GlUtils.Cnv2Int(Me.cmdNoName.SelectedValue)
                 MyOutput.nomok = GlUtils.GetNoeMokatebe(lstAtfi, lstPayro)
@@ -433,7 +432,7 @@ Public Class pDetailsOutPutCart
                 Exit Sub
             End If
 
-            Dim MyOutput As Output = CType(UserSession.outputObj, Output)
+            Dim MyOutput As Output = UserSession.outputObj
             Dim dr As DataRow = MyOutput.OutAttachedFiles.dtOutAttachedFiles.NewRow()
             If (MyOutput.OutAttachedFiles.dtOutAttachedFiles.Rows.Count > 0) Then
                 dr("FileOutputAttachID") = CLng(MyOutput.OutAttachedFiles.dtOutAttachedFiles.Compute("MAX(FileOutputAttachID)", "")) + 1
@@ -455,14 +454,14 @@ Public Class pDetailsOutPutCart
 
     Protected Sub btnDel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDel.Click
         If Me.lstAttach.SelectedIndex = -1 Then Exit Sub
-        Dim MyOutput As Output = CType(UserSession.outputObj, Output)
+        Dim MyOutput As Output = UserSession.outputObj
         Dim MyAttach As Output_AttachedFiles = MyOutput.OutAttachedFiles
         DBManager.TableHandler.DeleteDatatableRowsByCondition(MyAttach.dtOutAttachedFiles, String.Format("FileOutputAttachID = {0}", Me.lstAttach.SelectedValue.ToString))
         Me.lstAttach.Items.RemoveAt(Me.lstAttach.SelectedIndex)
     End Sub
 
     Protected Sub btnShowAttach_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnShowAttach.ServerClick
-        Dim MyOutput As Output = CType(UserSession.outputObj, Output)
+        Dim MyOutput As Output = UserSession.outputObj
         If Me.lstAttach.SelectedValue = String.Empty Then Exit Sub
 
         Dim dr() As DataRow = MyOutput.OutAttachedFiles.dtOutAttachedFiles.Select(String.Format("FileOutputAttachID = {0}", Me.lstAttach.SelectedValue))

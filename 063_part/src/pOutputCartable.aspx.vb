@@ -99,7 +99,7 @@ Partial Public Class pOutputCartable
         grdCartable.DataSource = dt
         grdCartable.DataBind()
         Dim intCntReadItem As Int16 = 0
-        Dim intCntUnReadItem As Int16 = 0
+        Dim intCntAllItem As Int16 = 0
         Dim dr As DataRow
 
         For Each dr In dt.Rows
@@ -108,14 +108,12 @@ Partial Public Class pOutputCartable
                     intCntReadItem += 1
                 End If
             End If
-            ' This counter is incremented for every row, so it holds the total; the unread count
-            ' is derived later as total minus read.
-            intCntUnReadItem += 1
+            intCntAllItem += 1
         Next
 
         ' Shown as "total - unread". For example, 5 rows with 2 read give "5 - 3".
-        lblUnRead.InnerText = intCntUnReadItem.ToString() + " - " + (intCntUnReadItem - intCntReadItem).ToString()
-        If intCntUnReadItem = 0 Then
+        lblUnRead.InnerText = intCntAllItem.ToString() + " - " + (intCntAllItem - intCntReadItem).ToString()
+        If intCntAllItem = 0 Then
             grdTitle.Visible = False
         Else
             grdTitle.Visible = True

@@ -146,16 +146,16 @@ Public Class PerCartable
     Private Sub grdCartable_ItemCommand(ByVal source As Object, ByVal e As GridCommandEventArgs) Handles grdCartable.ItemCommand
         ' ItemIndex -1 belongs to header, footer and pager items, which carry no data key.
         If Not e.Item Is Nothing And e.Item.ItemIndex <> -1 Then
-            Dim key, SName As String
-            Dim SNo, Shom As Integer
+            Dim key, ShomSabt As String
+            Dim Girande, SerialNo As Integer
 
             key = CType(grdCartable.MasterTableView.DataKeyValues(e.Item.ItemIndex), Hashtable)("gg").ToString
             Dim ar() As String = key.Split(";"c)
-            SName = ar(0)
-            SNo = Automation.GlUtils.Cnv2Int(ar(1))
-            Shom = Automation.GlUtils.Cnv2Int(ar(2))
+            ShomSabt = ar(0)
+            Girande = Automation.GlUtils.Cnv2Int(ar(1))
+            SerialNo = Automation.GlUtils.Cnv2Int(ar(2))
 
-            Dim InpObj As New Automation.Input(SName, UserSession.ConnStr, SNo, Shom, True)
+            Dim InpObj As New Automation.Input(ShomSabt, UserSession.ConnStr, Girande, SerialNo, True)
             ' The viewer URL carries no letter key. The letter reaches it only through
             ' UserSession.InputObj, which must be set before the window script runs.
             UserSession.InputObj = InpObj
@@ -175,7 +175,7 @@ Public Class PerCartable
         Else : ShakhCode = "0"
         End If
 
-        Dim i, counter As Integer, LastDate, SName As String, shNo As String
+        Dim i, counter As Integer, Girande, SName As String, shNo As String
         Dim chk As CheckBox
         Dim arrSplit As String()
 
@@ -195,14 +195,13 @@ Public Class PerCartable
 
                         arrSplit = Split(CType(grdCartable.MasterTableView.DataKeyValues(i), Hashtable)("gg").ToString, ";")
                         SName = arrSplit(0)
-                        ' Element 1 is Girande, despite the variable name.
-                        LastDate = Trim(arrSplit(1))
+                        Girande = Trim(arrSplit(1))
                         shNo = arrSplit(2)
 
                         ' All deletes share one connection with no transaction. Rows deleted
                         ' before an exception stay deleted, and the message then shows only the
                         ' error.
-                        Automation.Input_PersArchive.Delete(SName, LastDate, shNo, Automation.GlUtils.Cnv2Int(ShakhCode), cn)
+                        Automation.Input_PersArchive.Delete(SName, Girande, shNo, Automation.GlUtils.Cnv2Int(ShakhCode), cn)
                     End If
                 Next
             End Using
@@ -219,7 +218,7 @@ Public Class PerCartable
     End Sub
 
     Private Sub btnTaeed_Click(sender As Object, e As EventArgs) Handles btnTaeed.Click
-        Dim i, counter As Integer, LastDate, SName As String, shNo As String
+        Dim i, counter As Integer, Girande, SName As String, shNo As String
         Dim chk As CheckBox
         Dim arrSplit As String()
         ShakhCode = cmdBaygani.Items(cmdBaygani.SelectedIndex).Value
@@ -235,12 +234,12 @@ Public Class PerCartable
 
                         arrSplit = Split(CType(grdCartable.MasterTableView.DataKeyValues(i), Hashtable)("gg").ToString, ";")
                         SName = arrSplit(0)
-                        LastDate = Trim(arrSplit(1))
+                        Girande = Trim(arrSplit(1))
                         shNo = arrSplit(2)
 
                         ' Each selected letter is moved from the current folder to the folder
                         ' chosen in DrpDnNewPosition.
-                        Automation.Input_PersArchive.ChangeBranch(Automation.GlUtils.Cnv2Int(DrpDnNewPosition.SelectedValue), SName, LastDate, shNo, Automation.GlUtils.Cnv2Int(ShakhCode), cn)
+                        Automation.Input_PersArchive.ChangeBranch(Automation.GlUtils.Cnv2Int(DrpDnNewPosition.SelectedValue), SName, Girande, shNo, Automation.GlUtils.Cnv2Int(ShakhCode), cn)
                     End If
                 Next
             End Using
@@ -258,7 +257,7 @@ Public Class PerCartable
 
 
     Protected Sub btnCategoryOk_Click(sender As Object, e As EventArgs) Handles btnCategoryOk.Click
-        Dim i, K As Integer, LastDate, SName As String, shNo As String
+        Dim i, K As Integer, Girande, SName As String, shNo As String
         Dim chk As CheckBox
         Dim arrSplit As String()
         ShakhCode = cmdBaygani.Items(cmdBaygani.SelectedIndex).Value
@@ -270,7 +269,7 @@ Public Class PerCartable
                 If chk.Checked Then
                     arrSplit = Split(CType(grdCartable.MasterTableView.DataKeyValues(i), Hashtable)("gg").ToString, ";")
                     SName = arrSplit(0)
-                    LastDate = arrSplit(1)
+                    Girande = arrSplit(1)
                     shNo = arrSplit(2)
                     For K = 0 To lstCategory.Items.Count - 1
                         If lstCategory.Items(K).Selected Then
@@ -285,7 +284,7 @@ Public Class PerCartable
                                         cmd.Parameters.AddWithValue("@ShomareSabt", Trim(SName))
                                         cmd.Parameters.AddWithValue("@CategoryCode", Trim(lstCategory.Items(K).Value))
                                         cmd.Parameters.AddWithValue("@UserCode", UserInfo.Code.ToString)
-                                        cmd.Parameters.AddWithValue("@Girande", Trim(LastDate))
+                                        cmd.Parameters.AddWithValue("@Girande", Trim(Girande))
                                         cmd.Parameters.AddWithValue("@SerialNo", Trim(shNo))
                                         cn.Open()
                                         cmd.ExecuteNonQuery()

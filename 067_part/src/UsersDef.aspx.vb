@@ -109,7 +109,7 @@ Public Class UsersDef
         TreeView1.Nodes.Clear()
         dtOrg = TableHandler.GetDataTable(strSql, UserSession.ConnStr, 15)
         Dim TopNode As TreeNode
-        Dim aa As TreeNode
+        Dim ChildNode As TreeNode
         For Each row As DataRow In dtOrg.Rows
             If row("NodePath").ToString.Length = 1 Then
                 TopNode = New TreeNode(row("DepartmentName"))
@@ -117,10 +117,10 @@ Public Class UsersDef
                 TopNode.ToolTip = row("unit_code")
                 TreeView1.Nodes.Add(TopNode)
             Else
-                aa = New TreeNode(row("DepartmentName"))
-                aa.Value = Right(row("NodePath"), 1)
-                aa.ToolTip = row("unit_code")
-                TreeView1.FindNode(GetParentNodePath(row("NodePath"))).ChildNodes.Add(aa)
+                ChildNode = New TreeNode(row("DepartmentName"))
+                ChildNode.Value = Right(row("NodePath"), 1)
+                ChildNode.ToolTip = row("unit_code")
+                TreeView1.FindNode(GetParentNodePath(row("NodePath"))).ChildNodes.Add(ChildNode)
             End If
         Next
         TreeView1.ExpandAll()
@@ -177,15 +177,15 @@ Public Class UsersDef
             hdnMode.Value = "2"
             txtCode.Enabled = False
             If txt.Text.Trim <> "" Then
-                Dim drFarmCd As DataRow
+                Dim drDept As DataRow
                 strSql = "SELECT DepartmentName FROM OrganizationTree  where unit_code = '" & txt.Text.Replace("'", "''") & "'"
-                For Each drFarmCd In TableHandler.GetDataTable(strSql, UserSession.ConnStr, 15).Rows
-                    txtUnit.Text = drFarmCd("DepartMentName")
+                For Each drDept In TableHandler.GetDataTable(strSql, UserSession.ConnStr, 15).Rows
+                    txtUnit.Text = drDept("DepartMentName")
                 Next
             Else
                 txtUnit.Text = ""
             End If
-            strSql = "SELECT LimitAccess FROM J_KARBAR WHERE CODE=" & Convert.ToString(txtCode.Text)
+            strSql = "SELECT LimitAccess FROM J_KARBAR WHERE CODE=" & txtCode.Text
             AccLimit = GlUtils.ExecuteScalar(strSql, Session("ConnStr").ToString())
             lstChkAccess.ClearChecked()
             For j = 0 To lstChkAccess.Items.Count - 1
@@ -504,7 +504,7 @@ ShowAlert:
     End Sub
 
     Private Sub btnSignOut_ServerClick(sender As Object, e As System.EventArgs) Handles btnSignOut.Click
-        If txtCode.Text.Trim = CStr(Trim(MyCode)) Then
+        If txtCode.Text.Trim = Trim(MyCode) Then
             MyMsg = "امکان SignOut برای کاربر جاری وجود ندارد "
         ElseIf txtCode.Text.Trim = "" Then
             MyMsg = "هیچ کاربری انتخاب نشده"

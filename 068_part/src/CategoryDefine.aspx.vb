@@ -183,7 +183,7 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
     End Sub
 
     Private Sub btnSave_ServerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
-        Dim MySavedCode, intGrpCode As Integer
+        Dim MySavedCode, intDupCount As Integer
         txtName.Text = Automation.GlUtils.GetFilteredStr(txtName.Text)
         If txtName.Text.Trim() = "" Then
             MyMsg = "نام دسته مشخص نشده "
@@ -198,8 +198,8 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
             ' count as the same category. Apostrophes are doubled because the name is placed
             ' inside a SQL string literal.
             strSql = "select count(*) from  DocumentsCategory WHERE ltrim(rtrim(replace(CategoryName,' ',''))) ='" & Trim(Replace(Replace(txtName.Text, " ", ""), "'", "''")) & "'"
-            intGrpCode = Automation.GlUtils.Cnv2Int(Automation.GlUtils.ExecuteScalar(strSql, MyConn, Nothing, 15))
-            If intGrpCode > 0 Then
+            intDupCount = Automation.GlUtils.Cnv2Int(Automation.GlUtils.ExecuteScalar(strSql, MyConn, Nothing, 15))
+            If intDupCount > 0 Then
                 ' Only the selected category's own name, spaced differently, leads to a rename of
                 ' the selected category. Any other match is reported as a duplicate.
                 If lstGrps.SelectedIndex = -1 OrElse lstGrps.SelectedItem.Text = txtName.Text OrElse lstGrps.SelectedItem.Text.Replace(" ", "") <> txtName.Text.Replace(" ", "") Then
