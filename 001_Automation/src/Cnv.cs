@@ -1,8 +1,8 @@
 using System.Drawing;
 using System.Collections.Generic;
-using System.Web;   // for HttpPost
+using System.Web;   // for HttpPostedFile
 
-using System.Web.UI.WebControls;    // for FileUploadControl
+using System.Web.UI.WebControls;    // for FileUpload
 using PdfSharp.Pdf;
 using PdfSharp.Drawing;
 using System.IO;
@@ -15,16 +15,12 @@ public static class Cnv
     {
         // GDI+ may keep reading from the stream, so it must stay open while the returned image is
         // in use.
-        System.Drawing.Image returnImage = System.Drawing.Image.FromStream(ms);
-        return returnImage;
+        return System.Drawing.Image.FromStream(ms);
     }
 
     // TmpFolderName == @"c:\temp\Automation\payam2\";
     public static System.IO.MemoryStream CreatePdfFromImages(List<System.IO.MemoryStream> msList, string TmpFolderName)
     {
-        string pdfFileName;
-        pdfFileName = string.Empty;
-
         System.IO.MemoryStream stream = new MemoryStream();
 
         PdfSharp.Pdf.PdfDocument doc = new PdfSharp.Pdf.PdfDocument();

@@ -112,8 +112,8 @@ public static class OpenXml
 				var d = newDoc.MainDocumentPart;
 				foreach (Paragraph p in d.RootElement.Descendants<Paragraph>())
 				{
-					string runNodeTxt = p.InnerText;
-					if (runNodeTxt.Contains(searchString))
+					string paragraphText = p.InnerText;
+					if (paragraphText.Contains(searchString))
 					{
 
 						// Maps each character of the paragraph to "runIndex,offsetInRun,char". For
@@ -129,8 +129,8 @@ public static class OpenXml
 							}
 							i++;
 						}
-						var x = runNodeTxt.IndexOf(searchString);
-						var matchStart = charPositions[x].Split(',');
+						var matchIndex = paragraphText.IndexOf(searchString);
+						var matchStart = charPositions[matchIndex].Split(',');
 						var isFind = false;
 						i = 0;
 						var k = 0;
@@ -339,13 +339,9 @@ public static class OpenXml
 				// The image is stored as a JPEG part whatever the format of the input bytes.
 				ImagePart imagePart = d.AddImagePart(ImagePartType.Jpeg);
 
-				using (MemoryStream ms2 = new MemoryStream())
+				using (BinaryWriter writer = new BinaryWriter(imagePart.GetStream()))
 				{
-					ms2.Write(imageByteArray, 0, imageByteArray.Length);
-					using (BinaryWriter writer = new BinaryWriter(imagePart.GetStream()))
-					{
-						writer.Write(ms2.ToArray());
-					}
+					writer.Write(imageByteArray, 0, imageByteArray.Length);
 				}
 
 				// The relationship id ties the new drawing's blip to this image part.

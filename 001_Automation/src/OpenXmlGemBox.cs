@@ -38,13 +38,13 @@ public static class OpenXmlGemBox
                     // Only the first two slash parts are used; with a department code "12/345"
                     // becomes "345/12". With no slash, indexing [1] throws and the catch below
                     // writes the whole number unchanged.
-                    string[] zdate = GlUtils.Num2Farsi(zarib.Trim()).Split('/');
+                    string[] zaribParts = GlUtils.Num2Farsi(zarib.Trim()).Split('/');
                     try
                     {
                         // A negative registration number is written with a trailing marker word
                         // instead of the plain number.
-                        if (GlUtils.Cnv2Int(outp.SHOM_SABT) >= 0) document.Content.Replace("@Shomare", zdate[1] + "/" + zdate[0]);
-                        else document.Content.Replace("@Shomare", zdate[1] + "/" + zdate[0] + " موقت");
+                        if (GlUtils.Cnv2Int(outp.SHOM_SABT) >= 0) document.Content.Replace("@Shomare", zaribParts[1] + "/" + zaribParts[0]);
+                        else document.Content.Replace("@Shomare", zaribParts[1] + "/" + zaribParts[0] + " موقت");
                     }
                     catch (Exception)
                     {

@@ -34,22 +34,22 @@ namespace Automation
             rijndael.Key = Encoding.ASCII.GetBytes("KEY-PLACEHOLDER!");
             rijndael.IV = new byte[]
                  {
-                    (byte) 1,
-                    (byte) 2,
-                    (byte) 3,
-                    (byte) 4,
-                    (byte) 5,
-                    (byte) 6,
-                    (byte) 7,
-                    (byte) 8,
-                    (byte) 9,
-                    (byte) 16,
-                    (byte) 17,
-                    (byte) 18,
-                    (byte) 19,
-                    (byte) 20,
-                    (byte) 21,
-                    (byte) 22
+                    1,
+                    2,
+                    3,
+                    4,
+                    5,
+                    6,
+                    7,
+                    8,
+                    9,
+                    16,
+                    17,
+                    18,
+                    19,
+                    20,
+                    21,
+                    22
                  };
             CryptoStream cs = new CryptoStream(fileStream, rijndael.CreateEncryptor(),
                 CryptoStreamMode.Write);
@@ -69,22 +69,22 @@ namespace Automation
             byte[] key = Encoding.ASCII.GetBytes("KEY-PLACEHOLDER!");
             byte[] iv = new byte[]
                  {
-                    (byte) 1,
-                    (byte) 2,
-                    (byte) 3,
-                    (byte) 4,
-                    (byte) 5,
-                    (byte) 6,
-                    (byte) 7,
-                    (byte) 8,
-                    (byte) 9,
-                    (byte) 16,
-                    (byte) 17,
-                    (byte) 18,
-                    (byte) 19,
-                    (byte) 20,
-                    (byte) 21,
-                    (byte) 22
+                    1,
+                    2,
+                    3,
+                    4,
+                    5,
+                    6,
+                    7,
+                    8,
+                    9,
+                    16,
+                    17,
+                    18,
+                    19,
+                    20,
+                    21,
+                    22
                  };
 
             int bloqueSize = 1024;

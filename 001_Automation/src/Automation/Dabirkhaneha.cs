@@ -633,17 +633,12 @@ namespace Automation {
                 + Environment.NewLine + "     DELETE FROM [ParafTable] WHERE TYPE_TIME=@type_time AND TYPE_DATE=@type_date AND TYPE_CODE=@type_code";
             Cmd.ExecuteNonQuery();
 
-            try {
-
                 // Like the procedure above, but it leaves matn, output and ParafTable in place.
                 Cmd.CommandText = "CREATE PROCEDURE  [POASP_SabteSadere_DeleteAll]  @type_time nvarchar(8),@type_date nvarchar(10), @type_code int "
                 + Environment.NewLine + "AS   DELETE FROM [J_GIRANDE] WHERE TYPE_TIME=@type_time AND TYPE_DATE=@type_date AND TYPE_CODE=@type_code "
                 + Environment.NewLine + "     DELETE FROM [atfi1] WHERE TYPE_TIME=@type_time AND TYPE_DATE=@type_date AND TYPE_CODE=@type_code "
                 + Environment.NewLine + "     DELETE FROM [payro1] WHERE TYPE_TIME=@type_time AND TYPE_DATE=@type_date AND TYPE_CODE=@type_code ";
                 Cmd.ExecuteNonQuery();
-            } catch (Exception) {
-                throw;
-            }
 
             // Removes an output letter by its registration number. Trimming happens on the stored
             // side only, so the parameter must come in already trimmed.

@@ -144,7 +144,7 @@ namespace Automation
                             dr["eSubject"] = m.Subject;
                             dr["eText"] = m.Body;
                         }
-                        catch (Exception exc1) { }
+                        catch (Exception) { }
                         foreach (System.Net.Mail.Attachment attachment in m.Attachments)
                         {
                             if (attachment != null)
@@ -153,22 +153,17 @@ namespace Automation
                                 string TextFile = MyReader.ReadToEnd().Trim();
                                 dr["eText"] = TextFile;
                                 
-                                System.IO.StringReader srff = new System.IO.StringReader(dr["eText"].ToString());
-                                DataSet dsff = new DataSet();
+                                System.IO.StringReader xmlText = new System.IO.StringReader(dr["eText"].ToString());
+                                DataSet eceData = new DataSet();
                                 try
                                 {
-                                    dsff.ReadXml(srff);
-                                    DateTime dt = Convert.ToDateTime(dsff.Tables["LetterDateTime"].Rows[0]["LetterDateTime_Text"]);
+                                    eceData.ReadXml(xmlText);
+                                    DateTime dt = Convert.ToDateTime(eceData.Tables["LetterDateTime"].Rows[0]["LetterDateTime_Text"]);
                                    
 
                                     this.ReseivedMessages.Rows.Add(dr);
                                 }
-                                catch (Exception ERRR)
-                                {
-                                   
-                                    
-                                   string msg = ERRR.Message;
-                                }
+                                catch (Exception) { }
                             }
                             dr["eAttachFiles"] = string.Empty;
                         }
@@ -187,9 +182,9 @@ namespace Automation
                 }
 
             }
-            catch (Exception oo)
+            catch (Exception ex)
             {
-                this.retValue = oo.Message;
+                this.retValue = ex.Message;
             }
 
 
@@ -247,16 +242,16 @@ namespace Automation
 
                     Rfc822Message message;
                                         
-                    var cntToRead2 = Convert.ToUInt32(cntToRead);
-                    uint stat2 = ((cntToRead2 <= stat.CountMessages) ? cntToRead2 : stat.CountMessages);
+                    var maxToRead = Convert.ToUInt32(cntToRead);
+                    uint countToRead = ((maxToRead <= stat.CountMessages) ? maxToRead : stat.CountMessages);
 
-                    for (uint i = 1; i <= stat2; ++i)
+                    for (uint i = 1; i <= countToRead; ++i)
                     {
                         try
                         {
                             message = pop3.GetMessage(i);
                         }
-                        catch (Exception ex)
+                        catch (Exception)
                         {
                             pop3.DeleteMessage(i);
                             continue;
@@ -279,7 +274,7 @@ namespace Automation
                                 dr["eText"] = message.Text;
                                 dr["eID"] = i;
                             }
-                            catch (Exception exc1) { }
+                            catch (Exception) { }
 
                             foreach (Email.Net.Common.MessageParts.Attachment attachment in message.Attachments)
                             {
@@ -288,16 +283,16 @@ namespace Automation
                                     String fname = attachment.FullFilename.ToString();
                                     if (!IsInAttachmentDirectory(fname))
                                         continue;
-                                    string ff = pop3.AttachmentDirectory + attachment.TransferFilename.ToString();
-                                    ff = fname;
-                                    dr["eAttachFiles"] = ff + "|";
-                                    System.IO.StreamReader srr = System.IO.File.OpenText(ff);
-                                    dr["eText"] = srr.ReadToEnd();
-                                    srr.Close();
-                                    System.IO.StringReader srff = new System.IO.StringReader(dr["eText"].ToString().Trim());
-                                    DataSet dsff = new DataSet();
-                                    dsff.ReadXml(srff);
-                                    DateTime dt = Convert.ToDateTime(dsff.Tables["LetterDateTime"].Rows[0]["LetterDateTime_Text"]);
+                                    string attachmentPath = pop3.AttachmentDirectory + attachment.TransferFilename.ToString();
+                                    attachmentPath = fname;
+                                    dr["eAttachFiles"] = attachmentPath + "|";
+                                    System.IO.StreamReader attachmentReader = System.IO.File.OpenText(attachmentPath);
+                                    dr["eText"] = attachmentReader.ReadToEnd();
+                                    attachmentReader.Close();
+                                    System.IO.StringReader xmlText = new System.IO.StringReader(dr["eText"].ToString().Trim());
+                                    DataSet eceData = new DataSet();
+                                    eceData.ReadXml(xmlText);
+                                    DateTime dt = Convert.ToDateTime(eceData.Tables["LetterDateTime"].Rows[0]["LetterDateTime_Text"]);
 
                                     if (dr.RowState == DataRowState.Detached)
                                         this.ReseivedMessages.Rows.Add(dr);
@@ -317,10 +312,10 @@ namespace Automation
                     this.retValue = st.Message;
 
             }
-            catch (Exception ee)
+            catch (Exception ex)
             {
 
-                this.retValue = ee.Message;
+                this.retValue = ex.Message;
             }
         }
 

@@ -98,11 +98,11 @@ namespace Automation
         /// Empty after a successful send. Otherwise it holds the server's last response text or the
         /// exception message.
         /// </summary>
-        string es;
+        string sendResult;
         public string sendReturnString
         {
-            get { return es; }
-            set { es = value; }
+            get { return sendResult; }
+            set { sendResult = value; }
         }
 
         #endregion __________Property_______________

@@ -17,13 +17,13 @@ namespace Automation
             get { return ConfigurationManager.AppSettings["ServerPath"]; }
         }
 
-        /// <summary>The folder under which each user gets a temporary folder.</summary>
         /// <summary>The folder of the files offered for download (the site's Downloads/).</summary>
         public static string ServerDownloadPath
         {
             get { return ConfigurationManager.AppSettings["ServerDownloadPath"]; }
         }
 
+        /// <summary>The folder under which each user gets a temporary folder.</summary>
         public static string ServerTmpPath
         {
             get { return ConfigurationManager.AppSettings["ServerTmpPath"]; }

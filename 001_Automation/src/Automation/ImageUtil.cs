@@ -101,7 +101,6 @@ namespace Automation
             System.Drawing.Image image = null;
             ImageCodecInfo myImageCodecInfo = getCodecForstring("TIFF");
             image = System.Drawing.Image.FromFile(fileNames[0]);
-            ImageFlags flags = (ImageFlags)image.Flags;
 
             if (StrToAdd != string.Empty)
             {
@@ -249,18 +248,17 @@ namespace Automation
 
             int y = (int)g.MeasureString(TextToPaint, font).Height;
             int x = (int)g.MeasureString(TextToPaint, font).Width + 10;
-            // y2 is a width, not a height. It is the width of the Tarikh box.
-            int y2 = (int)g.MeasureString(Tarikh, font).Width + 10;
+            int dateBoxWidth = (int)g.MeasureString(Tarikh, font).Width + 10;
 
             g.FillRectangle(System.Drawing.Brushes.LightGray, new Rectangle(0, 0, x, y));
-            g.FillRectangle(System.Drawing.Brushes.LightGray, new Rectangle(x + 10, 0, y2, y));
+            g.FillRectangle(System.Drawing.Brushes.LightGray, new Rectangle(x + 10, 0, dateBoxWidth, y));
 
             StringFormat format = new StringFormat();
             format.Alignment = StringAlignment.Far;
             format.LineAlignment = StringAlignment.Center;
 
             g.DrawString(TextToPaint, font, System.Drawing.Brushes.Black, new RectangleF(2, 0, x - 2, y - 1), format);
-            g.DrawString(Tarikh, font, System.Drawing.Brushes.Black, new RectangleF(x, 0, y2 + 10, y - 1), format);
+            g.DrawString(Tarikh, font, System.Drawing.Brushes.Black, new RectangleF(x, 0, dateBoxWidth + 10, y - 1), format);
 
             MemoryStream ms = new MemoryStream();
             image.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg);
@@ -342,8 +340,7 @@ namespace Automation
             // Find the correct image codec
             for (int i = 0; i < info.Length; i++)
             {
-                String x = type.ToString();
-                if (info[i].FormatDescription.Equals(x))
+                if (info[i].FormatDescription.Equals(type))
                 {
                     return info[i];
                 }

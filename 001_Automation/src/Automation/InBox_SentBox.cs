@@ -116,9 +116,9 @@ namespace Automation
             // MAX over an empty table comes back as DBNull, so MaxID stays 0 and the first
             // inserted row gets ID 1. Unboxing with (long) needs the ID column to be returned as a
             // 64-bit integer.
-            Object O = GlUtils.ExecuteScalar("SELECT MAX(ID) FROM  Sent_ECE ", UserSession.SecurityConnectionString);
-            if (O != DBNull.Value)
-                MaxID = (long)O;
+            Object maxId = GlUtils.ExecuteScalar("SELECT MAX(ID) FROM  Sent_ECE ", UserSession.SecurityConnectionString);
+            if (maxId != DBNull.Value)
+                MaxID = (long)maxId;
 
             return MaxID;
         }

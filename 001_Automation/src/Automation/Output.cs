@@ -307,11 +307,11 @@ namespace Automation{
 			/// </summary>
 			public static string CheckShomSabt(string FreeShomSabt, ListBox FreeNoList,SqlConnection Conn, SqlTransaction trn){
 				string message = String.Empty;
-				int Stype_code;
+				int maxShomSabt;
 
-				Stype_code = (int)GlUtils.ExecuteScalar("SELECT isnull (MAX(cast(SHOM_SABT as int)),0) FROM  output ", Conn, trn);
+				maxShomSabt = (int)GlUtils.ExecuteScalar("SELECT isnull (MAX(cast(SHOM_SABT as int)),0) FROM  output ", Conn, trn);
 				int FreeShomSabtInt = GlUtils.Cnv2Int(FreeShomSabt);
-				if (FreeShomSabtInt > Stype_code)
+				if (FreeShomSabtInt > maxShomSabt)
 					message = "شماره ثبت غیر مجاز!";
 				else if (FreeShomSabtInt <= 0)
 					message = "شماره ثبت بایستی عددی و بزرگتر از صفر باشد!";

@@ -4,12 +4,8 @@ using System.Linq;
 using System.Web;
 using System.Data;
 
-using System.Data;
 using System.Data.SqlClient;
 using Telerik.Web.UI;
-using System.Collections.Generic;
-using System.Linq;
-using System.Data;
 
 
 namespace Automation

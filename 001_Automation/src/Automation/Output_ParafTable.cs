@@ -338,10 +338,10 @@ namespace Automation
         /// </summary>
         public void UpdateShomSabt(string ShomSabt, Output Outp, SqlConnection Conn, SqlTransaction trn)
         {
-            string qry = string.Format(" UPDATE  ParafTable SET " +
+            string qry = " UPDATE  ParafTable SET " +
                                        " SHOM_SABT = @SHOM_SABT " +
                                        " WHERE " +
-                                       " Type_Code=@Type_Code AND Type_Date=@Type_Date AND Type_Time=@Type_Time");
+                                       " Type_Code=@Type_Code AND Type_Date=@Type_Date AND Type_Time=@Type_Time";
             using (SqlCommand comm = new SqlCommand(qry, Conn))
             {
                 if (trn != null)
@@ -376,10 +376,10 @@ namespace Automation
         /// </summary>
         void UpdateWithConnOpen(int SignerCode, bool Sign, Output Outp, SqlConnection Conn, SqlTransaction trn)
         {
-            string qry = string.Format(" UPDATE  ParafTable SET " +
+            string qry = " UPDATE  ParafTable SET " +
                                        " Sign = @Sign " +
                                        " WHERE " +
-                                       " SignerCode=@SignerCode AND Type_Code=@Type_Code AND Type_Date=@Type_Date AND Type_Time=@Type_Time");
+                                       " SignerCode=@SignerCode AND Type_Code=@Type_Code AND Type_Date=@Type_Date AND Type_Time=@Type_Time";
             using (SqlCommand comm = new SqlCommand(qry, Conn))
             {
                 if(trn != null) 
@@ -399,10 +399,10 @@ namespace Automation
         /// </summary>
         void UpdateThisSignerAndRest(int SignerCode, bool Sign, Output Outp, SqlConnection Conn, SqlTransaction trn)
         {
-            string qry = string.Format(" UPDATE  ParafTable SET " +
+            string qry = " UPDATE  ParafTable SET " +
                                        " Sign = @Sign " +
                                        " WHERE " +
-                                       " SignerCode=@SignerCode AND Type_Code=@Type_Code AND Type_Date=@Type_Date AND Type_Time=@Type_Time");
+                                       " SignerCode=@SignerCode AND Type_Code=@Type_Code AND Type_Date=@Type_Date AND Type_Time=@Type_Time";
             using (SqlCommand comm = new SqlCommand(qry, Conn))
             {
                 if(trn != null) 

@@ -69,7 +69,7 @@ namespace Automation
         private int type_codeField;
         private string text_shapeField;
         private bool changeField;
-        private System.Data.DataTable gv;   //Payro Affairs.
+        private System.Data.DataTable dtAllPayroField;   //Payro Affairs.
 
         public string shom_sabt
         {
@@ -160,8 +160,8 @@ namespace Automation
         // پراو های یک مکاتبه با این ویژگی لود می شوند.
         public System.Data.DataTable dtAllPayro
         {
-            get { return this.gv; }
-            set { this.gv = value; }
+            get { return this.dtAllPayroField; }
+            set { this.dtAllPayroField = value; }
         }
 
         ///////////////////////////////////// INSERT //////////////////////////////////////////////

@@ -17,7 +17,7 @@ namespace Automation
         // Variables
         //--------------------------------
         private string dscr;
-        private byte gc;
+        private byte code;
         //--------------------------------
         // Methods & Properties
         //--------------------------------
@@ -32,8 +32,8 @@ namespace Automation
 
         public byte Code
         {
-            get { return gc; }
-            set { gc = value; }
+            get { return code; }
+            set { code = value; }
         }
         //--------------------------------
         // Constructor

@@ -289,16 +289,16 @@ namespace Automation
           try
           {
               // Perform the delete operation
-              using (SqlConnection ConnG = new SqlConnection(connStr))
+              using (SqlConnection connection = new SqlConnection(connStr))
               {
-                      using (SqlCommand cmdIns = new SqlCommand())
+                      using (SqlCommand command = new SqlCommand())
                       {
-                          cmdIns.CommandText = "DELETE  j_clasman WHERE ltrim(rtrim(class_code)) = @class_code";
-                          cmdIns.Parameters.AddWithValue("@class_code", class_code);
-                          cmdIns.Connection = ConnG;
-                          cmdIns.Connection.Open();
+                          command.CommandText = "DELETE  j_clasman WHERE ltrim(rtrim(class_code)) = @class_code";
+                          command.Parameters.AddWithValue("@class_code", class_code);
+                          command.Connection = connection;
+                          command.Connection.Open();
                         // Execute the command
-                        cmdIns.ExecuteNonQuery();
+                        command.ExecuteNonQuery();
                       }
              }
          }

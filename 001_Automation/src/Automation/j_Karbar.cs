@@ -357,7 +357,7 @@ namespace Automation
             System.Web.HttpContext.Current.Session["Password"] = this.Password;
             UserInfo.Password = this.Password;
 
-            UserInfo.Code = GlUtils.Cnv2Int(this.Code);
+            UserInfo.Code = this.Code;
             UserInfo.ReplacementCode = this.ReplacementCode;
             if (UserSession.Karbar_Janeshinkonande == null)
             {
@@ -744,20 +744,20 @@ namespace Automation
             
             //نباید از این کاربر در ورودی، خروجی، بایگانی، شرح ارجاع و گردشکار استفاده شده باشد
 
-            int int1 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM INPUT WHERE Girande = {0} OR Location = {0} OR User_Code = {0} OR Erja_Code = {0}", Code.ToString()), UserSession.ConnStr);
-            int int2 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM SharhErjaInput WHERE User_Code = {0} OR User_Code2 = {0} OR AzUser_Code = {0} OR Girande = {0}", Code.ToString()), UserSession.ConnStr);
-            int int3 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM PaygiriInput WHERE Girande = {0} OR ToUser = {0} OR Code = {0}", Code.ToString()), UserSession.ConnStr);
-            int int4 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM TypeOfBaygani WHERE CodeUser = {0} ", Code.ToString()), UserSession.ConnStr);
-            int int5 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM TypeOfDscr WHERE User_Code = {0} ", Code.ToString()), UserSession.ConnStr);
-            int int6 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM Output WHERE Sabt_Code = {0} OR Emza_Code = {0} OR Type_Code = {0}", Code.ToString()), UserSession.ConnStr);
-            int int7 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM SharhErjaOutput WHERE Type_Code = {0} OR User_Code1 = {0} OR User_Code2 = {0}", Code.ToString()), UserSession.ConnStr);
-            int int8 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM ParafTable WHERE SignerCode = {0} ", Code.ToString()), UserSession.ConnStr);
-            int int9 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM j_Girande WHERE Girande = {0} ", Code.ToString()), UserSession.ConnStr);
-            int int10 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM CalDateTime WHERE User_Code = {0} ", Code.ToString()), UserSession.ConnStr);
-            int int11 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM MyBay WHERE Girande = {0} OR User_Code = {0}", Code.ToString()), UserSession.ConnStr);
-            int int12 = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM EmailBox WHERE From_Code = {0} OR User_Code = {0} ", Code.ToString()), UserSession.ConnStr);
+            int inputRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM INPUT WHERE Girande = {0} OR Location = {0} OR User_Code = {0} OR Erja_Code = {0}", Code.ToString()), UserSession.ConnStr);
+            int sharhErjaInputRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM SharhErjaInput WHERE User_Code = {0} OR User_Code2 = {0} OR AzUser_Code = {0} OR Girande = {0}", Code.ToString()), UserSession.ConnStr);
+            int paygiriInputRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM PaygiriInput WHERE Girande = {0} OR ToUser = {0} OR Code = {0}", Code.ToString()), UserSession.ConnStr);
+            int typeOfBayganiRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM TypeOfBaygani WHERE CodeUser = {0} ", Code.ToString()), UserSession.ConnStr);
+            int typeOfDscrRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM TypeOfDscr WHERE User_Code = {0} ", Code.ToString()), UserSession.ConnStr);
+            int outputRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM Output WHERE Sabt_Code = {0} OR Emza_Code = {0} OR Type_Code = {0}", Code.ToString()), UserSession.ConnStr);
+            int sharhErjaOutputRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM SharhErjaOutput WHERE Type_Code = {0} OR User_Code1 = {0} OR User_Code2 = {0}", Code.ToString()), UserSession.ConnStr);
+            int parafTableRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM ParafTable WHERE SignerCode = {0} ", Code.ToString()), UserSession.ConnStr);
+            int jGirandeRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM j_Girande WHERE Girande = {0} ", Code.ToString()), UserSession.ConnStr);
+            int calDateTimeRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM CalDateTime WHERE User_Code = {0} ", Code.ToString()), UserSession.ConnStr);
+            int myBayRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM MyBay WHERE Girande = {0} OR User_Code = {0}", Code.ToString()), UserSession.ConnStr);
+            int emailBoxRows = (int)GlUtils.ExecuteScalar(string.Format("SELECT Count(*) FROM EmailBox WHERE From_Code = {0} OR User_Code = {0} ", Code.ToString()), UserSession.ConnStr);
 
-            if ((int1 + int2 + int3 + int4 + int5 + int6 + int7 + int8 + int9 + int10 + int11 + int12)==0)
+            if ((inputRows + sharhErjaInputRows + paygiriInputRows + typeOfBayganiRows + typeOfDscrRows + outputRows + sharhErjaOutputRows + parafTableRows + jGirandeRows + calDateTimeRows + myBayRows + emailBoxRows)==0)
             {
                 try
                 {

@@ -169,105 +169,105 @@ using Pririnex.Utility.DateTimeSuit;
         /// <summary>
         /// Two nulls are equal, and a null on only one side gives false.
         /// </summary>
-        public static bool operator ==(PersianDate rhs, PersianDate lhs)
+        public static bool operator ==(PersianDate left, PersianDate right)
         {
-            if (ReferenceEquals(rhs, lhs))
+            if (ReferenceEquals(left, right))
                 return true;
-            if (ReferenceEquals(rhs, null) || ReferenceEquals(lhs, null))
+            if (ReferenceEquals(left, null) || ReferenceEquals(right, null))
                 return false;
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs.ToInt32()) == 0;
+            return DateTimeAssistant.CompareDates(left.ToInt32(), right.ToInt32()) == 0;
         }
 
-        public static bool operator ==(PersianDate rhs, int date)
+        public static bool operator ==(PersianDate left, int date)
         {
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), date) == 0;
+            return DateTimeAssistant.CompareDates(left.ToInt32(), date) == 0;
         }
 
-        public static bool operator ==(int date, PersianDate lhs)
+        public static bool operator ==(int date, PersianDate right)
         {
-            return DateTimeAssistant.CompareDates(lhs.ToInt32(), date) == 0;
+            return DateTimeAssistant.CompareDates(right.ToInt32(), date) == 0;
         }
 
-        public static bool operator !=(PersianDate rhs, PersianDate lhs)
+        public static bool operator !=(PersianDate left, PersianDate right)
         {
-            return !(rhs == lhs);
+            return !(left == right);
         }
 
-        public static bool operator !=(PersianDate rhs, int lhs)
+        public static bool operator !=(PersianDate left, int right)
         {
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs) != 0;
+            return DateTimeAssistant.CompareDates(left.ToInt32(), right) != 0;
         }
 
-        public static bool operator !=(int rhs, PersianDate lhs)
+        public static bool operator !=(int left, PersianDate right)
         {
-            return DateTimeAssistant.CompareDates(rhs, lhs.ToInt32()) != 0;
+            return DateTimeAssistant.CompareDates(left, right.ToInt32()) != 0;
         }
 
-        public static bool operator >(PersianDate rhs, PersianDate lhs)
+        public static bool operator >(PersianDate left, PersianDate right)
         {
             // Only an exact 1 counts as greater, so this relies on CompareDates returning -1, 0 or
             // 1.
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs.ToInt32()) == 1;
+            return DateTimeAssistant.CompareDates(left.ToInt32(), right.ToInt32()) == 1;
         }
 
-        public static bool operator >(PersianDate rhs, int lhs)
+        public static bool operator >(PersianDate left, int right)
         {
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs) == 1;
+            return DateTimeAssistant.CompareDates(left.ToInt32(), right) == 1;
         }
 
-        public static bool operator >(int rhs, PersianDate lhs)
+        public static bool operator >(int left, PersianDate right)
         {
-            return DateTimeAssistant.CompareDates(rhs, lhs.ToInt32()) == 1;
+            return DateTimeAssistant.CompareDates(left, right.ToInt32()) == 1;
         }
 
-        public static bool operator <(PersianDate rhs, PersianDate lhs)
+        public static bool operator <(PersianDate left, PersianDate right)
         {
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs.ToInt32()) == -1;
+            return DateTimeAssistant.CompareDates(left.ToInt32(), right.ToInt32()) == -1;
         }
 
-        public static bool operator <(PersianDate rhs, int lhs)
+        public static bool operator <(PersianDate left, int right)
         {
-            return DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs) == -1;
+            return DateTimeAssistant.CompareDates(left.ToInt32(), right) == -1;
         }
 
-        public static bool operator <(int rhs, PersianDate lhs)
+        public static bool operator <(int left, PersianDate right)
         {
-            return DateTimeAssistant.CompareDates(rhs, lhs.ToInt32()) == -1;
+            return DateTimeAssistant.CompareDates(left, right.ToInt32()) == -1;
         }
 
-        public static bool operator <=(PersianDate rhs, PersianDate lhs)
+        public static bool operator <=(PersianDate left, PersianDate right)
         {
-            var res = DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs.ToInt32());
+            var res = DateTimeAssistant.CompareDates(left.ToInt32(), right.ToInt32());
             return res == 0 || res == -1;
         }
 
-        public static bool operator <=(PersianDate rhs, int lhs)
+        public static bool operator <=(PersianDate left, int right)
         {
-            var res = DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs);
+            var res = DateTimeAssistant.CompareDates(left.ToInt32(), right);
             return res == 0 || res == -1;
         }
 
-        public static bool operator <=(int rhs, PersianDate lhs)
+        public static bool operator <=(int left, PersianDate right)
         {
-            var res = DateTimeAssistant.CompareDates(rhs, lhs.ToInt32());
+            var res = DateTimeAssistant.CompareDates(left, right.ToInt32());
             return res == 0 || res == -1;
         }
 
-        public static bool operator >=(PersianDate rhs, PersianDate lhs)
+        public static bool operator >=(PersianDate left, PersianDate right)
         {
-            var res = DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs.ToInt32());
+            var res = DateTimeAssistant.CompareDates(left.ToInt32(), right.ToInt32());
             return res == 0 || res == 1;
         }
 
-        public static bool operator >=(PersianDate rhs, int lhs)
+        public static bool operator >=(PersianDate left, int right)
         {
-            var res = DateTimeAssistant.CompareDates(rhs.ToInt32(), lhs);
+            var res = DateTimeAssistant.CompareDates(left.ToInt32(), right);
             return res == 0 || res == 1;
         }
 
-        public static bool operator >=(int rhs, PersianDate lhs)
+        public static bool operator >=(int left, PersianDate right)
         {
-            var res = DateTimeAssistant.CompareDates(rhs, lhs.ToInt32());
+            var res = DateTimeAssistant.CompareDates(left, right.ToInt32());
             return res == 0 || res == 1;
         }
 
@@ -275,30 +275,30 @@ using Pririnex.Utility.DateTimeSuit;
         /// The result is always non-negative because the day count is taken as an absolute value,
         /// so the operand order does not matter.
         /// </summary>
-        public static DateDuration operator -(PersianDate rhs, PersianDate lhs)
+        public static DateDuration operator -(PersianDate left, PersianDate right)
         {
-            return DateTimeAssistant.ComputeDateSubtractDuration(Math.Abs((rhs.GregorianDate - lhs.GregorianDate).Days));
+            return DateTimeAssistant.ComputeDateSubtractDuration(Math.Abs((left.GregorianDate - right.GregorianDate).Days));
         }
 
-        public static PersianDate operator -(PersianDate rhs, int days)
+        public static PersianDate operator -(PersianDate left, int days)
         {
             // A negative days value moves in the opposite direction.
             var timespan = new TimeSpan(days, 0, 0, 0);
-            var result = rhs.GregorianDate - timespan;
+            var result = left.GregorianDate - timespan;
             return DateConvertor.GregorianToJalali(result.Year, result.Month, result.Day);
         }
 
-        public static PersianDate operator +(int days, PersianDate lhs)
+        public static PersianDate operator +(int days, PersianDate right)
         {
             var timespan = new TimeSpan(days, 0, 0, 0);
-            var result = lhs.GregorianDate + timespan;
+            var result = right.GregorianDate + timespan;
             return DateConvertor.GregorianToJalali(result.Year, result.Month, result.Day);
         }
 
-        public static PersianDate operator +(PersianDate rhs, int days)
+        public static PersianDate operator +(PersianDate left, int days)
         {
             var timespan = new TimeSpan(days, 0, 0, 0);
-            var result = rhs.GregorianDate + timespan;
+            var result = left.GregorianDate + timespan;
             return DateConvertor.GregorianToJalali(result.Year, result.Month, result.Day);
         }
 
@@ -398,9 +398,9 @@ using Pririnex.Utility.DateTimeSuit;
         /// </summary>
         public PersianDate Add(DateDuration duration)
         {
-            var newDate = this.gregorianDate.AddYears((int)duration.Year);
-            newDate = newDate.AddMonths((int)duration.Month);
-            newDate = newDate.AddDays((int)duration.Day);
+            var newDate = this.gregorianDate.AddYears(duration.Year);
+            newDate = newDate.AddMonths(duration.Month);
+            newDate = newDate.AddDays(duration.Day);
 
             return PersianDate.FromGregorianDate(newDate);
         }

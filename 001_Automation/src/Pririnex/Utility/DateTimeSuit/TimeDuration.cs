@@ -23,12 +23,12 @@ namespace Pririnex.Utility.DateTimeSuit
 		#endregion
 
 		#region TimeDuration Operators
-		public static TimeDuration operator +(TimeDuration rightSide, TimeDuration leftSide)
+		public static TimeDuration operator +(TimeDuration left, TimeDuration right)
 		{
 			TimeDuration result = new TimeDuration();
-			result.Hours = rightSide.Hours + leftSide.Hours;
-			result.Minuts = rightSide.Minuts + leftSide.Minuts;
-			result.Seconds = rightSide.Seconds + leftSide.Seconds;
+			result.Hours = left.Hours + right.Hours;
+			result.Minuts = left.Minuts + right.Minuts;
+			result.Seconds = left.Seconds + right.Seconds;
 
 			//Clarify Time
 			result.Minuts += result.Seconds / 60;
@@ -40,10 +40,10 @@ namespace Pririnex.Utility.DateTimeSuit
 
 		}
 
-		public static TimeDuration operator -(TimeDuration rightSide, TimeDuration leftSide)
+		public static TimeDuration operator -(TimeDuration left, TimeDuration right)
 		{
 			TimeDuration result = new TimeDuration();
-			int totalSeconds = Math.Abs((rightSide.Hours * 3600 + rightSide.Minuts * 60 + rightSide.Seconds) - (leftSide.Hours * 3600 + leftSide.Minuts * 60 + leftSide.Seconds));
+			int totalSeconds = Math.Abs((left.Hours * 3600 + left.Minuts * 60 + left.Seconds) - (right.Hours * 3600 + right.Minuts * 60 + right.Seconds));
 			result.Seconds = totalSeconds;
 
 			//Clarify Time
@@ -55,39 +55,39 @@ namespace Pririnex.Utility.DateTimeSuit
 			return result;
 		}
 
-		public static bool operator ==(TimeDuration rightSide, TimeDuration leftSide)
+		public static bool operator ==(TimeDuration left, TimeDuration right)
 		{
-			if (rightSide.IntValue == leftSide.IntValue) return true;
+			if (left.IntValue == right.IntValue) return true;
 			else return false;
 		}
 
-		public static bool operator !=(TimeDuration rightSide, TimeDuration leftSide)
+		public static bool operator !=(TimeDuration left, TimeDuration right)
 		{
-			if (rightSide.IntValue != leftSide.IntValue) return true;
+			if (left.IntValue != right.IntValue) return true;
 			else return false;
 		}
 
-		public static bool operator >(TimeDuration rightSide, TimeDuration leftSide)
+		public static bool operator >(TimeDuration left, TimeDuration right)
 		{
-			if (rightSide.IntValue > leftSide.IntValue) return true;
+			if (left.IntValue > right.IntValue) return true;
 			else return false;
 		}
 
-		public static bool operator <(TimeDuration rightSide, TimeDuration leftSide)
+		public static bool operator <(TimeDuration left, TimeDuration right)
 		{
-			if (rightSide.IntValue < leftSide.IntValue) return true;
+			if (left.IntValue < right.IntValue) return true;
 			else return false;
 		}
 
-		public static bool operator <=(TimeDuration rightSide, TimeDuration leftSide)
+		public static bool operator <=(TimeDuration left, TimeDuration right)
 		{
-			if (rightSide.IntValue <= leftSide.IntValue) return true;
+			if (left.IntValue <= right.IntValue) return true;
 			else return false;
 		}
 
-		public static bool operator >=(TimeDuration rightSide, TimeDuration leftSide)
+		public static bool operator >=(TimeDuration left, TimeDuration right)
 		{
-			if (rightSide.IntValue >= leftSide.IntValue) return true;
+			if (left.IntValue >= right.IntValue) return true;
 			else return false;
 		}
 		#endregion
@@ -116,8 +116,8 @@ namespace Pririnex.Utility.DateTimeSuit
 
 		public static TimeDuration Parse(string durationString)
 		{
-			string[] planeStructure = durationString.Split(':');
-			return new TimeDuration() { Hours = int.Parse(planeStructure[0]), Minuts = int.Parse(planeStructure[1]), Seconds = int.Parse(planeStructure[2]) };
+			string[] parts = durationString.Split(':');
+			return new TimeDuration() { Hours = int.Parse(parts[0]), Minuts = int.Parse(parts[1]), Seconds = int.Parse(parts[2]) };
 		}
 
 		public int ToInteger()
