@@ -38,10 +38,9 @@ private int i;
         {
         case "100":
             if(strCaller == "log") {
-               Automation.Output  _Input_New;
-                 _Input_New = UserSession.outputObj;
+               Automation.Output output = UserSession.outputObj;
 
-               GlUtils.RegLog("btnPrint_onclick()","WordContainerOutPrint.aspx","",_Input_New.SHOM_SABT, ((int) (_Input_New.TYPE_CODE)).ToString(),_Input_New.TYPE_DATE,_Input_New.TYPE_TIME);
+               GlUtils.RegLog("btnPrint_onclick()","WordContainerOutPrint.aspx","",output.SHOM_SABT, output.TYPE_CODE.ToString(),output.TYPE_DATE,output.TYPE_TIME);
             }
             else{
                 string strMatnError = string.Empty;

@@ -15,10 +15,8 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
     //#########################################################################################
     protected void Page_Load(object sender, System.EventArgs e)
     {
-        HttpResponse objResponse;
-        objResponse = Response;
         // No caching, so each visit fetches the page images again rather than showing stale ones.
-        objResponse.Cache.SetCacheability(HttpCacheability.NoCache);
+        Response.Cache.SetCacheability(HttpCacheability.NoCache);
         if (!this.Page.IsPostBack)
         {
             string inputClassID = Page.Request.QueryString["ID"];
@@ -128,10 +126,10 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
         string errMsg;
         if (FilePayvast.PostedFile.ContentLength > 0)
         {
-            string self = System.IO.Path.GetFileName(FilePayvast.PostedFile.FileName);
+            string fileName = System.IO.Path.GetFileName(FilePayvast.PostedFile.FileName);
             // Duplicates are judged by file name against the list items, so two files with the
             // same name in different folders count as the same attachment.
-            if (lstAttach.Items.FindByText(self) == null)
+            if (lstAttach.Items.FindByText(fileName) == null)
             {
                 Input inp = (Input)UserSession.InputObj;
                 DataRow dr = inp.InpAttachedFiles.dtInpAttachedFiles.NewRow();
@@ -147,7 +145,7 @@ public partial class InputFormViewer : System.Web.UI.Page, System.Web.SessionSta
 
                 // The list and the session table are updated before the database insert runs; a
                 // failed insert removes the file from both again.
-                lstAttach.Items.Add(self);
+                lstAttach.Items.Add(fileName);
                 lstAttach.Items[lstAttach.Items.Count - 1].Value = dr["FileInputID"].ToString();
                 // The whole upload is held in memory; the cast to int limits a single read to
                 // files under 2 GB.

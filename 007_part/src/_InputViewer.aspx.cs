@@ -90,19 +90,19 @@ public partial class InputViewer : System.Web.UI.Page
 
                 readyToConvertFile = OpenXmlGemBox.CreateDocXReplacedFile_OpenXML(inp.Outp);
 
-                DocumentModel tmpdoc1 = DocumentModel.Load(new MemoryStream(readyToConvertFile), GemBox.Document.LoadOptions.DocxDefault);
+                DocumentModel document = DocumentModel.Load(new MemoryStream(readyToConvertFile), GemBox.Document.LoadOptions.DocxDefault);
                 // White section background so the rendered JPEG pages do not show a coloured page
                 // fill.
-                OpenXmlGemBox.SetSectionBackgroundColor(tmpdoc1, new GemBox.Document.Color(255, 255, 255));
+                OpenXmlGemBox.SetSectionBackgroundColor(document, new GemBox.Document.Color(255, 255, 255));
 
                 // Renders one JPEG per paginated page; a document of three pages yields images 0,
                 // 1 and 2, each saved with PageCount 1 so every stream holds a single page.
-                for (int k = 0; k <= tmpdoc1.GetPaginator().Pages.Count - 1; k++)
+                for (int k = 0; k <= document.GetPaginator().Pages.Count - 1; k++)
                 {
                     MemoryStream stream = new MemoryStream();
                     GemBox.Document.ImageSaveOptions opt = new GemBox.Document.ImageSaveOptions { Format = ImageSaveFormat.Jpeg, PageNumber = k, PageCount = 1 };
 
-                    tmpdoc1.Save(stream, opt);
+                    document.Save(stream, opt);
                     theImages.Add(stream.ToArray());
                 }
             }
@@ -124,28 +124,28 @@ public partial class InputViewer : System.Web.UI.Page
 
         for (int i = 0; i < theImages.Count; i++)
         {
-            System.Web.UI.WebControls.Label templbl1 = new System.Web.UI.WebControls.Label();
-            templbl1.CssClass = "btnClass";
-            templbl1.ForeColor = System.Drawing.Color.Black;
-            templbl1.Font.Size = FontUnit.Point(9);
-            templbl1.Width = Unit.Pixel(38);
+            System.Web.UI.WebControls.Label pageLink = new System.Web.UI.WebControls.Label();
+            pageLink.CssClass = "btnClass";
+            pageLink.ForeColor = System.Drawing.Color.Black;
+            pageLink.Font.Size = FontUnit.Point(9);
+            pageLink.Width = Unit.Pixel(38);
             // The first page is shown initially, so its button starts highlighted.
             if (i == 0)
-                templbl1.Style.Add("BACKGROUND-COLOR", "#ffff99");
+                pageLink.Style.Add("BACKGROUND-COLOR", "#ffff99");
             else
-                templbl1.Style.Add("BACKGROUND-COLOR", "white");
+                pageLink.Style.Add("BACKGROUND-COLOR", "white");
 
-            templbl1.Text = Automation.GlUtils.Num2Farsi((i + 1).ToString());
-            templbl1.Style.Add("border", "thin solid #000000");
-            templbl1.Style.Add("margin-top", "4px");
+            pageLink.Text = Automation.GlUtils.Num2Farsi((i + 1).ToString());
+            pageLink.Style.Add("border", "thin solid #000000");
+            pageLink.Style.Add("margin-top", "4px");
 
             // The tag carries the image URL that ShowImg loads, pairing the page index with the
             // session list name.
-            templbl1.Attributes.Add("tagName", "GetImage.ashx?ID=" + i.ToString() + "|tmpImageArray2");
-            templbl1.ID = "f_" + i.ToString();
-            templbl1.Attributes.Add("onclick", " return ShowImg(this.id)");
-            templbl1.ToolTip = "جهت نمايش تصوير، روي اين لينک کليک نماييد";
-            divZamayem.Controls.Add(templbl1);
+            pageLink.Attributes.Add("tagName", "GetImage.ashx?ID=" + i.ToString() + "|tmpImageArray2");
+            pageLink.ID = "f_" + i.ToString();
+            pageLink.Attributes.Add("onclick", " return ShowImg(this.id)");
+            pageLink.ToolTip = "جهت نمايش تصوير، روي اين لينک کليک نماييد";
+            divZamayem.Controls.Add(pageLink);
 
         }
 

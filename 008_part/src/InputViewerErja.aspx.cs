@@ -994,7 +994,7 @@ public partial class InputViewerErja : global::System.Web.UI.Page, System.Web.Se
             txtNote.Text = GlUtils.GetFilteredStr(txtNote.Text);
             string note = "--------------------------------------" + Environment.NewLine;
             note = note + " یادداشت توسط :  " + UserInfo.FullName + Environment.NewLine;
-            if ((object)UserSession.Karbar_Janeshinkonande != null)
+            if (UserSession.Karbar_Janeshinkonande != null)
                 note = note + " ( بواسطه  جانشین : " + ((j_Karbar)UserSession.Karbar).Full_Name + ")" + Environment.NewLine;
             note = note + "  شرح یادداشت :  " + txtNote.Text + Environment.NewLine;
             note = note + " تاريخ یادداشت :  " + UserSession.FCurrentDate + Environment.NewLine;

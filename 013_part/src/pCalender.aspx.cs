@@ -194,7 +194,7 @@ public partial class pCalender : System.Web.UI.Page
                 MyTrans = MyConn.BeginTransaction();
 
                 string MyDate;
-                MyDate = ((Telerik.Web.UI.RadComboBoxItem)cmdYear.Items[cmdYear.SelectedIndex]).Value + "/" + ((Telerik.Web.UI.RadComboBoxItem)cmdMonth.Items[cmdMonth.SelectedIndex]).Value + "/" + txtDay.Text.Trim().PadLeft(2,'0');
+                MyDate = cmdYear.Items[cmdYear.SelectedIndex].Value + "/" + cmdMonth.Items[cmdMonth.SelectedIndex].Value + "/" + txtDay.Text.Trim().PadLeft(2,'0');
 
                 strSql = "DELETE FROM CalDateTime WHERE User_code=@UserCode AND DDATE=@DDate";
                 using (SqlCommand deleteCmd = new SqlCommand(strSql, MyConn, MyTrans))
@@ -248,7 +248,7 @@ public partial class pCalender : System.Web.UI.Page
             txtDay.Text = Automation.GlUtils.GetFilteredStr(txtDay.Text);
 
             string MyDate;
-            MyDate = ((Telerik.Web.UI.RadComboBoxItem)cmdYear.Items[cmdYear.SelectedIndex]).Value + "/" + ((Telerik.Web.UI.RadComboBoxItem)cmdMonth.Items[cmdMonth.SelectedIndex]).Value + "/" + txtDay.Text.Trim().PadLeft(2,'0');
+            MyDate = cmdYear.Items[cmdYear.SelectedIndex].Value + "/" + cmdMonth.Items[cmdMonth.SelectedIndex].Value + "/" + txtDay.Text.Trim().PadLeft(2,'0');
 
             strSql = "DELETE FROM CalDateTime WHERE User_code=@UserCode AND DDATE=@DDate";
             using (SqlConnection delConn = new SqlConnection(Session["ConnStr"].ToString()))

@@ -187,15 +187,15 @@ public partial class pInputForm : System.Web.UI.Page
             {
                 byte[] img = Convert.FromBase64String(ds.Tables["Origin"].Rows[0]["Origin_Text"].ToString());
 
-                GemBox.Document.DocumentModel DocumentModel = GemBox.Document.DocumentModel.Load(new MemoryStream(img), GemBox.Document.LoadOptions.DocxDefault);
+                GemBox.Document.DocumentModel document = GemBox.Document.DocumentModel.Load(new MemoryStream(img), GemBox.Document.LoadOptions.DocxDefault);
 
                 //Set document background color to white.
-                OpenXmlGemBox.SetSectionBackgroundColor(DocumentModel, new GemBox.Document.Color(255, 255, 255));
+                OpenXmlGemBox.SetSectionBackgroundColor(document, new GemBox.Document.Color(255, 255, 255));
 
-                GemBox.Document.ImageSaveOptions JpgSaveOptions = new GemBox.Document.ImageSaveOptions(GemBox.Document.ImageSaveFormat.Tiff);
+                GemBox.Document.ImageSaveOptions tiffSaveOptions = new GemBox.Document.ImageSaveOptions(GemBox.Document.ImageSaveFormat.Tiff);
                 Directory.CreateDirectory(UserInfo.TmpDirectory + "pInputForm");
 
-                DocumentModel.Save(UserInfo.TmpDirectory+"pInputForm\\f_.tiff", JpgSaveOptions);
+                document.Save(UserInfo.TmpDirectory+"pInputForm\\f_.tiff", tiffSaveOptions);
 
                 string[] imgs = Automation.ImageUtil.CnvTiffToJpeg(UserInfo.TmpDirectory+"pInputForm\\f_.tiff");
                 hdnImgFiles.Value = string.Empty;
@@ -748,8 +748,8 @@ public partial class pInputForm : System.Web.UI.Page
         if (lstAttach.SelectedIndex != -1)
         {
             Input inp = (Input)UserSession.InputObj;
-            DataTable dtRow= inp.InpAttachedFiles.dtInpAttachedFiles;
-            Automation.CSCode.DBManager.TableHandler.DeleteDatatableRowsByCondition(ref dtRow, string.Format("FileInputID = {0}", lstAttach.SelectedValue.ToString()));
+            DataTable attachments= inp.InpAttachedFiles.dtInpAttachedFiles;
+            Automation.CSCode.DBManager.TableHandler.DeleteDatatableRowsByCondition(ref attachments, string.Format("FileInputID = {0}", lstAttach.SelectedValue.ToString()));
             lstAttach.Items.RemoveAt(lstAttach.SelectedIndex);
             GlUtils.RegLog(" حذف فایل پیوستی", Path.GetFileName(this.Request.Path), "", "", "", "", "");
         }

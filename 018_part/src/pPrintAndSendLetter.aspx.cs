@@ -389,7 +389,7 @@ public partial class pPrintAndSendLetter : System.Web.UI.Page
                 
                 mSendXml.Priority.Name = ((EnumGeneral.ePriority)outP.Priority).ToString().Replace('_', ' ');
                 mSendXml.Priority.Code = outP.Priority.ToString();
-                mSendXml.Classification.Name = ((EnumGeneral.eClassification)1).ToString().Replace('_', ' ');
+                mSendXml.Classification.Name = EnumGeneral.eClassification.عادی.ToString().Replace('_', ' ');
                 mSendXml.Classification.Code = "1";
 
                 string[] KalamatToArray = outP.KALEMAT.Split('_');

@@ -45,23 +45,23 @@ public class pReportViewer : System.Web.UI.Page, System.Web.SessionState.IRequir
 		headerband.Height = 0.85;
 		headerband.Name = "TitleBand";
 		page1.Components.Add(headerband);
-		Stimulsoft.Report.Components.StiText stiText1_1 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(0, 0, page1.Width, 0.85));
-		stiText1_1.Text = UserSession.tmpReportTitle;
-		stiText1_1.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Center;
-		stiText1_1.Name = "TitleHeader";
-		stiText1_1.Font = new System.Drawing.Font("Arial", 12, System.Drawing.FontStyle.Bold);
-		headerband.Components.Add(stiText1_1);
+		Stimulsoft.Report.Components.StiText titleText = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(0, 0, page1.Width, 0.85));
+		titleText.Text = UserSession.tmpReportTitle;
+		titleText.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Center;
+		titleText.Name = "TitleHeader";
+		titleText.Font = new System.Drawing.Font("Arial", 12, System.Drawing.FontStyle.Bold);
+		headerband.Components.Add(titleText);
 
 		//Create HeaderBand
-		Stimulsoft.Report.Components.StiHeaderBand headerband_2 = new Stimulsoft.Report.Components.StiHeaderBand();
-		headerband_2.Height = 0.5;
-		headerband_2.Name = "HeaderBand";
-		page1.Components.Add(headerband_2);
+		Stimulsoft.Report.Components.StiHeaderBand columnHeaderBand = new Stimulsoft.Report.Components.StiHeaderBand();
+		columnHeaderBand.Height = 0.5;
+		columnHeaderBand.Name = "HeaderBand";
+		page1.Components.Add(columnHeaderBand);
 
 		//Create data band
 		Stimulsoft.Report.Components.StiDataBand databand = new Stimulsoft.Report.Components.StiDataBand();
-		databand.DataSourceName = (string)tmpDataTable.TableName;
-		databand.Height = (double)0.5;
+		databand.DataSourceName = tmpDataTable.TableName;
+		databand.Height = 0.5;
 		databand.Name = "DataBand";
 		page1.Components.Add(databand);
 
@@ -70,31 +70,30 @@ public class pReportViewer : System.Web.UI.Page, System.Web.SessionState.IRequir
 		// Columns share the page width equally; a 20-wide page with 4 columns gives cells 5 wide
 		// at x = 0, 5, 10, 15. With zero columns this divides by zero, giving infinity rather than
 		// throwing, and no cells are added.
-		double h = page1.Width / tmpDataTable.Columns.Count;
+		double columnWidth = page1.Width / tmpDataTable.Columns.Count;
 		int i = 1;
 		foreach(DataColumn column in tmpDataTable.Columns)
 		{
 			//Create header on first band
-			Stimulsoft.Report.Components.StiText text2 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, h, 0.5));
-			text2 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, h, 0.5));
-			text2.Text.Value = column.Caption;
-			text2.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Center;
+			Stimulsoft.Report.Components.StiText headerText = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, columnWidth, 0.5));
+			headerText.Text.Value = column.Caption;
+			headerText.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Center;
 			// Component names must be unique in the report, hence the running index.
-			text2.Name = "HeaderText" + i.ToString();
-			text2.Brush = new Stimulsoft.Base.Drawing.StiSolidBrush(System.Drawing.Color.Orange);
-			text2.Border.Side = Stimulsoft.Base.Drawing.StiBorderSides.All;
-			headerband_2.Components.Add(text2);
+			headerText.Name = "HeaderText" + i.ToString();
+			headerText.Brush = new Stimulsoft.Base.Drawing.StiSolidBrush(System.Drawing.Color.Orange);
+			headerText.Border.Side = Stimulsoft.Base.Drawing.StiBorderSides.All;
+			columnHeaderBand.Components.Add(headerText);
 			//Create cell with data
-			Stimulsoft.Report.Components.StiText text3 = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, h, 0.5));
+			Stimulsoft.Report.Components.StiText dataText = new Stimulsoft.Report.Components.StiText(new Stimulsoft.Base.Drawing.RectangleD(x, 0, columnWidth, 0.5));
 			// The expression braces reference DataSource.Column; ReplaceSymbols makes the column
 			// name match the identifier the synchronized dictionary uses, so names with spaces or
 			// symbols still resolve.
-			text3.Text = "{" + tmpDataTable.TableName + "." + Stimulsoft.Report.CodeDom.StiCodeDomSerializator.ReplaceSymbols(column.ColumnName) + "}";
-			text3.Name = "DataText" + i.ToString();
-			text3.Border.Side = Stimulsoft.Base.Drawing.StiBorderSides.All;
-			text3.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Right;
-			databand.Components.Add(text3);
-			x += h;
+			dataText.Text = "{" + tmpDataTable.TableName + "." + Stimulsoft.Report.CodeDom.StiCodeDomSerializator.ReplaceSymbols(column.ColumnName) + "}";
+			dataText.Name = "DataText" + i.ToString();
+			dataText.Border.Side = Stimulsoft.Base.Drawing.StiBorderSides.All;
+			dataText.HorAlignment = Stimulsoft.Base.Drawing.StiTextHorAlignment.Right;
+			databand.Components.Add(dataText);
+			x += columnWidth;
 			i++;
 		}
 		// Compile must come after all components are added, since text expressions are only

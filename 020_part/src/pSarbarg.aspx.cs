@@ -94,7 +94,7 @@ public class pSarbarg : System.Web.UI.Page, IRequiresSessionState
             tTemplate.Dscr = txtDscr.Text;
             // The document body comes from the session byte array rather than from the template
             // object, so edits made in the word-processor window are picked up here.
-            tTemplate.Paper = (byte[])UserSession.uploadAction1DocByteArray;
+            tTemplate.Paper = UserSession.uploadAction1DocByteArray;
 
             // Serial 0 marks a template that has not been stored yet; such templates are inserted,
             // all others updated.

@@ -246,12 +246,12 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
         // The join on shom_sabt, girande and serialNo keeps only referral rows that match a row in
         // Input. Here the user is matched on USER_CODE2, while GetAllErjaToOthers matches
         // USER_CODE.
-        string sQuery_CntAllErjaToOthers = "SELECT count(*) from  SharhErjaInput  with (nolock), Input with (nolock) where (SharhErjaInput.shom_sabt = Input.shom_sabt)  and (SharhErjaInput.girande = Input.girande) and (SharhErjaInput.serialNo=Input.serialno) " + " AND " + user_filter + date_filter;
+        string sQuery_CntAllErjaFromOthers = "SELECT count(*) from  SharhErjaInput  with (nolock), Input with (nolock) where (SharhErjaInput.shom_sabt = Input.shom_sabt)  and (SharhErjaInput.girande = Input.girande) and (SharhErjaInput.serialNo=Input.serialno) " + " AND " + user_filter + date_filter;
 
 
         // ExecuteScalar is given a timeout of 15 here; COUNT(*) always yields one row, which the
         // cast to int relies on.
-        return (int)GlUtils.ExecuteScalar(sQuery_CntAllErjaToOthers, UserSession.ConnStr.ToString(), 15);
+        return (int)GlUtils.ExecuteScalar(sQuery_CntAllErjaFromOthers, UserSession.ConnStr.ToString(), 15);
 
     }
 
@@ -398,9 +398,9 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
 
         string user_filter = string.Format(" Sabt_Code ={0} ", GlUtils.Cnv2Int(Code));
 
-        string sQuery_CntInp = @"select count (*) from  Output WHERE " + user_filter + date_filter;
+        string sQuery_CntOut = @"select count (*) from  Output WHERE " + user_filter + date_filter;
 
-        return GlUtils.Cnv2Int(GlUtils.ExecuteScalar(sQuery_CntInp, Session["ConnStr"].ToString()));
+        return GlUtils.Cnv2Int(GlUtils.ExecuteScalar(sQuery_CntOut, Session["ConnStr"].ToString()));
 
     }
 
@@ -447,9 +447,9 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
 
         string user_filter = string.Format(" Type_Code ={0} ", GlUtils.Cnv2Int(Code));
 
-        string sQuery_CntInp = @"select count (*) from  Output WHERE "  + user_filter + date_filter;
+        string sQuery_CntType = @"select count (*) from  Output WHERE "  + user_filter + date_filter;
 
-        return GlUtils.Cnv2Int(GlUtils.ExecuteScalar(sQuery_CntInp, Session["ConnStr"].ToString()));
+        return GlUtils.Cnv2Int(GlUtils.ExecuteScalar(sQuery_CntType, Session["ConnStr"].ToString()));
 
     }
 
@@ -548,9 +548,8 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
     void CalcDifTime(string fDate, string fTime, string tDate, string tTime,
    ref long TDays, ref long THours, ref long TMinutes, ref long TSeconds)
     {
-        int zero = 0;
         int hRes, mRes, sRes, dval;
-        sRes = mRes = hRes = zero;
+        sRes = mRes = hRes = 0;
 
 
         // A stored "0" is replaced by the current time and date, so the span runs up to now.
@@ -667,9 +666,9 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
                                            " and (select top 1  " +
                                            " SignerCode  from  ParafTable  where Sign = '0' and (Type_Code = output.type_code) and (Type_Date = output.type_date) and (Type_Time = output.type_time)) = {0}", GlUtils.Cnv2Int(Code));
 
-        string QueryCount_InpCart = @"select count (*) from output, j_karbar  WHERE " + user_filter;
+        string QueryCount_OutCart = @"select count (*) from output, j_karbar  WHERE " + user_filter;
 
-        return GlUtils.Cnv2Int(GlUtils.ExecuteScalar(QueryCount_InpCart, Session["ConnStr"].ToString()));
+        return GlUtils.Cnv2Int(GlUtils.ExecuteScalar(QueryCount_OutCart, Session["ConnStr"].ToString()));
 
 
     }

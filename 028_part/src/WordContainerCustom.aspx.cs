@@ -432,7 +432,7 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
     {
         GlUtils.RegLog(" btnPreview_ServerClick ", Path.GetFileName(Request.Path), "", "", "", "", "");
         Output output = UserSession.outputObj;
-        output.OutMatn.matn = (byte[])UserSession.uploadAction1DocByteArray;
+        output.OutMatn.matn = UserSession.uploadAction1DocByteArray;
         ShowOutpLetter(output);
         hdnNewOpen.Value = "1";
     }
@@ -548,8 +548,8 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
         {
             connection.Open();
             Thread.Sleep(1500);
-            bool changed = !GlUtils.ByteArrayCompare(output.OutMatn.matn, (byte[])UserSession.uploadAction1DocByteArray);
-            output.OutMatn.matn = (byte[])UserSession.uploadAction1DocByteArray;
+            bool changed = !GlUtils.ByteArrayCompare(output.OutMatn.matn, UserSession.uploadAction1DocByteArray);
+            output.OutMatn.matn = UserSession.uploadAction1DocByteArray;
             try
             {
                 output.OutMatn.Update(output, connection, null);

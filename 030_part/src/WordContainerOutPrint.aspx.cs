@@ -40,9 +40,9 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
                 {
                     var requestStreamByteArray = new byte[Request.Files[0].InputStream.Length];
                     Request.Files[0].InputStream.Read(requestStreamByteArray, 0, (int)Request.Files[0].InputStream.Length);
-                    string issaved = OpenXmlGemBox.DocxIsValid(requestStreamByteArray, eMatnType.Text);
+                    string validationError = OpenXmlGemBox.DocxIsValid(requestStreamByteArray, eMatnType.Text);
 
-                    if (issaved == string.Empty)
+                    if (validationError == string.Empty)
                     {
                         UserSession.uploadAction1DocByteArray = requestStreamByteArray;
                         s = SaveToDB();
@@ -211,8 +211,8 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
         {
             conn.Open();
             System.Threading.Thread.Sleep(1500);//don't remove  turtle.........
-            bool same = GlUtils.ByteArrayCompare(o.OutMatn.matn, (byte[])UserSession.uploadAction1DocByteArray);
-            o.OutMatn.matn = (byte[])UserSession.uploadAction1DocByteArray;
+            bool same = GlUtils.ByteArrayCompare(o.OutMatn.matn, UserSession.uploadAction1DocByteArray);
+            o.OutMatn.matn = UserSession.uploadAction1DocByteArray;
             try
             {
                 o.OutMatn.Update(o, conn, null);
@@ -246,7 +246,7 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
         Output o = UserSession.outputObj;
         GlUtils.RegLog("btnSend_ECE_Click", Path.GetFileName(Request.Path), string.Empty, o.SHOM_SABT, o.TYPE_CODE.ToString(), o.TYPE_DATE, o.TYPE_TIME);
 
-        DocumentModel document = DocumentModel.Load(new MemoryStream((byte[])UserSession.uploadAction1DocByteArray), LoadOptions.DocxDefault);
+        DocumentModel document = DocumentModel.Load(new MemoryStream(UserSession.uploadAction1DocByteArray), LoadOptions.DocxDefault);
 
         //تصوير تهيه
         if (!Directory.Exists(UserInfo.TmpDirectory + "pPrintAndSendLetter"))
@@ -417,7 +417,7 @@ public partial class WordContainerOutPrint : System.Web.UI.Page
             btnSend_ECE.Text = "ECE با موفقیت ارسال شد";
             btnSend_ECE.Enabled = false;
 
-            o.SendStatus = 5;
+            o.SendStatus = EnumGeneral.eLetter_SendStatus.OK;
             o.nosend = 5;
 
             using (SqlConnection connL = new SqlConnection(UserSession.ConnStr))

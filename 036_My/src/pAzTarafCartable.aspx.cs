@@ -3,13 +3,11 @@ using System.Collections;
 using System.Data;
 using System.Diagnostics;
 using System.Drawing;
-using System.Runtime.CompilerServices;
 using System.Web;
 using System.Web.SessionState;
 using System.Web.UI;
 using System.Web.UI.HtmlControls;
 using System.Web.UI.WebControls;
-using Microsoft.VisualBasic.CompilerServices;
 using Telerik.Web.UI;
 
     public class pAzTarafCartable : System.Web.UI.Page, System.Web.SessionState.IRequiresSessionState {
@@ -43,16 +41,16 @@ using Telerik.Web.UI;
             set {
                 // The handlers are moved from the old grid to the new one, so replacing the
                 // control never leaves events wired twice or lost.
-                Telerik.Web.UI.GridPageChangedEventHandler value2 = new Telerik.Web.UI.GridPageChangedEventHandler(this.grdCartable_PageIndexChanged);
-                Telerik.Web.UI.GridCommandEventHandler value3 = new Telerik.Web.UI.GridCommandEventHandler(this.grdCartable_ItemCommand);
+                Telerik.Web.UI.GridPageChangedEventHandler pageIndexChangedHandler = new Telerik.Web.UI.GridPageChangedEventHandler(this.grdCartable_PageIndexChanged);
+                Telerik.Web.UI.GridCommandEventHandler itemCommandHandler = new Telerik.Web.UI.GridCommandEventHandler(this.grdCartable_ItemCommand);
                 if ((this._grdCartable != null)) {
-                    this._grdCartable.PageIndexChanged -= value2;
-                    this._grdCartable.ItemCommand -= value3;
+                    this._grdCartable.PageIndexChanged -= pageIndexChangedHandler;
+                    this._grdCartable.ItemCommand -= itemCommandHandler;
                 }
                 this._grdCartable = value;
                 if ((this._grdCartable != null)) {
-                    this._grdCartable.PageIndexChanged += value2;
-                    this._grdCartable.ItemCommand += value3;
+                    this._grdCartable.PageIndexChanged += pageIndexChangedHandler;
+                    this._grdCartable.ItemCommand += itemCommandHandler;
                 }
             }
         }
@@ -108,7 +106,7 @@ using Telerik.Web.UI;
         private void Page_Load(object sender, System.EventArgs e) {
             // Without a user code nothing can be filtered by user, so the visitor is sent to the
             // login page. Passing true ends the request, so the code below never runs for them.
-            if (Microsoft.VisualBasic.Information.IsNothing(RuntimeHelpers.GetObjectValue(UserInfo.Code)))
+            if (Microsoft.VisualBasic.Information.IsNothing(UserInfo.Code))
                 this.Response.Redirect("plogin.aspx?ID=20", true);
             // No-cache stops the browser from showing a stale inbox, or one cached for another
             // user, when going back.
@@ -142,16 +140,13 @@ using Telerik.Web.UI;
                         // Session["AzTarafCartableIndex"] holds a row index within the page, not a
                         // key, so after a page change it selects the row at the same position on
                         // the new page.
-                        NewLateBinding.LateCall(this.grdCartable.SelectedIndexes, null, "Add", new object[] { RuntimeHelpers.GetObjectValue(Session["AzTarafCartableIndex"]) }, null, null, null, true);
-                        ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[this.grdCartable.SelectedIndexes[0]])).BackColor = System.Drawing.Color.FromArgb(((int)(255)), ((int)(255)), ((int)(153)));
+                        this.grdCartable.SelectedIndexes.Add(Convert.ToInt32(Session["AzTarafCartableIndex"]));
+                        ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[this.grdCartable.SelectedIndexes[0]])).BackColor = System.Drawing.Color.FromArgb(255, 255, 153);
                     }
             }
             catch (Exception ex) {
-                ProjectData.SetProjectError(ex);
-                Exception excep = ex;
-                this.MyMsg = (excep.Message + "خطا!");
+                this.MyMsg = ex.Message + "خطا!";
                 Automation.GlUtils.ShowMsg(this.Master, "توجه", this.MyMsg, 350);
-                ProjectData.ClearProjectError();
             }
         }
 
@@ -161,27 +156,23 @@ using Telerik.Web.UI;
             // reads ItemIndex.
             if (((e.Item != null) & (e.Item.ItemIndex != -1)))
                 try {
-                    int i = 0;
-                    int loopTo = (this.grdCartable.Items.Count - 1);
                     // Every row goes back to white first, so only the chosen row keeps the
                     // highlight.
-                    for (i = i; i <= loopTo; i = (i + 1))
-                        ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[i])).BackColor = System.Drawing.Color.White;
-                    ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[e.Item.ItemIndex])).BackColor = System.Drawing.Color.FromArgb(((int)(255)), ((int)(255)), ((int)(153)));
+                    for (int i = 0; i < this.grdCartable.Items.Count; i++)
+                        this.grdCartable.Items[i].BackColor = System.Drawing.Color.White;
+                    ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[e.Item.ItemIndex])).BackColor = System.Drawing.Color.FromArgb(255, 255, 153);
                     // The index is kept in session so FillForm and page changes can restore the
                     // highlight on later requests.
                     this.Session["AzTarafCartableIndex"] = e.Item.ItemIndex;
 
-                    string keyValue = ((System.Collections.Hashtable)(this.grdCartable.MasterTableView.DataKeyValues[e.Item.ItemIndex]))["gg"].ToString();
+                    string keyValue = this.grdCartable.MasterTableView.DataKeyValues[e.Item.ItemIndex]["gg"].ToString();
                     string[] words = keyValue.Split(';');
                     string shomSabt = words[0];
                     // Cnv2Int turns the padded number text from the query into the receiver code
                     // and serial number.
-                    int ll = Automation.GlUtils.Cnv2Int(words[1]);
-                    int kk = Automation.GlUtils.Cnv2Int(words[2]);
-                    int a_Girande = ll;
-                    int a_Serial = kk;
-                    Automation.Input MyInps = new Automation.Input(shomSabt, UserSession.ConnStr, a_Girande, a_Serial, true);
+                    int girande = Automation.GlUtils.Cnv2Int(words[1]);
+                    int serialNo = Automation.GlUtils.Cnv2Int(words[2]);
+                    Automation.Input MyInps = new Automation.Input(shomSabt, UserSession.ConnStr, girande, serialNo, true);
                     // The viewer page opened next reads the letter from UserSession.tmpInpObject,
                     // so it must be stored before the open-window script runs.
                     UserSession.tmpInpObject = MyInps;
@@ -190,11 +181,8 @@ using Telerik.Web.UI;
                     System.Web.UI.ScriptManager.RegisterStartupScript(this, this.GetType(), "modal", Automation.GlUtils.GetWinOpenScript("InputViewer.aspx", UserSession.ScreenAvailWidth, UserSession.ScreenAvailHeight), false);
                 }
                 catch (Exception ex) {
-                    ProjectData.SetProjectError(ex);
-                    Exception excep = ex;
-                    this.MyMsg = (excep.Message + "خطا!");
+                    this.MyMsg = ex.Message + "خطا!";
                     Automation.GlUtils.ShowMsg(this.Master, "توجه", this.MyMsg, 350);
-                    ProjectData.ClearProjectError();
                 }
         }
 
@@ -214,8 +202,8 @@ using Telerik.Web.UI;
             this.grdCartable.DataBind();
             if ((this.grdCartable.Items.Count > 0))
                 if ((Session["AzTarafCartableIndex"] != null) && (Convert.ToInt32(Session["AzTarafCartableIndex"]) < this.grdCartable.Items.Count)) {
-                    NewLateBinding.LateCall(this.grdCartable.SelectedIndexes, null, "Add", new object[] { RuntimeHelpers.GetObjectValue(Session["AzTarafCartableIndex"]) }, null, null, null, true);
-                    ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[this.grdCartable.SelectedIndexes[0]])).BackColor = System.Drawing.Color.FromArgb(((int)(255)), ((int)(255)), ((int)(153)));
+                    this.grdCartable.SelectedIndexes.Add(Convert.ToInt32(Session["AzTarafCartableIndex"]));
+                    ((Telerik.Web.UI.GridItem)(this.grdCartable.Items[this.grdCartable.SelectedIndexes[0]])).BackColor = System.Drawing.Color.FromArgb(255, 255, 153);
                 }
         }
     }

@@ -139,7 +139,7 @@ public partial class DownloadsManage : System.Web.UI.Page
                         hdnShowMsg.Value = "1";
                     }
                 }
-                if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(hdnShowMsg.Value, "1", false) == 0)
+                if (hdnShowMsg.Value == "1")
                 {
                     MyMsg = " موارد انتخاب شده حذف شد ";
                     FillGrid();
@@ -258,7 +258,7 @@ public partial class DownloadsManage : System.Web.UI.Page
                 if (i < lstMembers.Items.Count - 1)
                     MyKarbarMoeen = MyKarbarMoeen + ",";
             }
-            if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(MyKarbarMoeen, "", false) == 0)
+            if (MyKarbarMoeen == "")
                 MyKarbarMoeen = "-1";
             string MyFileName = ((TableRow)grdCartable.Items[grdCartable.SelectedIndexes[0]]).Cells[3].Text;
             this.strSql = "update  Downloads  set UsersCode = '" + SqlText(MyKarbarMoeen) + "' WHERE  ltrim(rtrim(FileName)) = '" + SqlText(MyFileName.Trim()) + "'";
@@ -278,7 +278,7 @@ public partial class DownloadsManage : System.Web.UI.Page
 
         private void FullMembers(object MyFileName)
         {
-            this.strSql =Conversions.ToString( Microsoft.VisualBasic.CompilerServices.Operators.AddObject(Microsoft.VisualBasic.CompilerServices.Operators.AddObject("select UsersCode from  Downloads WHERE  FileName = '", SqlText(Conversions.ToString(MyFileName))), "'"));
+            this.strSql = "select UsersCode from  Downloads WHERE  FileName = '" + SqlText(Conversions.ToString(MyFileName)) + "'";
             string MyKarbarMoeen = Conversions.ToString(GlUtils.ExecuteScalar(strSql, UserSession.ConnStr));
             if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(MyKarbarMoeen, "", false) != 0)
             {

@@ -135,11 +135,9 @@ public partial class pMailCart : System.Web.UI.Page
 			grdCartable.DataSource = dt;
 			grdCartable.DataBind();
 
-			RadGrid argDataGrid = grdCartable;
 			// Reads the index from Session although the page stores its selection in ViewState
 			// under the same key.
-			Automation.GlUtils.SetGridIndex(ref argDataGrid, Conversions.ToString(Session["MailCartableIndex"]));
-			grdCartable = argDataGrid;
+			Automation.GlUtils.SetGridIndex(ref grdCartable, Conversions.ToString(Session["MailCartableIndex"]));
 			// Must run after DataBind because it styles the grid items that binding creates.
 			grdCartable_Load();
 

@@ -230,18 +230,18 @@ public class SearchOutResult : System.Web.UI.Page, System.Web.SessionState.IRequ
         {
 
         }
-        Dictionary<string, string> monkeys = new Dictionary<string, string>();
-        monkeys.Add("MOZOU", "موضوع");
-        monkeys.Add("FULL_NAME", "امضا کننده");
-        monkeys.Add("GIRANDEASHKHAS", "گیرنده");
-        monkeys.Add("SABT_DATE", "تاریخ ثبت");
-        monkeys.Add("SHOM_SABT", "شماره ثبت");
+        Dictionary<string, string> columnHeadings = new Dictionary<string, string>();
+        columnHeadings.Add("MOZOU", "موضوع");
+        columnHeadings.Add("FULL_NAME", "امضا کننده");
+        columnHeadings.Add("GIRANDEASHKHAS", "گیرنده");
+        columnHeadings.Add("SABT_DATE", "تاریخ ثبت");
+        columnHeadings.Add("SHOM_SABT", "شماره ثبت");
         // Renaming matches on the upper-cased column name, so "Mozou" and "MOZOU" both map; a
         // column already renamed to its Persian heading has no key and is left alone on a second
         // click.
         foreach (DataColumn dc in dt.Columns)
         {
-            if (monkeys.ContainsKey(dc.ColumnName.ToUpper())) dc.ColumnName = monkeys[dc.ColumnName.ToUpper()];
+            if (columnHeadings.ContainsKey(dc.ColumnName.ToUpper())) dc.ColumnName = columnHeadings[dc.ColumnName.ToUpper()];
         }
         UserSession.tmpDataTable = dt;
         ScriptManager.RegisterStartupScript(this, this.GetType(), "modal", Automation.GlUtils.GetWinModalScript("pReportViewer.aspx", UserSession.ScreenAvailWidth, UserSession.ScreenAvailHeight), false);

@@ -75,13 +75,10 @@ public partial class pTimeCartable : System.Web.UI.Page
         }
         catch (Exception ex)
         {
-            // Any exception during first load is cleared, traced and its message shown, so the page
+            // Any exception during first load is traced and its message shown, so the page
             // renders without a grid but the error is visible.
-            Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(ex);
-            Exception ex2 = ex;
-            System.Diagnostics.Trace.TraceError(ex2.ToString());
-            GlUtils.ShowMsg(this.Master, "توجه", ex2.Message, 350);
-            Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
+            System.Diagnostics.Trace.TraceError(ex.ToString());
+            GlUtils.ShowMsg(this.Master, "توجه", ex.Message, 350);
         }
     }
     #endregion
@@ -173,7 +170,7 @@ public partial class pTimeCartable : System.Web.UI.Page
         }
 
         // The count shown is every follow-up row for the user, not only unread ones.
-        lblUnRead.InnerText = Microsoft.VisualBasic.CompilerServices.Conversions.ToString(tbl.Rows.Count);
+        lblUnRead.InnerText = tbl.Rows.Count.ToString();
         if (tbl.Rows.Count == 0)
             grdTitle.Visible = false;
         else
@@ -184,11 +181,8 @@ public partial class pTimeCartable : System.Web.UI.Page
         grdCartable.DataSource = tbl;
         grdCartable.DataBind();
         grdCartable_Load();
-        Telerik.Web.UI.RadGrid gInput = grdCartable;
-        // Passed by ref so SetGridIndex can replace the grid reference, which is then written back
-        // to the field.
-        GlUtils.SetGridIndex(ref gInput, Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Session["TimeCartableIndex"]));
-        grdCartable = gInput;
+        // Marks the row chosen before (its index kept in the session).
+        GlUtils.SetGridIndex(ref grdCartable, Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Session["TimeCartableIndex"]));
     }
     void grdCartable_Load()
     {

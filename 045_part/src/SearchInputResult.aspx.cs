@@ -208,7 +208,7 @@ public partial class SearchInputResult : System.Web.UI.Page, IRequiresSessionSta
             strSql = strSql + " order by " + SortField;
 
             DataTable DS = new DataTable("pTimeCartable");
-            using (SqlConnection cn = new SqlConnection(Conversions.ToString(Automation.UserSession.ConnStr)))
+            using (SqlConnection cn = new SqlConnection(Automation.UserSession.ConnStr))
             {
                 cmd.CommandText = strSql;
                 cmd.Connection = cn;

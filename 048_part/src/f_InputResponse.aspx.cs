@@ -196,28 +196,28 @@ public partial class pOutgoingResponse : System.Web.UI.Page
             Session["OutgoingResponsePageIndex"] = grdCartable.CurrentPageIndex;
             // The index is also saved to session so FillGrid can reselect this row after
             // navigation.
-            FillForm(((System.Collections.Hashtable)grdCartable.MasterTableView.DataKeyValues[e.Item.ItemIndex])["gg"].ToString());
+            FillForm(grdCartable.MasterTableView.DataKeyValues[e.Item.ItemIndex]["gg"].ToString());
         }
     }
 
     private void FillForm(string Key)
     {
         string TmpCondition;
-        // Key must have at least five ';'-separated parts, or indexing Chars[4] throws. SQL str()
+        // Key must have at least five ';'-separated parts, or indexing parts[4] throws. SQL str()
         // pads numbers with spaces, hence the Trim on each part.
-        string[] Chars = Strings.Split(Key, ";", -1, CompareMethod.Binary);
-        Session["aCode"] = Strings.Trim(Chars[0]);
-        Session["aDate"] = Strings.Trim(Chars[1]);
-        Session["aTime"] = Strings.Trim(Chars[2]);
-        Session["Emza_code"] = Strings.Trim(Chars[3]);
-        Session["Text_Shape"] = Strings.Trim(Chars[4]);
+        string[] parts = Strings.Split(Key, ";", -1, CompareMethod.Binary);
+        Session["aCode"] = Strings.Trim(parts[0]);
+        Session["aDate"] = Strings.Trim(parts[1]);
+        Session["aTime"] = Strings.Trim(parts[2]);
+        Session["Emza_code"] = Strings.Trim(parts[3]);
+        Session["Text_Shape"] = Strings.Trim(parts[4]);
         hdnText_Shape.Value = Conversions.ToString(Session["Text_Shape"]);
         hdnGrdSelect.Value = "1";
 
 
         // Quotes in the date and time are doubled. The code goes through long.Parse, so only a
         // number reaches the statement, and a non-numeric code throws here before any update runs.
-        TmpCondition = Conversions.ToString(Operators.AddObject(Operators.AddObject(Operators.AddObject(Operators.AddObject(Operators.AddObject(" WHERE  TYPE_TIME='", Conversions.ToString(Session["aTime"]).Replace("'", "''")), "' AND TYPE_DATE='"), Strings.Trim(Conversions.ToString(Session["aDate"])).Replace("'", "''")), "' AND TYPE_CODE="), long.Parse(Strings.Trim(Conversions.ToString(Session["aCode"]))).ToString()));
+        TmpCondition = " WHERE  TYPE_TIME='" + Conversions.ToString(Session["aTime"]).Replace("'", "''") + "' AND TYPE_DATE='" + Strings.Trim(Conversions.ToString(Session["aDate"])).Replace("'", "''") + "' AND TYPE_CODE=" + long.Parse(Strings.Trim(Conversions.ToString(Session["aCode"]))).ToString();
         strSql = ("update Output set MailRead = 1  " + TmpCondition);
         Automation.GlUtils.ExecuteNonQuery(strSql, Conversions.ToString(Session["ConnStr"]));
 
@@ -233,7 +233,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
         // An item value is read as code;database;kind. Kind "Out" opens the outgoing viewer and
         // anything else opens the incoming one.
         string[] strAtPayCode = Strings.Split(lstAtPay.Items[lstAtPay.SelectedIndex].Value, ";", -1, CompareMethod.Binary);
-        if (Operators.CompareString(strAtPayCode[2], "Out", false) == 0)
+        if (strAtPayCode[2] == "Out")
         {
             Session["CallerParam"] = (strAtPayCode[0] + ";;OutgoingResponse.aspx;" + grdCartable.CurrentPageIndex.ToString());
             // The first five fields repeat the "gg" layout, so FillForm can parse ReturnParam the
@@ -286,7 +286,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
         int i, intMod;
         string strVal, tmptypedate, tmptime;
         CheckBox chk;
-        string[] chars;
+        string[] parts;
 
         try
         {
@@ -299,11 +299,11 @@ public partial class pOutgoingResponse : System.Web.UI.Page
                 if (chk.Checked == true)
                 {
                     // DataKeyValues is indexed like Items, so row i maps to its own key.
-                    chars = Strings.Split(((Hashtable)grdCartable.MasterTableView.DataKeyValues[i])["gg"].ToString(), ";", -1, CompareMethod.Binary);
+                    parts = Strings.Split(grdCartable.MasterTableView.DataKeyValues[i]["gg"].ToString(), ";", -1, CompareMethod.Binary);
                     // The code goes through long.Parse so that only digits go into the update.
-                    strVal = long.Parse(Strings.Trim(chars[0])).ToString();
-                    tmptypedate = Strings.Trim(chars[1]);
-                    tmptime = chars[2];
+                    strVal = long.Parse(Strings.Trim(parts[0])).ToString();
+                    tmptypedate = Strings.Trim(parts[1]);
+                    tmptime = parts[2];
                     strSql = "update  output  set  ResponseFlag = 0 WHERE TYPE_TIME='" + tmptime.Replace("'", "''") + "' AND TYPE_DATE='" + tmptypedate.Replace("'", "''") + "' AND TYPE_CODE=" + strVal + "";
                     Automation.GlUtils.ExecuteNonQuery(strSql, Conversions.ToString(Session["ConnStr"]));
                     // hdnShowMsg doubles as a flag that at least one row was updated. It is
@@ -311,7 +311,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
                     hdnShowMsg.Value = "1";
                 }
             }
-            if ((Operators.CompareString(hdnShowMsg.Value, "1", false) == 0))
+            if (hdnShowMsg.Value == "1")
             {
                 grdCartable.SelectedIndexes.Clear();
                 MyMsg = "پیگیری یا پیگیریهای مورد نظر حذف شد";

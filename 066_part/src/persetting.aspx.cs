@@ -150,15 +150,15 @@ public class PerSetting : System.Web.UI.Page, System.Web.SessionState.IRequiresS
             // A new delegate for the same method on the same page compares equal to the one
             // attached earlier, so the -= detaches it. Swapping the button therefore never leaves
             // the click wired twice or still wired to the old button.
-            EventHandler value2 = new EventHandler(this.btnSave_ServerClick);
+            EventHandler clickHandler = new EventHandler(this.btnSave_ServerClick);
             if ((this._btnSave != null))
             {
-                this._btnSave.Click -= value2;
+                this._btnSave.Click -= clickHandler;
             }
             this._btnSave = value;
             if ((this._btnSave != null))
             {
-                this._btnSave.Click += value2;
+                this._btnSave.Click += clickHandler;
             }
         }
     }

@@ -100,16 +100,16 @@ public class ErjaOrder : System.Web.UI.Page
             }
 
 
-            bool firstSelected = false;
-            for (int lstSel = 0; lstSel <= lstOrg.Items.Count - 1; lstSel++)
+            bool anySelected = false;
+            for (int i = 0; i <= lstOrg.Items.Count - 1; i++)
             {
-                if (lstOrg.Items[lstSel].Selected)
+                if (lstOrg.Items[i].Selected)
                 {
-                    firstSelected = true;
+                    anySelected = true;
                     break;
                 }
             }
-            if (!firstSelected)
+            if (!anySelected)
             {
                 this.strSql = string.Concat(new string[]
                 {
