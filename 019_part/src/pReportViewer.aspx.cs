@@ -28,7 +28,7 @@ public class pReportViewer : System.Web.UI.Page, System.Web.SessionState.IRequir
 		DataTable tmpDataTable = (DataTable)UserSession.tmpDataTable;
 		if(tmpDataTable == null)
 		{
-			Response.Write("No report data is available. Please prepare the report again.");
+			Response.Write("هیچگونه اطلاعاتی استخراج نشد");
 			return;
 		}
 		StiReport report = new StiReport();
