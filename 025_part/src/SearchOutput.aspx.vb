@@ -63,6 +63,7 @@ Partial Class SearchOutput
                 txtSubject.Focus()
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -177,6 +178,7 @@ Partial Class SearchOutput
                         " from  DocumentsCategoryInfo  B, " + _
                         "Output Z  with (nolock), j_karbar A with (nolock) , J_Girande EE" + _
                         " where (B.TypeCode = Z.Type_Code) AND (B.TypeDate = Z.Type_Date) AND (B.TypeTime = Z.Type_Time) AND (B.UserCode = A.Code) " + _
+                        " AND (Z.SHOM_SABT = EE.SHOM_SABT) " + _
                         "and (B.InOut = 2) and (B.CategoryCode in (" + Me.ViewState("Categories") + ") )"
             Case Else
                 strSql = "select distinct " + _
@@ -205,7 +207,7 @@ Partial Class SearchOutput
                     If InStr(UserInfo.AccessLimit, "H") = 0 Then
                         strSql = strSql + " AND ((z.Type_Code = " & UserInfo.Code.ToString() & ")or(z.EMZA_CODE=" & UserInfo.Code.ToString() & ")  or (select count(*)  from  ParafTable  where  (ParafTable.Type_Code = z.type_code) and (ParafTable.Type_Date = z.type_date) and (ParafTable.Type_Time = z.type_time) and (ParafTable.SignerCode =" & UserInfo.Code.ToString() & ") ) > 0)"
                     Else
-                        strSql = strSql + " AND (((z.Type_Code = " + UserInfo.Code.ToString() + ")or(z.EMZA_CODE=" + UserInfo.Code.ToString() + ")  or (select count(*)  from  ParafTable  where  (ParafTable.Type_Code = z.type_code) and (ParafTable.Type_Date = z.type_date) and (ParafTable.Type_Time = z.type_time) and (ParafTable.SignerCode =" + UserInfo.Code.ToString() + ") ) > 0) or ((select UNIT_CODE from j_karbar where j_karbar.code = z.EMZA_CODE) = '" + Me.ViewState("sUnit_code") + "'))"
+                        strSql = strSql + " AND (((z.Type_Code = " + UserInfo.Code.ToString() + ")or(z.EMZA_CODE=" + UserInfo.Code.ToString() + ")  or (select count(*)  from  ParafTable  where  (ParafTable.Type_Code = z.type_code) and (ParafTable.Type_Date = z.type_date) and (ParafTable.Type_Time = z.type_time) and (ParafTable.SignerCode =" + UserInfo.Code.ToString() + ") ) > 0) or ((select UNIT_CODE from j_karbar where j_karbar.code = z.EMZA_CODE) = '" + Session("sUnit_code") + "'))"
                     End If
                 End If
         End Select

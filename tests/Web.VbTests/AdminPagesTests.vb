@@ -13,7 +13,7 @@ Public Class AdminPagesTests
     End Function
 
     ''' <summary>The tree's root, made through the page when the tree is empty; its name.</summary>
-    Private Shared Function EnsureRoot(b As Browser) As String
+    Friend Shared Function EnsureRoot(b As Browser) As String
         If CInt(Db("select count(*) from OrganizationTree where NodePath = '0'")) = 0 Then
             b.Get("TreeOrganization.aspx")
             b.Click("RadToolBar", "ذخیره", "txtOnvan", "مدیریت عامل")

@@ -21,6 +21,30 @@ Public Class SearchTests
     End Sub
 
     <Fact>
+    Public Sub AUnitLimitedUserFindsTheLettersSignedInHisUnit()
+        Dim b As New Browser()
+        b.LogIn()
+        Dim subject As String = "جستجوی واحد " & Unique()
+        Dim number As String = b.RegisterOutgoing(subject, "سازمان|1|0;")
+        Dim name As String = "h" & Unique()
+        Dim code As String = Browser.CreateUser(name, "pw", "H")
+        Dim root As String = AdminPagesTests.EnsureRoot(b)
+        For Each user As String In {Db("select EMZA_CODE from Output where SHOM_SABT = '" & number & "'").ToString(), code}
+            b.Get("UsersDef.aspx")
+            b.Click("btnLoad", "x", "txtKarbarViewState", user)
+            b.Click("btnShowTree", "...")
+            b.PostBackLink(root)
+            b.Click("btnSave", "x")
+            Assert.Equal("ثبت شد", b.Message())
+        Next
+        Dim h As New Browser()
+        h.LogIn(name, "pw")
+        h.Get("SearchOutput.aspx")
+        h.Click("btnSearchDoc", "x", "txtSubject", subject)
+        Assert.NotNull(h.Row(number))
+    End Sub
+
+    <Fact>
     Public Sub TheTypedSearchAndMyTypedLettersFindAnUnregisteredLetter()
         Dim b As New Browser()
         b.LogIn()
