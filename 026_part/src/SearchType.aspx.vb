@@ -102,6 +102,7 @@ Public Class SearchType
                 End If
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
 
         End Try
     End Sub
