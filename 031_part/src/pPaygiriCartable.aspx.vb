@@ -53,7 +53,8 @@ Partial Class pPaygiriCartable
             End If
 
         Catch ex As Exception
-
+            MyMsg = "خطا !!! ......."
+            GlUtils.ShowMsg(Master, "توجه", MyMsg, 350)
         End Try
 
     End Sub
@@ -67,7 +68,7 @@ Partial Class pPaygiriCartable
         strSql = "SELECT DISTINCT  '' as DestUser, " & _
         "A.ToUser,  A.TARPAYGIR ,A.ShomSabt,C.FULL_NAME, A.Visited, " & _
           "(A.ShomSabt + ';' + str(a.Girande)+ ';' +  str(a.SerialNo) + ';' + " & _
-        " A.TARPAYGIR + ';' + str(A.Code) + ';' + str(A.ToUser) + ';' + str(A.Visited)) as gg " & _
+        " A.TARPAYGIR + ';' + str(A.Code) + ';' + str(A.ToUser) + ';' + str(isnull(A.Visited, 0))) as gg " & _
         "FROM PaygiriInput A, J_KARBAR C" & _
         " WHERE   A.ToUser=C.CODE " & _
         " AND A.TarPaygir <= '" & UserSession.FCurrentDate & "' AND A.CODE=" & UserInfo.Code.ToString()
@@ -266,6 +267,8 @@ Partial Class pPaygiriCartable
                     FillGrid("TARPAYGIR")
 
                     Me.grdCartable.DataBind()
+                    grdCartable_Load()
+                    GlUtils.SetGridIndex(grdCartable, CType(Session("PaygiriCartableIndex"), String))
 
                 End If
 
@@ -289,6 +292,7 @@ Partial Class pPaygiriCartable
 
     Private Sub grdCartable_PageIndexChanged(ByVal source As Object, ByVal e As Telerik.Web.UI.GridPageChangedEventArgs) Handles grdCartable.PageIndexChanged
         grdCartable.CurrentPageIndex = e.NewPageIndex
+        Session("PaygiriCartableIndex") = Nothing
         FillGrid("TARPAYGIR")
     End Sub
 
@@ -354,7 +358,7 @@ Partial Class pPaygiriCartable
 
             Catch ex As Exception
 
-                MyTrans.Rollback()
+                If MyTrans IsNot Nothing Then MyTrans.Rollback()
                 MyMsg = "خطا !!! ......."
             End Try
 

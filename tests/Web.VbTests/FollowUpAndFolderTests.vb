@@ -27,6 +27,7 @@ Public Class FollowUpAndFolderTests
 
         b.PostRowLink(number)
         Assert.Equal(True, Db("select Visited from PaygiriInput" & where))
+        Assert.Contains("#FFFF99", b.Row(number), StringComparison.OrdinalIgnoreCase)
         b.Click("btnTaeedChange", "x", "txtDateMail3", "1400", "txtDateMail2", "01", "txtDateMail1", "02")
         Assert.Equal("تاریخ پیگیری تغییر کرد", b.Message())
         Assert.Equal("1400/01/02", Db("select TarPaygir from PaygiriInput" & where))
