@@ -60,6 +60,7 @@ Public Class Management
     Dim MyTransactionMaster, MyTransactionNew As SqlTransaction
     Dim MyMsg, strSql, CurrentDatabase, ErrMsg As String
     Dim strConnection As String
+    Dim SettingSaveFailed As Boolean
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         If Page.Request("ID") Is Nothing Then
@@ -159,6 +160,7 @@ Public Class Management
         MyCommand.ExecuteNonQuery()
 
         MyCommand.CommandText = "CREATE TABLE [dbo].[Errlog] ([Err_description] [nvarchar] (200) COLLATE Arabic_CI_AS NULL ,[Err_source] [nvarchar] (200) COLLATE Arabic_CI_AS NULL ,[Err_Number] [int] NULL ,[User_Code] [int] NULL ) ON [PRIMARY]"
+        MyCommand.ExecuteNonQuery()
 
         MyCommand.CommandText = "CREATE TABLE [dbo].[OutgoingLog] ([Serial] [bigint] IDENTITY (1, 1) NOT NULL ,[NameDabirkhane] [varchar] (50) COLLATE Arabic_CI_AS NOT NULL ,[DatabaseName] [varchar] (100) COLLATE Arabic_CI_AS NOT NULL ,[Year] [varchar] (4) COLLATE Arabic_CI_AS NOT NULL ,[shomareSabt] [nvarchar] (50) COLLATE Arabic_CI_AS NOT NULL ,[ZamaneType] [nvarchar] (8) COLLATE Arabic_CI_AS NOT NULL ,[TarikheType] [nvarchar] (10) COLLATE Arabic_CI_AS NOT NULL ,[KodeTypeKonande] [int] NOT NULL ,) ON [PRIMARY]"
         MyCommand.ExecuteNonQuery()
@@ -273,7 +275,11 @@ Public Class Management
 
         UpdateSystemSetting("DocDateDirection", cmbDocDateDirection.SelectedValue)
 
-        lblSetting.Text = "ثبت شد."
+        If SettingSaveFailed Then
+            lblSetting.Text = "خطا در ثبت تنظيمات!"
+        Else
+            lblSetting.Text = "ثبت شد."
+        End If
         lblSetting.Visible = True
 
 
@@ -289,7 +295,7 @@ Public Class Management
                 End Using
             End Using
         Catch ex As Exception
-
+            SettingSaveFailed = True
         End Try
     End Sub
     Protected Sub btnDel_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -303,21 +309,25 @@ Public Class Management
         Dim dbConn As New SqlClient.SqlConnection("uid=<db-user>;  pwd=<db-password>;Connection Timeout=15;Max Pool Size = 2000;Initial Catalog= master; Data Source=" & DatabaseServerAdd)
         Try
             dbConn.Open()
+            Dim dropOk As Boolean = False
             Try
                 strSql = "Drop  DATABASE  [" & Replace(lstDabirkhane.SelectedValue, "]", "]]") & "]"
 
                 GlUtils.ExecuteNonQuery(dbConn, strSql, Nothing, 15)
+                dropOk = True
 
             Catch Ex As Exception
-
+                Throw
             Finally
                 dbConn.Close()
 
-                dbConn = New SqlClient.SqlConnection("uid=<db-user>;pwd=<db-password>;Connection Timeout=15;Max Pool Size = 2000;Initial Catalog = CommonPDabir;Data Source=" & DatabaseServerAdd)
-                dbConn.Open()
-                strSql = "DELETE Dabirkhane WHERE DatabaseName='" & Replace(lstDabirkhane.SelectedValue.Trim(), "'", "''") & "'"
-                GlUtils.ExecuteNonQuery(dbConn, strSql, Nothing, 15)
-                dbConn.Close()
+                If dropOk Then
+                    dbConn = New SqlClient.SqlConnection("uid=<db-user>;pwd=<db-password>;Connection Timeout=15;Max Pool Size = 2000;Initial Catalog = CommonPDabir;Data Source=" & DatabaseServerAdd)
+                    dbConn.Open()
+                    strSql = "DELETE Dabirkhane WHERE DatabaseName='" & Replace(lstDabirkhane.SelectedValue.Trim(), "'", "''") & "'"
+                    GlUtils.ExecuteNonQuery(dbConn, strSql, Nothing, 15)
+                    dbConn.Close()
+                End If
 
             End Try
 
@@ -363,7 +373,7 @@ Public Class Management
             strSql = "Create  DATABASE  [" & Replace(NewDatabaseName, "]", "]]") & "] COLLATE ARABIC_CI_AS"
             If GlUtils.ExecuteNonQuery(strSql, strConnection, 15) = String.Empty Then
 
-                strSql = "INSERT INTO Dabirkhane (DatabaseName,DSCR,Year) VALUES ('" & Replace(NewDatabaseName, "'", "''") & "','" & Replace(Trim(txtName.Text), "'", "''") & "','" & CurrentYear & "')"
+                strSql = "INSERT INTO Dabirkhane (DatabaseName,DSCR,Year) VALUES ('" & Replace(NewDatabaseName, "'", "''") & "','" & Replace(Trim(txtName.Text), "'", "''") & "','" & Replace(Trim(txtYear.Text), "'", "''") & "')"
                 GlUtils.ExecuteNonQuery(strSql, SecurityConnectionString, 15)
 
                 Try
@@ -381,7 +391,8 @@ Public Class Management
                     hdnShowMsg.Value = ""
                 Catch ex As Exception
                     lblMsgDabirkhane.Text = "خطا !!!! در ايجاد پايگاه داده"
-                    lblMessage.Visible = True
+                    lblMsgDabirkhane.Visible = True
+                    Exit Sub
                 End Try
 
                 lblMessage.Text = "درخواست شما با موفقيت انجام شد."

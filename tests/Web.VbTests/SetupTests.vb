@@ -19,11 +19,11 @@ Public Class SetupTests
     Public Sub CreatesAndDeletesASecretariatWithItsAdmin()
         Dim name As String = "VB" & DateTime.Now.ToString("HHmmssfff")
         Dim b As Browser = OpenPanel("btnDefineDabirkhane")
-        Dim year As String = b.Value("txtYear")
-        b.Post(New Dictionary(Of String, String) From {{"txtName", "دبیرخانه " & name}, {"txtDatabaseName", name}, {"btnSave", "x"}})
+        Dim year As String = CStr(CInt(b.Value("txtYear")) + 1)
+        b.Post(New Dictionary(Of String, String) From {{"txtName", "دبیرخانه " & name}, {"txtDatabaseName", name}, {"txtYear", year}, {"btnSave", "x"}})
         Assert.Contains("دبیرخانه ایجاد شد", b.Html)
         Dim db As String = name & "_" & year
-        Assert.Equal(1, Scalar("CommonPDabir", "select count(*) from Dabirkhane where DatabaseName = '" & db & "'"))
+        Assert.Equal(year, Scalar("CommonPDabir", "select Year from Dabirkhane where DatabaseName = '" & db & "'"))
         Assert.Equal(Automation.Cryptographer.Encrypt("100", "315"), Scalar(db, "select Password from j_karbar where Name = '1'"))
         Assert.Equal(5, Scalar(db, "select count(*) from TypeMail"))
 
