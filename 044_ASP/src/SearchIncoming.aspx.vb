@@ -72,6 +72,7 @@ Namespace ASP
 
                 End If
             Catch ex As Exception
+                System.Diagnostics.Trace.TraceError(ex.ToString())
             End Try
 
             AddHandler DrpDnGrpErja.SelectedIndexChanged, AddressOf DrpDnGrpErja_SelectedIndexChanged
