@@ -42,6 +42,8 @@ Partial Public Class PerBayganDef
             End If
 
         Catch ex As Exception
+            MyMsg = "خطا!"
+            ShowMsg(Master, "توجه", MyMsg, 350)
         End Try
     End Sub
 
@@ -85,15 +87,11 @@ Partial Public Class PerBayganDef
                     Exit For
                 End If
             Next i
-            Dim iNewCode As Integer
 
             If Not bSelection Then 'insert
-                strSql = "SELECT MAX(CODE) as code FROM TypeOfBaygani" & " WHERE CODEUSER=" & UserInfo.Code.ToString
                 Me.lstOrg.Items.Clear()
 
-                iNewCode = GlUtils.Cnv2Int(GlUtils.ExecuteScalar(strSql, cN, Nothing, 15)) + 1
-
-                strSql = "INSERT INTO TypeOfBaygani (CODEUSER,CODE,DSCR) VALUES (" & UserInfo.Code.ToString & "," & iNewCode.ToString & ",'" & Replace(Trim(txtName.Text), "'", "''") & "')"
+                strSql = "INSERT INTO TypeOfBaygani (CODEUSER,CODE,DSCR) SELECT " & UserInfo.Code.ToString & ",ISNULL(MAX(CODE),0)+1,'" & Replace(Trim(txtName.Text), "'", "''") & "' FROM TypeOfBaygani WITH (UPDLOCK, HOLDLOCK) WHERE CODEUSER=" & UserInfo.Code.ToString
 
                 GlUtils.ExecuteNonQuery(cN, strSql, Nothing, 15)
             Else 'EDIT
@@ -105,6 +103,9 @@ Partial Public Class PerBayganDef
             ShowMsg(Master, "توجه", MyMsg, 350)
 
         Catch ex As Exception
+            MyMsg = "خطا! ثبت نشد"
+            ShowMsg(Master, "توجه", MyMsg, 350)
+            FillGrid()
         Finally
             cN.Close()
         End Try
