@@ -56,7 +56,8 @@ Public Class SearchMsgResult
             End If
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            ShowMsg(Me.Master, "توجه", "خطا در بارگذاری اطلاعات", 350)
         End Try
 
 
@@ -103,6 +104,7 @@ Public Class SearchMsgResult
 
     Private Sub grdCartable_ItemCommand(ByVal source As System.Object, ByVal e As Telerik.Web.UI.GridCommandEventArgs) Handles grdCartable.ItemCommand
         Dim I As Integer
+        If e.Item.ItemIndex < 0 Then Exit Sub
         For I = 0 To grdCartable.Items.Count - 1
             grdCartable.Items(I).BackColor = Color.White
         Next
