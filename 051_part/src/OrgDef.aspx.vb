@@ -43,6 +43,9 @@ Public Class OrgDef
                 FillGrid("")
             End If
         Catch ex As Exception
+            GlUtils.ShowMsg(Master, "توجه", "خطا در بارگذاري اطلاعات", 350)
+        Finally
+            If MyConn IsNot Nothing Then MyConn.Close()
         End Try
     End Sub
 
