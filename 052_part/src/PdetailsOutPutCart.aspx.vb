@@ -87,6 +87,7 @@ Public Class pDetailsOutPutCart
                     btnSharhErja.Visible = False
             End Select
         Catch ex As Exception
+            GlUtils.ShowMsg(Master, "خطا", ex.Message, 350)
         End Try
     End Sub
 
