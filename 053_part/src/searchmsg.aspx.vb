@@ -72,9 +72,9 @@ Public Class SearchMsg
                 DrpDnGrpErja.Items(0).Value = 0
 
                 txtfDateDay.Text = "01"
-                ' Goes back two months, or one when the current month is 1 or 2, and pads to two
+                ' Goes back two months, or uses month 1 when the current month is 1 or 2, and pads to two
                 ' digits. For example, month 05 gives "03" and month 02 gives "01".
-                txtfDateMonth.Text = IIf(Convert.ToInt32(UserSession.CurrentMonth) > 2, (Convert.ToInt32(UserSession.CurrentMonth) - 2).ToString.PadLeft(2, "0"c), (Convert.ToInt32(UserSession.CurrentMonth) - 1).ToString).PadLeft(2, "0"c)
+                txtfDateMonth.Text = IIf(Convert.ToInt32(UserSession.CurrentMonth) > 2, (Convert.ToInt32(UserSession.CurrentMonth) - 2).ToString.PadLeft(2, "0"c), "01").PadLeft(2, "0"c)
                 txtfDateYear.Text = UserSession.CurrentYear
 
                 txttoDateDay.Text = UserSession.CurrentDay
@@ -89,6 +89,12 @@ Public Class SearchMsg
             End If
 
         Catch ex As Exception
+            MyMsg = "خطا در بارگذاری اطلاعات"
+            GlUtils.ShowMsg(Master, "توجه", MyMsg, 350)
+        Finally
+            If MyConn IsNot Nothing Then
+                MyConn.Close()
+            End If
         End Try
 
     End Sub
