@@ -37,6 +37,7 @@ Partial Class ClassDef
             ' compares against the current highest code.
             txtLastNo.Text = j_clasman.GetMaxCode()
         Catch ex As Exception
+            ShowMsg(Master, "توجه", "خطا!", 350)
             Exit Sub
         End Try
     End Sub
