@@ -25,7 +25,8 @@ Public Partial Class pRooneveshteSadere
                 FillGrid()
             End If
         Catch ex As Exception
-
+            MyMsg = "خطا !!! ......." + ex.Message
+            GlUtils.ShowMsg(Master, "توجه", MyMsg, 350)
         End Try
     End Sub
 
