@@ -94,7 +94,7 @@ Partial Public Class SearchTypeResult
             ' The bound table is cached for btnCallRep_Click, which exports it.
             UserSession.tmpDataTable = ResultTable
         Catch ex As Exception
-
+            GlUtils.ShowMsg(Master, "توجه", ex.Message, 350)
         End Try
 
     End Sub
@@ -112,7 +112,9 @@ Partial Public Class SearchTypeResult
             ' gg must be one of the grid's data key names. It is the key FillForm splits on ';'.
             FillForm((CType(grdCartable.MasterTableView.DataKeyValues(e.Item.ItemIndex), Hashtable))("gg").ToString)
             ' FillForm runs first because the viewer window reads UserSession.outputObj.
-            ClientScript.RegisterStartupScript(Me.GetType(), "modal", GlUtils.GetWinOpenScript(String.Format("WordContainerCustom.aspx?ID= {0}|SearchTypeResult", Cryptographer.Encrypt("view", "315")), UserSession.ScreenAvailWidth, UserSession.ScreenAvailHeight), False)
+            If UserSession.outputObj IsNot Nothing Then
+                ClientScript.RegisterStartupScript(Me.GetType(), "modal", GlUtils.GetWinOpenScript(String.Format("WordContainerCustom.aspx?ID= {0}|SearchTypeResult", Cryptographer.Encrypt("view", "315")), UserSession.ScreenAvailWidth, UserSession.ScreenAvailHeight), False)
+            End If
 
         End If
 
@@ -132,7 +134,8 @@ Partial Public Class SearchTypeResult
             End Using
 
         Catch ex As Exception
-
+            UserSession.outputObj = Nothing
+            GlUtils.ShowMsg(Master, "توجه", ex.Message, 350)
         End Try
     End Sub
 
