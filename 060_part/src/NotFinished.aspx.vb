@@ -78,7 +78,7 @@ Partial Public Class NotFinished
 
             Session("NewNotFinishedEdited") = "NotFinished.aspx"
         Catch ex As Exception
-
+            Automation.GlUtils.ShowMsg(Master, "توجه", "خطا در بارگذاری اطلاعات", 350)
         End Try
     End Sub
 #End Region
