@@ -166,7 +166,7 @@ Partial Public Class pOutputCartable
 		For i As Int16 = 0 To grdCount - 1
 			' Columns 6, 7 and 8 are MAILREAD, the response text and ResponseFlag, so reordering
 			' the grid columns breaks this. Cells 0 and 1 are left unstyled.
-			If grdCartable.Items(CInt(i)).Cells(6).Text Then
+			If String.Equals(grdCartable.Items(CInt(i)).Cells(6).Text.Trim(), "True", StringComparison.OrdinalIgnoreCase) Then
 				For j As Short = 2 To grdCartable.Items(CInt(i)).Cells.Count - 1
 					grdCartable.Items(CInt(i)).Cells(CInt(j)).ForeColor = System.Drawing.Color.Black
 				Next
@@ -189,7 +189,7 @@ Partial Public Class pOutputCartable
 
     Protected Sub btnCategoryOk_Click(sender As Object, e As EventArgs) Handles btnCategoryOk.Click
         For mi As Integer = 0 To lstCategory.Items.Count - 1
-            ' Each selected category gets its own insert and connection. A failure is swallowed
+            ' Each selected category gets its own insert and connection. A failure is reported
             ' and the loop goes on, so only some categories may be saved.
             If lstCategory.Items(mi).Selected Then
                 Try
@@ -210,7 +210,7 @@ Partial Public Class pOutputCartable
                         End Using
                     End Using
                 Catch ex As Exception
-
+                    GlUtils.ShowMsg(Me.Master, "خطا", ex.Message, 350)
                 End Try
             End If
         Next
