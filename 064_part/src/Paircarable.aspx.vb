@@ -46,7 +46,8 @@ Public Class PerCartable
                 FillGrid(CStr(Session("SortField")))
             End If
         Catch ex As Exception
-
+            MyMsg = "خطا !!! ......." & ex.Message
+            Automation.GlUtils.ShowMsg(Me.Master, "توجه", MyMsg, 350)
         End Try
     End Sub
 
@@ -291,13 +292,12 @@ Public Class PerCartable
                                     End Using
                                 End Using
                             Catch ex As Exception
-
+                                Throw
                             End Try
                         End If
                     Next
                     ' This marks that a letter was checked, not that an insert succeeded. The
-                    ' success message appears even when no category was selected or every insert
-                    ' failed.
+                    ' success message appears even when no category was selected.
                     hdnShowMsg.Value = "1"
                 End If
             Next
