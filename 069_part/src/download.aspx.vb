@@ -34,6 +34,7 @@ Partial Public Class DownLoad
                 FillGrid()
             End If
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
@@ -49,8 +50,8 @@ Partial Public Class DownLoad
             For Each dr As DataRow In dt.Rows
                 ' "-1" opens a file to everyone; otherwise UsersCode lists user codes separated by
                 ' commas, spaces removed, so "12, 7" gives {"12","7"}.
-                If Trim(CStr(dr("UsersCode"))) <> "-1" Then
-                    str = Split(Replace(CStr(dr("UsersCode")), " ", ""), ",")
+                If Trim(dr("UsersCode").ToString()) <> "-1" Then
+                    str = Split(Replace(dr("UsersCode").ToString(), " ", ""), ",")
                     If Array.IndexOf(str, UserInfo.Code.ToString) = -1 Then
                         ' n follows dr's position, so this marks the current row; AcceptChanges
                         ' below drops the marked rows before binding.
@@ -64,6 +65,7 @@ Partial Public Class DownLoad
             grdCartable.DataSource = dt
             grdCartable.DataBind()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
