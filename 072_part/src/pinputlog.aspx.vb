@@ -67,7 +67,7 @@ Public Class pInputLog
         Try
             FillGrid()
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("pInputLog.FillGrid: " & ex.ToString())
         End Try
     End Sub
     Private Sub FillGrid()
