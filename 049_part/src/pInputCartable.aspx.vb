@@ -364,7 +364,7 @@ Partial Class pInputCartable
                 MyMsg = "موردی انتخاب نشده"
             End If
         Catch ex As Exception
-            MyTrans.Rollback()
+            If MyTrans IsNot Nothing Then MyTrans.Rollback()
             MyMsg = "خطا !!! ......."
         Finally
             MyCn.Close()

@@ -474,7 +474,7 @@ ShowAlert:
 
         Catch pp As Exception
             MyMsg = "خطا .. تکراری !!! ......"
-            MyTrans.Rollback()
+            If MyTrans IsNot Nothing Then MyTrans.Rollback()
 
         Finally
             con.Close()

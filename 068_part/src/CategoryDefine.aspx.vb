@@ -142,7 +142,7 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
             lstKarbar.ClearSelection()
 
         Catch ex As Exception
-            MyTrans.Rollback()
+            If MyTrans IsNot Nothing Then MyTrans.Rollback()
         Finally
             MyConn.Close()
         End Try
@@ -292,7 +292,7 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
                 FillForm()
 
             Catch ex As Exception
-                MyTrans.Rollback()
+                If MyTrans IsNot Nothing Then MyTrans.Rollback()
                 MyMsg = "خطا!"
             Finally
                 MyConn.Close()
