@@ -40,6 +40,10 @@ Public Class TreeOrganization
         End Try
     End Sub
 
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
+        If MyConn IsNot Nothing Then MyConn.Close()
+    End Sub
+
     Protected Sub TreeView1_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeView1.SelectedNodeChanged
         txtCode.Text = TreeView1.SelectedNode.ToolTip
         txtOnvan.Text = TreeView1.SelectedNode.Text()
