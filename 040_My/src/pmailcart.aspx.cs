@@ -229,7 +229,7 @@ public partial class pMailCart : System.Web.UI.Page
 		{
 			// Read rows get black text and an open-envelope icon; unread rows keep the grid
 			// default and a closed icon.
-			if (Conversions.ToBoolean(Automation.TelerikUtil.GetGridItemText(grdCartable.Items[x], "READMESS")))
+			if (string.Equals(Automation.TelerikUtil.GetGridItemText(grdCartable.Items[x], "READMESS").Trim(), "True", StringComparison.OrdinalIgnoreCase))
 			{
                 short i;
                 for (i = 0; i <= grdCartable.Items[x].Cells.Count - 1; i++)

@@ -144,7 +144,7 @@ Public Class SearchMsgResult
     Private Sub grdCartable_Load()
         Dim i As Int16
         For i = 0 To grdCartable.Items.Count - 1
-            If grdCartable.Items(i).Cells(6).Text Then
+            If String.Equals(grdCartable.Items(i).Cells(6).Text.Trim(), "True", StringComparison.OrdinalIgnoreCase) Then
                 grdCartable.Items(i).Cells(5).ForeColor = Color.Purple
             Else
                 grdCartable.Items(i).Cells(5).ForeColor = Color.Blue
