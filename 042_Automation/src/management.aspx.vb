@@ -204,7 +204,6 @@ Public Class Management
 
         RepairDatabase.RepairDB()
         MyConnNew.Close()
-        Dim s As String = Err.Description
 
     End Function
     Protected Sub DisableAllPanel()
@@ -338,7 +337,6 @@ Public Class Management
             lblMsgDabirkhane.Visible = True
 
         Catch ex As Exception
-            Dim ss As String = Err.Description
             lblMsgDabirkhane.Text = "خطا در حذف پايگاه داده ها!"
             lblMsgDabirkhane.Visible = True
         Finally
