@@ -451,21 +451,21 @@ ShowAlert:
             dtinputpaygiri.SelectCommand.Transaction = MyTrans
             dtinputpaygiri.Fill(ds, "dtinput")
             For Each row As DataRow In ds.Tables("dtinput").Rows
-                Dim ss As String()
-                Dim Newss As String
-                ss = Split(row("TotalErjaCode"), ",")
-                r = Array.IndexOf(ss, txtCode.Text.Trim())
+                Dim ErjaCodes As String()
+                Dim NewTotalErjaCode As String
+                ErjaCodes = Split(row("TotalErjaCode"), ",")
+                r = Array.IndexOf(ErjaCodes, txtCode.Text.Trim())
                 If r <> -1 Then
-                    For r = 0 To ss.Length - 1
-                        If ss(r) = txtCode.Text.Trim() Then
-                            ss(r) = txtNewCode.Text.Trim()
+                    For r = 0 To ErjaCodes.Length - 1
+                        If ErjaCodes(r) = txtCode.Text.Trim() Then
+                            ErjaCodes(r) = txtNewCode.Text.Trim()
                         End If
                     Next
-                    Newss = ss(0)
-                    For r = 1 To ss.Length - 1
-                        Newss = Newss & "," & ss(r)
+                    NewTotalErjaCode = ErjaCodes(0)
+                    For r = 1 To ErjaCodes.Length - 1
+                        NewTotalErjaCode = NewTotalErjaCode & "," & ErjaCodes(r)
                     Next
-                    row("TotalErjaCode") = Newss
+                    row("TotalErjaCode") = NewTotalErjaCode
                 End If
             Next
             cmdbInputPaygiri = New SqlClient.SqlCommandBuilder(dtinputpaygiri)
