@@ -266,10 +266,6 @@ Partial Class pPaygiriCartable
 
                     FillGrid("TARPAYGIR")
 
-                    Me.grdCartable.DataBind()
-                    grdCartable_Load()
-                    GlUtils.SetGridIndex(grdCartable, CType(Session("PaygiriCartableIndex"), String))
-
                 End If
 
             End Using
