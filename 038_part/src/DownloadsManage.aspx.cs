@@ -100,6 +100,10 @@ public partial class DownloadsManage : System.Web.UI.Page
                 MyMsg = "مسیر فایل صحیح نیست!!";
                 GlUtils.ShowMsg(this.Master, "توجه", MyMsg);
             }
+            else if (DownloadExists(Path.GetFileName(File1.PostedFile.FileName)))
+                GlUtils.ShowMsg(this.Master, "توجه", "تکراری است");
+            else if (new[] { ".aspx", ".asmx", ".ashx", ".axd", ".soap", ".rem", ".svc", ".config" }.Contains(Path.GetExtension(File1.PostedFile.FileName).ToLower()))
+                GlUtils.ShowMsg(this.Master, "توجه", "نوع فایل مجاز نیست");
             else
             {
                 File1.PostedFile.SaveAs(GlVariables.ServerDownloadPath + Path.GetFileName(File1.PostedFile.FileName));
@@ -107,6 +111,17 @@ public partial class DownloadsManage : System.Web.UI.Page
             }
         }
 
+
+        private static bool DownloadExists(string DownloadFileName)
+        {
+            using (System.Data.SqlClient.SqlConnection connection = new System.Data.SqlClient.SqlConnection(UserSession.ConnStr))
+            using (System.Data.SqlClient.SqlCommand command = new System.Data.SqlClient.SqlCommand("select count(*) from Downloads where ltrim(rtrim(FileName)) = @FileName", connection))
+            {
+                command.Parameters.AddWithValue("@FileName", DownloadFileName);
+                connection.Open();
+                return Conversions.ToInteger(command.ExecuteScalar()) > 0;
+            }
+        }
 
         private void SaveFile(string DownloadFileName)
         {

@@ -32,6 +32,9 @@ namespace Web.Tests
             Assert.NotNull(b.Row(file));
             Assert.Equal("-1", Browser.Scalar(Browser.Database, "select UsersCode from Downloads where FileName = N'" + file + "'"));
             Assert.Equal(content, b.GetBytes("Downloads/" + file));
+            b.PostFile(new Dictionary<string, string> { { Browser.Content("btnTaeedUpLoad"), "x" }, { Browser.Content("txtOnvan"), "دیگری" } }, Browser.Content("File1"), file, new byte[] { 1 });
+            Assert.Equal("تکراری است", b.Message());
+            Assert.Equal(content, b.GetBytes("Downloads/" + file));
 
             string members = b.RowControl(file, "btnMembers");
             b.Post(new Dictionary<string, string> { { members + ".x", "1" }, { members + ".y", "1" } });
