@@ -267,7 +267,7 @@ Public Class UsersDef
                     Else
                         MyKarbar.Update(con, Nothing)
                     End If
-                    UserSession.tmpObject = MyKarbar
+                    If hdnMode.Value <> "1" Then UserSession.tmpObject = MyKarbar
                 End If
 ShowAlert:
             End Using
@@ -540,6 +540,7 @@ ShowAlert:
         txtTel.Text = String.Empty
         hdnMode.Value = "1"
         txtCode.Text = (j_Karbar.GetMaxCode + 1).ToString
+        UserSession.tmpObject = Nothing
         UserSession.tmpImageArray = Nothing
         mm.Src = "GetImage.ashx"
 

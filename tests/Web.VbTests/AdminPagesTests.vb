@@ -128,6 +128,14 @@ Public Class AdminPagesTests
         b.Click("btnDel", "x", "txtCode", newCode)
         Assert.Equal("حذف شد", b.Message())
         Assert.Equal(0, Db("select count(*) from j_karbar where Code = " & newCode))
+
+        ' A new user after a loaded one takes nothing of the loaded user's, not even the password.
+        b.Click("btnLoad", "x", "txtKarbarViewState", "0")
+        b.Click("btnNew", "x")
+        Dim other As String = b.Value("txtCode")
+        b.Click("btnSave", "x", "txtName", "n" & name, "txtFull_NAme", "کاربر n" & name)
+        Assert.Equal("ثبت شد", b.Message())
+        Assert.NotEqual(Db("select Password from j_karbar where Code = 0"), Db("select Password from j_karbar where Code = " & other))
     End Sub
 
     <Fact>
