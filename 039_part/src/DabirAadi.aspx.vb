@@ -145,7 +145,7 @@ Partial Public Class DabirAadi
             lstReciveViewState.Value = String.Empty
             lstReciveRooViewState.Value = String.Empty
             lstAtfiViewState.Value = String.Empty
-            lstAtfiViewState.Value = String.Empty
+            lstPayroViewState.Value = String.Empty
             txtKeyword.Text = ""
             txtSubject.Text = ""
             txtSummary.Text = ""

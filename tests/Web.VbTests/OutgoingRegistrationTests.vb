@@ -77,6 +77,13 @@ Public Class OutgoingRegistrationTests
             Assert.True(b.Url.EndsWith(expected), b.Message())
         Next
         Assert.Equal("این شماره در لیست شماره های آزاد نیست", b.Message())
+
+        ' The form's clear drops the follow-up letters too, so no later postback brings them back.
+        b.Click("btnAddPayro", "x", "txtShomPayro", free)
+        Assert.Contains(free, b.Options("lstPayro"))
+        b.Click("btnClear", "x")
+        b.Click("btnAddPayro", "x", "txtShomPayro", "")
+        Assert.Empty(b.Options("lstPayro"))
     End Sub
 
     <Fact>
