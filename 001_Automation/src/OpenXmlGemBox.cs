@@ -84,9 +84,15 @@ public static class OpenXmlGemBox
             // list leaves no stray label.
             document.Content.Replace("@Roonevesht", outp.GirandeRoo_all != string.Empty ? "رونوشت:" + Environment.NewLine + outp.GirandeRoo_all : string.Empty);
             document.Content.Replace("@usercode", GlUtils.Num2Farsi(UserInfo.Code.ToString()));
-            // @Girande was already replaced two lines above, so this call finds nothing unless the
-            // recipient text itself contains the placeholder.
-            if (outp.AllParafkonandeToPrint != string.Empty) document.Content.Replace("@Girande", outp.AllParafkonandeToPrint);
+            // The people who acted are appended after the body, under their heading, as the OpenXml
+            // version does.
+            if (outp.AllParafkonandeToPrint != string.Empty)
+            {
+                var parafkonandeha = new GemBox.Document.Paragraph(document);
+                parafkonandeha.ParagraphFormat.Alignment = GemBox.Document.HorizontalAlignment.Right;
+                parafkonandeha.Inlines.Add(new GemBox.Document.Run(document, "اقدام کننده ها:" + Environment.NewLine + outp.AllParafkonandeToPrint));
+                document.Sections.Last().Blocks.Add(parafkonandeha);
+            }
             if (!outp.PrintWithEmzaImage)
             {
                 document.Content.Replace("@Emza", emza);

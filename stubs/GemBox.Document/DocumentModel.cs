@@ -74,6 +74,8 @@ namespace GemBox.Document
             input.CopyTo(ms);
             ms.Position = 0;
             Pkg = WordprocessingDocument.Open(ms, true);
+            // A loaded document has at least one section, as a Word file without a sectPr has.
+            if (!Body.Descendants<W.SectionProperties>().Any()) Body.AppendChild(new W.SectionProperties());
         }
         public static DocumentModel Load(Stream stream) => new DocumentModel(stream);
         public static DocumentModel Load(Stream stream, LoadOptions options) => new DocumentModel(stream);

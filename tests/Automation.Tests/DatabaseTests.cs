@@ -106,5 +106,14 @@ namespace Automation.Tests
             Assert.Equal(new[] { new byte[] { 1, 2, 3 }, new byte[] { 4, 5, 6, 7, 8, 9, 10, 11, 12, 13 } }, matn.InpImageList);
             Assert.True(matn.MatnIsValid);
         }
+
+        [Fact]
+        public void ThePrintedLetterListsItsInitialersAfterTheBody()
+        {
+            Output outp = new Output { SHOM_SABT = "12", SABT_DATE = "1405/09/24", DepartmentCode = "", AtPayShom = "", Girande_all = "مدیر", GirandeRoo_all = "", AllParafkonandeToPrint = "علی" + Environment.NewLine };
+            outp.OutMatn.matn = OpenXmlTests.Template();
+            outp.JKarbar_Signer = new j_Karbar { EmzaTitle = "امضا", ZirEmza = "" };
+            Assert.EndsWith("اقدام کننده ها:علی", OpenXmlTests.Text(OpenXmlGemBox.CreateDocXReplacedFile_OpenXML(outp), false));
+        }
     }
 }

@@ -37,7 +37,7 @@ namespace Automation.Tests
 
     public class OpenXmlTests
     {
-        static byte[] Template()
+        internal static byte[] Template()
         {
             using (MemoryStream ms = new MemoryStream())
             {
@@ -54,7 +54,7 @@ namespace Automation.Tests
             }
         }
 
-        static string Text(byte[] docx, bool header)
+        internal static string Text(byte[] docx, bool header)
         {
             using (WordprocessingDocument doc = WordprocessingDocument.Open(new MemoryStream(docx), false))
                 return header ? doc.MainDocumentPart.HeaderParts.First().Header.InnerText : doc.MainDocumentPart.Document.Body.InnerText;
