@@ -60,7 +60,7 @@ Partial Public Class NotFinished
 
             MyParam = Request("ID")
             If MyParam <> Nothing Then
-                Session("TamamEslahi") = MyParam
+                Session("TamamEslahi") = IIf(MyParam = "ESLAHI='1'", "ESLAHI='1'", "TAMAM='0'")
                 Session("SabtShod") = ""
             End If
             If MyParam = "ESLAHI='1'" Then
