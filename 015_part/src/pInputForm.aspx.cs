@@ -120,6 +120,7 @@ public partial class pInputForm : System.Web.UI.Page
         try
         {
             XmlTextReader textReader = new XmlTextReader(new StringReader(xmlFormat));
+            textReader.XmlResolver = null;
             textReader.Read();
             DataSet ds = new DataSet();
             ds.ReadXml(textReader, XmlReadMode.Auto);

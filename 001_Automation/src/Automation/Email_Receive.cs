@@ -157,7 +157,7 @@ namespace Automation
                                 DataSet eceData = new DataSet();
                                 try
                                 {
-                                    eceData.ReadXml(xmlText);
+                                    eceData.ReadXml(new System.Xml.XmlTextReader(xmlText) { XmlResolver = null });
                                     DateTime dt = Convert.ToDateTime(eceData.Tables["LetterDateTime"].Rows[0]["LetterDateTime_Text"]);
                                    
 
@@ -291,7 +291,7 @@ namespace Automation
                                     attachmentReader.Close();
                                     System.IO.StringReader xmlText = new System.IO.StringReader(dr["eText"].ToString().Trim());
                                     DataSet eceData = new DataSet();
-                                    eceData.ReadXml(xmlText);
+                                    eceData.ReadXml(new System.Xml.XmlTextReader(xmlText) { XmlResolver = null });
                                     DateTime dt = Convert.ToDateTime(eceData.Tables["LetterDateTime"].Rows[0]["LetterDateTime_Text"]);
 
                                     if (dr.RowState == DataRowState.Detached)
