@@ -67,7 +67,7 @@ namespace Automation
 		
 		protected void btnOk_Click1(object sender, System.EventArgs e)
 		{
-			if (txtPassword.Text.Trim() == "1")
+			if (txtPassword.Text.Trim() == System.Configuration.ConfigurationManager.AppSettings["CreateDabirkhanePassword"])
 			{
 				lblMessage0.Visible = true;
 				GlVariables.SetGlobalVariables();
