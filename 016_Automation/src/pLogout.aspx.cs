@@ -46,6 +46,7 @@ namespace Automation
                 }
                 catch (Exception ex)
                 {
+                    Session.Abandon();
                 }
             }
         }
