@@ -97,12 +97,16 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
         txtTitle.Text = cmbReportModel.Text;
 
         // Index 7 lists inactive users from the database and ignores the checked items, so the
-        // selection controls are switched off for it. Nothing here switches them back on when
-        // another report is chosen.
+        // selection controls are switched off for it, and on again when another report is chosen.
         if (cmbReportModel.SelectedIndex == 7)
         {
             chkSelectAll.Enabled = false;
             lstUsers.Enabled = false;
+        }
+        else
+        {
+            chkSelectAll.Enabled = true;
+            lstUsers.Enabled = true;
         }
 
 
@@ -508,9 +512,8 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
 
         int iUserCode = GlUtils.Cnv2Int(UserCode);
         // A referral is taken for USER_CODE when ToDate is set, and for USER_CODE2 when ToDate is
-        // empty. The date filter is appended after the OR without brackets, so under SQL
-        // precedence it binds only to the second branch.
-        string sEraja = "SELECT  *   FROM SharhErjaInput  WHERE  (User_Code = "+ iUserCode + " and (ToDate<>'')) or (User_Code2 = "+iUserCode+" and (ToDate='')) " + date_filter;
+        // empty. The two branches are bracketed, so the date filter holds for both.
+        string sEraja = "SELECT  *   FROM SharhErjaInput  WHERE  ((User_Code = "+ iUserCode + " and (ToDate<>'')) or (User_Code2 = "+iUserCode+" and (ToDate=''))) " + date_filter;
 
         TSeconds = 0L;
 
@@ -590,9 +593,9 @@ public class pUserReports : System.Web.UI.Page, System.Web.SessionState.IRequire
             mRes = mVal - mf;
         }
 
-        // Hours are worked out only when dval is above zero; for a same-day span hRes stays 0, so
-        // only minutes and seconds count.
-        if (dval > 0)
+        // Hours are worked out for a same-day span too (dval zero). A borrow then leaves dval at -1
+        // and adds 24 hours, which comes to the same length.
+        if (dval >= 0)
         {
             if (hVal > hf) hRes = hVal - hf; else
             {

@@ -96,7 +96,7 @@ namespace Telerik.Web.UI
             {
                 writer.Write("<label title=\"" + HttpUtility.HtmlAttributeEncode(items[i].Attributes["title"] ?? "") + "\">");
                 if (CheckBoxes)
-                    writer.Write("<input type=\"checkbox\" name=\"" + UniqueID + "$" + i + "\" value=\"" + HttpUtility.HtmlAttributeEncode(items[i].Value ?? "") + "\"" + (items[i].Checked ? " checked=\"checked\"" : "") + " /> ");
+                    writer.Write("<input type=\"checkbox\" name=\"" + UniqueID + "$" + i + "\" value=\"" + HttpUtility.HtmlAttributeEncode(items[i].Value ?? "") + "\"" + (items[i].Checked ? " checked=\"checked\"" : "") + (IsEnabled ? "" : " disabled=\"disabled\"") + " /> ");
                 writer.WriteEncodedText(items[i].Text ?? "");
                 writer.Write("</label><br />");
             }

@@ -49,6 +49,19 @@ namespace Web.Tests
             b.Post(new Dictionary<string, string> { { Browser.Content("btnBuildStatistics"), "x" }, { box, code } });
             b.Get("pReportViewer.aspx");
             Assert.Contains("<td>0</td><td>2</td><td>کاربر " + name + "</td><td>1</td>", b.Html);
+
+            // Report 5 after report 7 lets users be checked again. Of two referrals, one before this year and one of
+            // three hours on one day, only the second is in the range: it is the average.
+            string referral = " where USER_CODE = " + code + " and SHOM_SABT = (select {0}(SHOM_SABT) from SharhErjaInput where USER_CODE = " + code + ")";
+            Db("update SharhErjaInput set dDate = '1404/12/01', tTime = '08:00:00', ToDate = '1404/12/02', ToTime = '08:00:00'" + string.Format(referral, "min"));
+            Db("update SharhErjaInput set tTime = '08:00:00', ToDate = dDate, ToTime = '11:00:00'" + string.Format(referral, "max"));
+            b.Get("pUserReports.aspx");
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("cmbReportModel") }, { Browser.Content("cmbReportModel"), "7" } });
+            b.Post(new Dictionary<string, string> { { "__EVENTTARGET", Browser.Content("cmbReportModel") }, { Browser.Content("cmbReportModel"), "5" } });
+            Assert.DoesNotContain("disabled", Regex.Match(b.Html, "<input[^>]*lstUsers\\$\\d+\" value=\"" + code + "\"[^>]*>").Value);
+            b.Post(new Dictionary<string, string> { { Browser.Content("btnBuildStatistics"), "x" }, { box, code } });
+            b.Get("pReportViewer.aspx");
+            Assert.Contains("<td>0:3:0</td><td>کاربر " + name + "</td><td>1</td>", b.Html);
         }
 
         [Fact]
