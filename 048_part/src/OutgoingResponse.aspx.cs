@@ -318,6 +318,7 @@ public partial class pOutgoingResponse : System.Web.UI.Page
                 // Rebinds so that cleared letters, whose ResponseFlag is now 0, drop out of the
                 // list and the count.
                 FillGrid(Conversions.ToString(Session["SortField"]));
+                grdCartable.DataBind();
             }
             else
             {

@@ -173,6 +173,7 @@ namespace Web.Tests
             Assert.Equal(true, Db("select MailRead from Output" + where));
             b.Click("btnDelPaygiri", "x", b.RowControl(number, "chkSelect").Replace(Browser.Content(""), ""), "on");
             Assert.Equal("پیگیری یا پیگیریهای مورد نظر حذف شد", b.Message());
+            Assert.Null(b.Row(number));
             Assert.Equal(0, Convert.ToInt32(Db("select ResponseFlag from Output" + where)));
             b.Get("OutgoingResponse.aspx");
             Assert.Null(b.Row(number));
