@@ -69,15 +69,14 @@ public class PerSetting : System.Web.UI.Page, System.Web.SessionState.IRequiresS
         strSql = "SELECT ReportFormat,ReplacementCode, UserTheme FROM j_karbar WHERE CODE=" + UserInfo.Code;
         foreach (DataRow myRow in TableHandler.GetDataTable(strSql, UserSession.ConnStr, 15).Rows)
         {
-            // If a stored value matches no item, FindItemByValue gives null and IndexOf gives -1,
-            // so the indexer throws and loading stops in Page_Load's catch with later combos
-            // unselected.
-            DrpDnOutFormat.Items[DrpDnOutFormat.Items.IndexOf(
-                DrpDnOutFormat.Items.FindItemByValue(myRow["ReportFormat"].ToString().Trim()))].Selected = true;
-            DrpDnReplacement.Items[DrpDnReplacement.Items.IndexOf(
-                DrpDnReplacement.Items.FindItemByValue(myRow["ReplacementCode"].ToString()))].Selected = true;
-            DrpDnThems.Items[DrpDnThems.Items.IndexOf(
-                DrpDnThems.Items.FindItemByValue(myRow["UserTheme"].ToString()))].Selected = true;
+            // A stored value that matches no item (FindItemByValue gives null) leaves its combo
+            // unselected, and the later combos still get theirs.
+            RadComboBoxItem item = DrpDnOutFormat.Items.FindItemByValue(myRow["ReportFormat"].ToString().Trim());
+            if (item != null) item.Selected = true;
+            item = DrpDnReplacement.Items.FindItemByValue(myRow["ReplacementCode"].ToString());
+            if (item != null) item.Selected = true;
+            item = DrpDnThems.Items.FindItemByValue(myRow["UserTheme"].ToString());
+            if (item != null) item.Selected = true;
         }
     }
 
