@@ -66,6 +66,8 @@ Public Class UsersDef
     Private MyCode As String
     Private strConnection As String
     Private MyTrans As SqlTransaction
+    ' The code change's transactions, one a database, committed together once every database took it.
+    Private changedTrans As New List(Of SqlTransaction)
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
     End Sub
@@ -305,6 +307,11 @@ ShowAlert:
                 Exit For
             End If
         Next
+        For Each trans As SqlTransaction In changedTrans
+            Dim transConn As SqlConnection = trans.Connection
+            If MyMsg = String.Empty Then trans.Commit() Else trans.Rollback()
+            transConn.Close()
+        Next
         conAll.Close()
         If MyMsg = String.Empty Then
             txtCode.Text = txtNewCode.Text
@@ -470,14 +477,15 @@ ShowAlert:
             Next
             cmdbInputPaygiri = New SqlClient.SqlCommandBuilder(dtinputpaygiri)
             dtinputpaygiri.Update(ds, "dtinput")
-            MyTrans.Commit()
+            changedTrans.Add(MyTrans)
+            MyTrans = Nothing
 
         Catch pp As Exception
             MyMsg = "خطا .. تکراری !!! ......"
             If MyTrans IsNot Nothing Then MyTrans.Rollback()
 
         Finally
-            con.Close()
+            If MyMsg <> String.Empty Then con.Close()
         End Try
         Return MyMsg
     End Function

@@ -139,6 +139,36 @@ Public Class AdminPagesTests
     End Sub
 
     <Fact>
+    Public Sub ACodeChangeThatAnotherSecretariatRefusesChangesNoSecretariat()
+        ' A second secretariat holds the user and, under the new code, another user.
+        Dim u As String = Unique()
+        Dim setup As New Browser()
+        setup.Get("Management.aspx?ID=1")
+        setup.Post(New Dictionary(Of String, String) From {{"btnDefineDabirkhane", "x"}})
+        setup.Post(New Dictionary(Of String, String) From {{"txtName", "دبیرخانه C" & u}, {"txtDatabaseName", "C" & u}, {"btnSave", "x"}})
+        Dim secretariat As String = "C" & u & "_" & Browser.Database.Split("_"c)(1)
+        Dim code As String = Browser.CreateUser("c" & u, "pw")
+        Dim newCode As String = CStr(CInt(code) + 1000000)
+        Dim other As New Browser()
+        other.Get("pLogin.aspx")
+        other.Post(New Dictionary(Of String, String) From {{"cmbDabirkhane", secretariat}, {"txtUserName", "1"}, {"txtPassword", "100"}, {"btnLogin", "ورود"}})
+        For Each userCode As String In {code, newCode}
+            other.Get("UsersDef.aspx")
+            other.Click("btnSave", "x", "txtCode", userCode, "txtName", "c" & userCode, "txtFull_NAme", "کاربر c" & userCode)
+            Assert.Equal("ثبت شد", other.Message())
+        Next
+
+        Dim b As Browser = AdminOn("UsersDef.aspx")
+        b.Click("btnLoad", "x", "txtKarbarViewState", code)
+        b.Click("btnTaeedChange", "x", "txtNewCode", newCode)
+        Assert.Equal("خطا .. تکراری !!! ......", b.Message())
+        Assert.Equal(1, Db("select count(*) from j_karbar where Code = " & code))
+
+        setup.Post(New Dictionary(Of String, String) From {{"lstDabirkhane", secretariat}, {"btnDel", "x"}})
+        Assert.Contains("حذف شد", setup.Html)
+    End Sub
+
+    <Fact>
     Public Sub OrganisationsAreAddedFoundEditedAndDeleted()
         Dim b As Browser = AdminOn("OrgDef.aspx")
         Dim name As String = "سازمان " & Unique()
