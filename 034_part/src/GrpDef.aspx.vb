@@ -92,7 +92,7 @@ Public Class GrpDef
 
     Private Sub btnSel_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSel.ServerClick
         For I = 0 To Me.lstKarbar.Items.Count - 1
-            If Me.lstKarbar.Items(I).Selected Then
+            If Me.lstKarbar.Items(I).Selected AndAlso Me.lstMembers.Items.FindByValue(Me.lstKarbar.Items(I).Value) Is Nothing Then
                 Me.lstMembers.Items.Add(Me.lstKarbar.Items(I).Text)
                 Me.lstMembers.Items(Me.lstMembers.Items.Count - 1).Value = Me.lstKarbar.Items(I).Value
             End If

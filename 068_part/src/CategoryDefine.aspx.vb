@@ -42,7 +42,8 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
                 FillForm()
             End If
         Catch ex As Exception
-
+            MyMsg = "خطا !!! ......."
+            Automation.GlUtils.ShowMsg(Me.Master, "توجه", MyMsg, 350)
         End Try
     End Sub
 
@@ -110,7 +111,7 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
         Dim x As Integer
 
         For x = 0 To lstKarbar.Items.Count - 1
-            If lstKarbar.Items(x).Selected Then
+            If lstKarbar.Items(x).Selected AndAlso lstMembers.Items.FindByValue(lstKarbar.Items(x).Value) Is Nothing Then
                 lstMembers.Items.Add(lstKarbar.Items(x).Text)
                 lstMembers.Items(lstMembers.Items.Count - 1).Value = lstKarbar.Items(x).Value
             End If
@@ -233,7 +234,8 @@ Public Class CategoryDefine : Inherits System.Web.UI.Page
             MyMsg = "ثبت شد"
             Automation.GlUtils.ShowMsg(Me.Master, "توجه", MyMsg, 350)
         Catch ex As Exception
-
+            MyMsg = "خطا !!! ......."
+            Automation.GlUtils.ShowMsg(Me.Master, "توجه", MyMsg, 350)
         Finally
             MyConn.Close()
         End Try

@@ -223,6 +223,8 @@ Public Class AdminPagesTests
         TestNamedListWithMembers(b, "lstGrps", "DocumentsCategory", "CategoryName", "CategoryCode", "نام دسته مشخص نشده")
         Dim code As String = b.Form()(Browser.Content("lstGrps"))
         Assert.Equal(1, Db("select count(*) from DocumentsCategoryPermission where UserCode = 0 and CategoryCode = " & code))
+        b.Click("btnSave", "x", "txtName", New String("د"c, 151))
+        Assert.Equal("خطا !!! .......", b.Message())
         b.Click("btnDel", "x")
         Assert.Equal("خذف شد", b.Message())
         Assert.Equal(0, Db("select count(*) from DocumentsCategory where CategoryCode = " & code))
@@ -243,8 +245,8 @@ Public Class AdminPagesTests
     ''' <summary>
     ''' CategoryDefine and GrpDef: an empty name and a name another item holds are refused, a new name
     ''' is added, the selected item's name spaced differently renames it; the admin is added as a
-    ''' member, another member removed, and removing with none chosen refused. Leaves the first new
-    ''' item selected.
+    ''' member (once, though added twice), another member removed, and removing with none chosen
+    ''' refused. Leaves the first new item selected.
     ''' </summary>
     Private Shared Sub TestNamedListWithMembers(b As Browser, list As String, table As String, nameColumn As String, codeColumn As String, emptyMessage As String)
         Dim u As String = Unique()
@@ -264,6 +266,7 @@ Public Class AdminPagesTests
         Assert.Equal("ب " & u, Db("select " & nameColumn & " from " & table & " where " & codeColumn & " = " & second))
 
         b.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", Browser.Content(list)}, {Browser.Content(list), first}})
+        b.Click("btnSel", "x", "lstKarbar", "0")
         b.Click("btnSel", "x", "lstKarbar", "0")
         Assert.Contains("کاربر ارشد", b.Options("lstMembers"))
         b.Click("btnDelMem", "x")
