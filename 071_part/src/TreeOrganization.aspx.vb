@@ -145,7 +145,10 @@ Public Class TreeOrganization
                         MyMsg = "عنوان وارد نشده!"
                     End If
                 Catch
-
+                    ' No node selected, or the insert failed: the tree is read back so that it shows
+                    ' only what the database holds.
+                    MyMsg = "خطا !!! ......."
+                    LoadTree()
                 End Try
 
             Case "تغییر"
@@ -161,7 +164,7 @@ Public Class TreeOrganization
                     End If
                     LoadTree()
                 Catch ex As Exception
-
+                    MyMsg = "خطا !!! ......."
                 End Try
 
             Case "حذف"
@@ -179,7 +182,7 @@ Public Class TreeOrganization
                     End If
 
                 Catch
-
+                    MyMsg = "خطا !!! ......."
                 End Try
         End Select
         ' This runs after every button, so MyMsg can still be empty here, as it is after a rename.

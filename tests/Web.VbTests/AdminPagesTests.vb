@@ -29,6 +29,11 @@ Public Class AdminPagesTests
         Dim root As String = EnsureRoot(b)
         Dim u As String = Unique()
         Dim first As String = "واحد الف " & u, second As String = "واحد ب " & u, third As String = "واحد ج " & u
+        b.Get("TreeOrganization.aspx")
+        b.Click("RadToolBar", "ذخیره", "txtOnvan", first)
+        Assert.Equal("خطا !!! .......", b.Message())
+        b.Click("RadToolBar", "حذف")
+        Assert.Equal("خطا !!! .......", b.Message())
         b.PostBackLink(root)
         Assert.Equal(root, b.Value("txtOnvan"))
         b.Click("RadToolBar", "ذخیره", "txtOnvan", first)
