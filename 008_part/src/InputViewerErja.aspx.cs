@@ -864,7 +864,7 @@ public partial class InputViewerErja : global::System.Web.UI.Page, System.Web.Se
         return Convert.ToString(value).Replace("'", "''");
     }
 
-    private void AddLinkedLetters(DataTable table, string kind, bool fillEmptyYear, bool resolveDatabase, ref string dbName, ListBox target, List<string> nextConditions, ref bool found) {
+    private void AddLinkedLetters(DataTable table, string kind, bool fillEmptyYear, bool resolveDatabase, string dbName, ListBox target, List<string> nextConditions, ref bool found) {
         foreach (DataRow row in table.Rows) {
             string[] parts = row["Value"].ToString().Split(';');
             if (parts[0].Trim() != string.Empty) {
@@ -911,41 +911,41 @@ public partial class InputViewerErja : global::System.Web.UI.Page, System.Web.Se
                         conn.Open();
                         if (direction == "Out") {
                             sql = "SELECT  SHOM_ATFI, ('عطفي'+ltrim(rtrim(SHOM_ATFI))) as Text, (SHOM_ATFI + ';'+ left(DATE_ATFI,4)+';In') as Value  FROM ATFI1  " + condition + " order by DATE_ATFI DESC";
-                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", true, true, ref dbName, tmpList, nextConditions, ref found);
+                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", true, true, dbName, tmpList, nextConditions, ref found);
 
                             sql = "SELECT  SHOM_PAYR, DATE_PAYR,  ('پيرو '+ltrim(rtrim(SHOM_PAYR))) as Text, (SHOM_PAYR + ';'+ left(DATE_PAYR,4)+';Out') as Value FROM PAYRO1 " + condition + " order by DATE_PAYR DESC";
-                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", true, true, ref dbName, tmpList, nextConditions, ref found);
+                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", true, true, dbName, tmpList, nextConditions, ref found);
 
                             outShomSabt = GlUtils.ExecuteScalar("select SHOM_SABT  from output " + condition, conn, null, 15).ToString();
                             if (outShomSabt.Trim() != "" && outShomSabt.Trim() != "0") {
                                 subCondition = " where ltrim(rtrim(SHOM_ATFI)) = '" + EscapeSqlText(outShomSabt.Trim()) + "'";
                                 sql = "SELECT  SHOM_ATFI,Text_Shape,   ('عطفي'+ltrim(rtrim(SHOM_SABT))) as Text , (SHOM_SABT + ';' + left(DATE_ATFI,4) + ';Out') as Value FROM ATFI " + subCondition + " order by DATE_ATFI DESC";
-                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", true, true, ref dbName, tmpList, nextConditions, ref found);
+                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", true, true, dbName, tmpList, nextConditions, ref found);
                             }
 
                             outShomSabt = GlUtils.ExecuteScalar("select SHOM_SABT  from output " + condition, conn, null, 15).ToString();
                             if (outShomSabt.Trim() != "" && outShomSabt.Trim() != "0") {
                                 subCondition = " where ltrim(rtrim(SHOM_PAYR)) = '" + EscapeSqlText(outShomSabt.Trim()) + "'";
                                 sql = "SELECT  ('پيرو '+ltrim(rtrim(SHOM_SABT))) as Text, (SHOM_SABT + ';;Out') as Value  FROM PAYRO1 " + subCondition + " order by DATE_PAYR DESC";
-                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", false, false, ref dbName, tmpList, nextConditions, ref found);
+                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", false, false, dbName, tmpList, nextConditions, ref found);
                             }
                         } else {
                             sql = "SELECT  SHOM_ATFI,Text_Shape,   ('عطفي'+ltrim(rtrim(SHOM_ATFI))) as Text , (SHOM_ATFI + ';' + left(DATE_ATFI,4) + ';Out') as Value FROM ATFI " + condition + " order by DATE_ATFI DESC";
-                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", true, true, ref dbName, tmpList, nextConditions, ref found);
+                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", true, true, dbName, tmpList, nextConditions, ref found);
 
                             sql = "SELECT  SHOM_PAYR, DATE_PAYR,  ('پيرو  '+ltrim(rtrim(SHOM_PAYR))) as Text , (PAYRO_ShomSabt + ';' + left(Payro_SabtDate,4)+';In') as Value  FROM PAYRO  " + condition + " order by DATE_PAYR DESC";
-                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", true, true, ref dbName, tmpList, nextConditions, ref found);
+                            AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", true, true, dbName, tmpList, nextConditions, ref found);
 
                             inpShomSabt = GlUtils.ExecuteScalar("select SHOM_SABT  from INPUT " + condition, conn, null, 15).ToString();
                             if (inpShomSabt.Trim() != "") {
                                 subCondition = " where ltrim(rtrim(SHOM_ATFI)) = '" + EscapeSqlText(inpShomSabt.Trim()) + "' AND left (DATE_ATFI,4) = '" + dbName.Substring(dbName.Length - 4, 4) + "'";
                                 sql = "SELECT  SHOM_ATFI,Text_Shape,   ('عطفي'+ltrim(rtrim(SHOM_SABT))) as Text , (SHOM_SABT + ';;Out') as Value  FROM ATFI1 " + subCondition + " order by DATE_ATFI DESC";
-                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", false, true, ref dbName, tmpList, nextConditions, ref found);
+                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "Out", false, true, dbName, tmpList, nextConditions, ref found);
                             }
                             if (inpShomSabt.Trim() != "") {
                                 subCondition = " where ltrim(rtrim(Payro_ShomSabt)) = '" + EscapeSqlText(inpShomSabt.Trim()) + "' AND left (DATE_PAYR,4) = '" + dbName.Substring(dbName.Length - 4, 4) + "'";
                                 sql = "SELECT  SHOM_PAYR, DATE_PAYR,  ('پيرو '+ltrim(rtrim(SHOM_SABT))) as Text , (SHOM_SABT + ';;In') as Value FROM PAYRO  " + subCondition + " order by DATE_PAYR DESC";
-                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", false, false, ref dbName, tmpList, nextConditions, ref found);
+                                AddLinkedLetters(Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, conn, null, 15), "In", false, false, dbName, tmpList, nextConditions, ref found);
                             }
                         }
                     } catch (Exception) {

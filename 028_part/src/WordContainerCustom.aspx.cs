@@ -885,7 +885,7 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
         return Automation.CSCode.DBManager.TableHandler.GetDataTable(sql, connection, null, 15);
     }
 
-    private static bool AddLinkedLetters(DataTable table, ListBox target, List<string> nextFilters, string direction, ref string databaseName, bool resolveDatabase, bool useCurrentYear)
+    private static bool AddLinkedLetters(DataTable table, ListBox target, List<string> nextFilters, string direction, string databaseName, bool resolveDatabase, bool useCurrentYear)
     {
         bool added = false;
         foreach (DataRow row in table.Rows)
@@ -936,17 +936,17 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
                         if (direction == "Out")
                         {
                             sql = "SELECT  SHOM_ATFI, ('عطفي'+ltrim(rtrim(SHOM_ATFI))) as Text, (SHOM_ATFI + ';'+ left(DATE_ATFI,4)+';In') as Value  FROM ATFI1  " + where + " order by DATE_ATFI DESC";
-                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", ref databaseName, true, true);
+                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", databaseName, true, true);
 
                             sql = "SELECT  SHOM_PAYR, DATE_PAYR,  ('پيرو '+ltrim(rtrim(SHOM_PAYR))) as Text, (SHOM_PAYR + ';'+ left(DATE_PAYR,4)+';Out') as Value FROM PAYRO1 " + where + " order by DATE_PAYR DESC";
-                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", ref databaseName, true, true);
+                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", databaseName, true, true);
 
                             string number = GlUtils.ExecuteScalar("select SHOM_SABT  from output " + where, connection, null, 15).ToString();
                             if (number.Trim() != "" && number.Trim() != "0")
                             {
                                 string linkedWhere = " where ltrim(rtrim(SHOM_ATFI)) = '" + SqlText(number.Trim()) + "'";
                                 sql = "SELECT  SHOM_ATFI,Text_Shape,   ('عطفي'+ltrim(rtrim(SHOM_SABT))) as Text , (SHOM_SABT + ';' + left(DATE_ATFI,4) + ';Out') as Value FROM ATFI " + linkedWhere + " order by DATE_ATFI DESC";
-                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", ref databaseName, true, true);
+                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", databaseName, true, true);
                             }
 
                             number = GlUtils.ExecuteScalar("select SHOM_SABT  from output " + where, connection, null, 15).ToString();
@@ -954,29 +954,29 @@ public class WordContainerCustom : System.Web.UI.Page, System.Web.SessionState.I
                             {
                                 string linkedWhere = " where ltrim(rtrim(SHOM_PAYR)) = '" + SqlText(number.Trim()) + "'";
                                 sql = "SELECT  ('پيرو '+ltrim(rtrim(SHOM_SABT))) as Text, (SHOM_SABT + ';;Out') as Value  FROM PAYRO1 " + linkedWhere + " order by DATE_PAYR DESC";
-                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", ref databaseName, false, false);
+                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", databaseName, false, false);
                             }
                         }
                         else
                         {
                             sql = "SELECT  SHOM_ATFI,Text_Shape,   ('عطفي'+ltrim(rtrim(SHOM_ATFI))) as Text , (SHOM_ATFI + ';' + left(DATE_ATFI,4) + ';Out') as Value FROM ATFI " + where + " order by DATE_ATFI DESC";
-                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", ref databaseName, true, true);
+                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", databaseName, true, true);
 
                             sql = "SELECT  SHOM_PAYR, DATE_PAYR,  ('پيرو  '+ltrim(rtrim(SHOM_PAYR))) as Text , (PAYRO_ShomSabt + ';' + left(Payro_SabtDate,4)+';In') as Value  FROM PAYRO  " + where + " order by DATE_PAYR DESC";
-                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", ref databaseName, true, true);
+                            found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", databaseName, true, true);
 
                             string number = GlUtils.ExecuteScalar("select SHOM_SABT  from INPUT " + where, connection, null, 15).ToString();
                             if (number.Trim() != "")
                             {
                                 string linkedWhere = " where ltrim(rtrim(SHOM_ATFI)) = '" + SqlText(number.Trim()) + "' AND left (DATE_ATFI,4) = '" + SqlText(databaseName.Substring(databaseName.Length - 4, 4)) + "'";
                                 sql = "SELECT  SHOM_ATFI,Text_Shape,   ('عطفي'+ltrim(rtrim(SHOM_SABT))) as Text , (SHOM_SABT + ';;Out') as Value  FROM ATFI1 " + linkedWhere + " order by DATE_ATFI DESC";
-                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", ref databaseName, true, false);
+                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "Out", databaseName, true, false);
                             }
                             if (number.Trim() != "")
                             {
                                 string linkedWhere = " where ltrim(rtrim(Payro_ShomSabt)) = '" + SqlText(number.Trim()) + "' AND left (DATE_PAYR,4) = '" + SqlText(databaseName.Substring(databaseName.Length - 4, 4)) + "'";
                                 sql = "SELECT  SHOM_PAYR, DATE_PAYR,  ('پيرو '+ltrim(rtrim(SHOM_SABT))) as Text , (SHOM_SABT + ';;In') as Value FROM PAYRO  " + linkedWhere + " order by DATE_PAYR DESC";
-                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", ref databaseName, false, false);
+                                found |= AddLinkedLetters(GetTable(sql, connection), collected, next, "In", databaseName, false, false);
                             }
                         }
                     }

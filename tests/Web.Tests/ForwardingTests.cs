@@ -111,11 +111,15 @@ namespace Web.Tests
             Browser b = new Browser();
             b.LogIn();
             string first = b.RegisterLetter("بانک مرکزی", "نامه نخست");
-            b.Get("pInputForm.aspx");
-            b.Upload("SabteVarede.aspx", "page", "page.jpg", Browser.ScannedPage());
-            b.Post(new Dictionary<string, string> { { Browser.Content("chkMabda"), null }, { Browser.Content("txtShomPayro"), first }, { Browser.Content("btnAddPayro"), "x" } });
-            b.Click("btnSave", "x", "txtInpSenderOrganization", "بانک مرکزی", "txtSubject", "پیرو نامه نخست", "lstKarbarViewState", "کاربر ارشد|0;");
-            string second = System.Text.RegularExpressions.Regex.Match(b.Message(), "\\d+").Value;
+            string Follow(string earlier)
+            {
+                b.Get("pInputForm.aspx");
+                b.Upload("SabteVarede.aspx", "page", "page.jpg", Browser.ScannedPage());
+                b.Post(new Dictionary<string, string> { { Browser.Content("chkMabda"), null }, { Browser.Content("txtShomPayro"), earlier }, { Browser.Content("btnAddPayro"), "x" } });
+                b.Click("btnSave", "x", "txtInpSenderOrganization", "بانک مرکزی", "txtSubject", "پیرو نامه " + earlier, "lstKarbarViewState", "کاربر ارشد|0;");
+                return System.Text.RegularExpressions.Regex.Match(b.Message(), "\\d+").Value;
+            }
+            string second = Follow(first), third = Follow(second);
 
             b.OpenFromCartable(second);
             b.Post(new Dictionary<string, string> { { "btnShowPayroAtfiList", "x" } });
@@ -124,6 +128,12 @@ namespace Web.Tests
             Assert.Contains("window.open('InputViewer.aspx'", b.Html);
             b.Get("InputViewer.aspx");
             Assert.Equal("نامه نخست", b.Value("txtSubject"));
+
+            // A letter of last year that the second follows leaves the year in which its own followers are sought.
+            Db("update PAYRO set Payro_SabtDate = '" + (PersianDate.Now.Year - 1) + "/12/01' where SHOM_SABT = '" + second + "'");
+            b.Get("InputViewerErja.aspx?ID=erja");
+            b.Post(new Dictionary<string, string> { { "btnShowPayroAtfiList", "x" } });
+            Assert.Contains("پيرو " + third, b.Options("lstAtPay"));
         }
 
         [Fact]

@@ -37,6 +37,19 @@ namespace Web.Tests
             Assert.Contains("<td>موضوع</td>", b.Html);
             Assert.Contains("<td>امضا کننده</td>", b.Html);
             Assert.Contains(Automation.GlUtils.Num2Farsi(subject), b.Html);
+
+            // The viewer's links: a letter of last year that the second follows leaves the database of the third,
+            // which follows the second.
+            string date = Db("select SABT_DATE from Output where SHOM_SABT = '" + number + "'").ToString();
+            string second = b.RegisterOutgoing(subject + " ب", "سازمان|1|0;", "lstPayroViewState", number + "|" + date + ";");
+            string third = b.RegisterOutgoing(subject + " ج", "سازمان|1|0;", "lstPayroViewState", second + "|" + date + ";");
+            Db("update PAYRO1 set DATE_PAYR = '" + (Automation.DateTimeSuit.PersianDate.Now.Year - 1) + "/12/01' where SHOM_SABT = '" + second + "'");
+            b.Get("SearchOutput.aspx");
+            b.Click("btnSearchDoc", "x", "txtSubject", subject + " ب");
+            b.PostRowLink(second);
+            b.Get(Regex.Match(b.Html, "window.open\\('(WordContainerCustom.aspx\\?ID= [^|']+\\|SearchOutResult)'").Groups[1].Value);
+            b.Post(new Dictionary<string, string> { { "btnShowPayroAtfiList", "x" } });
+            Assert.Contains("value=\"" + third + ";" + Browser.Database + ";Out\"", b.Html);
         }
 
         [Fact]
