@@ -618,7 +618,7 @@ public partial class pInputForm : System.Web.UI.Page
             if (_connection != null)
                 _connection.Dispose();
         }
-        if (newSabt && inp.SendMethod == 5)
+        if (newSabt && inp.SendMethod == 5 && Session["LetterReseived_DataRow"] != null)
         {
             DataRow dr = (DataRow)Session["LetterReseived_DataRow"];
             Input_ReceivedECE.Delete(GlUtils.Cnv2Int(dr["eID"]), UserSession.SecurityConnectionString);

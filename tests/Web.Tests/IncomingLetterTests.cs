@@ -30,7 +30,8 @@ namespace Web.Tests
             string next = b.Value("txtNewShomSabt");
             string page = b.Upload("SabteVarede.aspx", "page", "page.jpg", Browser.ScannedPage());
             Assert.Contains("GetImage.ashx?ID=0", page);
-            b.Click("btnSave", "x", "txtInpSenderOrganization", "وزارت نفت", "txtShomMail", "12/3", "txtSubject", "درخواست", "lstKarbarViewState", "کاربر ارشد|0;");
+            // Sent by ECE, chosen by hand: no received ECE letter is behind it.
+            b.Click("btnSave", "x", "txtInpSenderOrganization", "وزارت نفت", "txtShomMail", "12/3", "txtSubject", "درخواست", "lstKarbarViewState", "کاربر ارشد|0;", "cmdTypeSend", "5");
             Assert.Equal("با شماره < " + next + " >ثبت شد", b.Message());
             string where = " where SHOM_SABT = '" + next + "'";
             Assert.Equal("وزارت نفت", Db("select sender_name from Input" + where + " and GIRANDE = 0 and LOCATION = 0 and SerialNo = 1"));
