@@ -364,11 +364,11 @@ namespace Web.Tests
         /// <summary>This year's test secretariat, which EnsureSecretariat makes.</summary>
         public static readonly string Database = "WEBTEST_" + Automation.DateTimeSuit.PersianDate.Now.Year;
 
-        /// <summary>Logs in as the setup's admin (1/100) to the test secretariat.</summary>
-        public string LogIn(string user = "1", string password = "100")
+        /// <summary>Logs in as the setup's admin (1/100) to the test secretariat, or to the one given.</summary>
+        public string LogIn(string user = "1", string password = "100", string database = null)
         {
             Get("pLogin.aspx");
-            return Post(new Dictionary<string, string> { { "cmbDabirkhane", Database }, { "txtUserName", user }, { "txtPassword", password }, { "btnLogin", "ورود" } });
+            return Post(new Dictionary<string, string> { { "cmbDabirkhane", database ?? Database }, { "txtUserName", user }, { "txtPassword", password }, { "btnLogin", "ورود" } });
         }
     }
 }

@@ -155,8 +155,7 @@ Public Class AdminPagesTests
         Dim code As String = Browser.CreateUser("c" & u, "pw")
         Dim newCode As String = CStr(CInt(code) + 1000000)
         Dim other As New Browser()
-        other.Get("pLogin.aspx")
-        other.Post(New Dictionary(Of String, String) From {{"cmbDabirkhane", secretariat}, {"txtUserName", "1"}, {"txtPassword", "100"}, {"btnLogin", "ورود"}})
+        other.LogIn(database:=secretariat)
         For Each userCode As String In {code, newCode}
             other.Get("UsersDef.aspx")
             other.Click("btnSave", "x", "txtCode", userCode, "txtName", "c" & userCode, "txtFull_NAme", "کاربر c" & userCode)
